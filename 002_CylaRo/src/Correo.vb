@@ -1,0 +1,127 @@
+Imports System.IO
+Imports MailKit.Net.Smtp
+Imports MimeKit
+
+
+Module Correo
+    ''' <summary>
+    ''' Sends one message per company, or a single message for A3con, optionally with that
+    ''' company's export files attached. Returns False when the settings are incomplete or there
+    ''' are no companies.
+    ''' </summary>
+    Function Enviar_Correo(Asunto As String, TextoDelMensaje As String, EnviarFicheros As Boolean) As Boolean
+        Dim numeroemp As Integer
+        Dim k As Integer
+        Dim i As Integer
+        Dim XX As Boolean
+        Dim MaximoComprobantes As Integer
+        Dim message As New MimeMessage()
+        Dim Server As String
+        Dim Port As Integer
+        Dim UserName As String
+        Dim Password As String
+
+        ' Sending needs all five of these values. CuentaEnvio is not part of the check.
+        If MySettings.Servidor = "" Or MySettings.Puerto = "" Or MySettings.Usuario = "" Or MySettings.Contraseña = "" Or MySettings.Correo = "" Then
+            Return False
+        End If
+
+        Server = MySettings.Servidor
+        ' CInt raises for a non-numeric port, and this call is outside any Try in this
+        ' function.
+        Port = CInt(MySettings.Puerto)
+        UserName = MySettings.Usuario
+        Password = MySettings.Contraseña
+
+        message.From.Add(New MailboxAddress("Enlace contable Ágora", MySettings.CuentaEnvio))
+        message.To.Add(New MailboxAddress(MySettings.Correo, MySettings.Correo))
+        Dim Builder As New BodyBuilder()
+        Builder.TextBody = TextoDelMensaje
+
+        Select Case MySettings.AplicacionContable
+            Case AplicacionContable.A3con
+                numeroemp = 1
+            Case Else
+                numeroemp = Declaraciones.NumeroDeEmpresas
+        End Select
+
+
+        For i = 0 To numeroemp - 1
+
+            ' The subject carries the company name only in multi-company mode, and never for
+            ' A3con.
+            If MySettings.ModoSociedad = Modo.MultiplesSociedades And MySettings.AplicacionContable <> Declaraciones.AplicacionContable.A3con Then
+                message.Subject = Asunto & " " & ConfiguracionEmpresas(i).NombreDeLaEmpresa
+            Else
+                message.Subject = Asunto
+            End If
+
+            '''================================================================================
+            '''BEGIN  /////BUSCAR LAS RUTAS DE LOS FICHEROS DE LOG ////
+
+            Select Case MySettings.AplicacionContable
+                Case AplicacionContable.A3con
+                    MaximoComprobantes = 1
+                Case AplicacionContable.Contaplus
+                    MaximoComprobantes = 2
+                Case AplicacionContable.SaecData
+                    MaximoComprobantes = 2
+                Case AplicacionContable.Contasol
+                    MaximoComprobantes = 6
+            End Select
+            If EnviarFicheros = True Then
+                ' Cleared for each company so the previous company's files are not carried
+                ' into this message.
+                Builder.Attachments.Clear()
+                Try
+                    ' Each company owns a block of MaximoComprobantes slots in FicherosEnvio.
+                    ' With Contasol, company index 2 reads slots 12 to 17. Index 16 would
+                    ' start at slot 96 and run past the upper bound of 99, which raises inside
+                    ' this Try.
+                    For k = i * MaximoComprobantes To (i * MaximoComprobantes) + MaximoComprobantes - 1
+                        If FicherosEnvio(k) <> "" Then
+                            Dim x2 = New MimePart() With {.Content = New MimeContent(System.IO.File.OpenRead(FicherosEnvio(k)), ContentEncoding.Default)}
+                            x2.ContentDisposition = New ContentDisposition(ContentDisposition.Attachment)
+                            x2.ContentTransferEncoding = ContentEncoding.Base64
+                            x2.FileName = Path.GetFileName(FicherosEnvio(k))
+                            Dim x1 = x2
+                            Builder.Attachments.Add(x1)
+                        End If
+                    Next
+                Catch ex As Exception
+                    ' An unreadable file or an out-of-range slot stops attaching the rest of
+                    ' this company's files. The message is still sent with the files already
+                    ' added.
+                    Errores_Log(ex.ToString)
+                End Try
+            End If
+            '''================================================================================
+            message.Body = Builder.ToMessageBody
+            ' A new client is opened for every company. A failure here is logged and the loop
+            ' goes on to the next company.
+            Try
+                Dim client As New SmtpClient
+                client.Connect(Server, Port, MySettings.SSl)
+                client.Authenticate(UserName, Password)
+                client.Send(message)
+                client.Disconnect(True)
+                XX = True
+            Catch ex As Exception
+                MsgBox("Error al enviar el correo" & vbCrLf & ex.ToString)
+                Errores_Log(ex.ToString)
+                XX = False
+            End Try
+        Next
+        ' Only the outcome of the last send is returned. Earlier failures appear only in the
+        ' log.
+        Return XX
+
+    End Function
+
+    Public Function IsValidEmail(Cuenta As String) As Boolean
+        Dim Valido As Boolean = True
+        Return Valido
+    End Function
+
+
+End Module

@@ -1,0 +1,703 @@
+Imports System.Data.SqlClient
+Imports System.Xml
+Imports MySql.Data
+Imports MySql.Data.MySqlClient
+
+Partial Public Class XmlA3con
+
+    ''' <summary>
+    ''' Builds journal entries for every unposted PurchaseInvoice in the file and appends them to
+    ''' Declaraciones.Asientos. Returns False only when the file holds no PurchaseInvoice nodes.
+    ''' NumeroAsientoInicial is read as the first entry number and is written back after each posted
+    ''' invoice.
+    ''' </summary>
+    Public Function XML_PurchaseInvoice(ByVal Fichero As String, ByRef NumeroAsientoInicial As Integer) As Boolean
+
+        Dim xmlDoc As XmlDocument = New XmlDocument()
+        xmlDoc.Load(Fichero)
+
+        Dim Lista As XmlNodeList
+        Dim ListaFormasDePago As XmlNodeList
+        Dim ListaImpuestos As XmlNodeList
+        Dim ListaAlbaranes As XmlNodeList
+
+        Dim Registro As XmlNode
+        Dim Nodo As XmlNode
+        Dim FormadePago As XmlNode
+        Dim Impuesto As XmlNode
+        Dim NodoProveedor As XmlNode
+        Dim Albaran As XmlNode
+
+        Dim FormasDePagoAlmacen() As Declaraciones.PaymentMethod
+        Dim FormasDePagoEmpresa() As Declaraciones.PaymentMethod
+        Dim IvasEmpresa() As Declaraciones.Tax
+        Dim IvasAlmacen(,) As Declaraciones.Tax
+
+        Dim FechaDocumento As String
+        Dim FechaContable As String
+        Dim FechaContableCorta As String
+        Dim Contabilizado As Boolean
+
+        Dim Serie As String
+        Dim SerieAsiento As String
+        Dim Documento As String
+        Dim TipoDeDocumento As String
+
+        Dim CuentaProveedor As String
+        Dim PrefijoProveedores As Double
+        Dim LongitudPrefijo As Integer
+        Dim Almacen As Integer
+
+        Dim reg As Declaraciones.Clientes
+        Dim Apunte As Apuntes
+
+        Dim CodigoFormaDePago As Integer
+        Dim IndiceFormaDePago As Integer
+        Dim ImporteFormaPago As Double
+
+        Dim ImporteTotal As Decimal
+        Dim ImporteBase As Decimal
+        Dim ImporteIva As Decimal
+        Dim PporIva As Double
+        Dim PorcentajeIva As Double
+        Dim IndiceIva As Integer
+
+        Dim CodigoAlmacen As Integer
+        Dim IndiceAlmacen As Integer
+        Dim AlmacenContable As Integer
+
+        Dim BasesLocal As Decimal
+        Dim IvasLocal As Decimal
+        Dim ImporteTotalesLocal As Decimal
+
+        Dim ImporteTotalFactura As Decimal
+        Dim ImporteBaseFactura As Decimal
+        Dim ImporteIvaFactura As Decimal
+        Dim ImporteProveedor As Decimal
+
+        Dim totaldocumento As Decimal
+        Dim TotalBases As Decimal
+        Dim TotalIvas As Decimal
+        Dim Redondeo As Decimal
+
+        Dim PagosEnEfectivo As Integer
+        Dim OtrosPagos As Integer
+        Dim NumeroLineasIva As Integer
+        Dim NumeroLineasPago As Integer
+        Dim LineaIva As Integer
+        Dim LineaPago As Integer
+
+        ' NumeroDeLinea is the entry number, one per posted invoice. IncrementoAsiento numbers the
+        ' lines within that entry, starting at 1 with the supplier line.
+        Dim IncrementoAsiento As Integer = 1
+        Dim NumeroDeLinea As Integer = NumeroAsientoInicial
+
+        Lista = xmlDoc.SelectNodes("//PurchaseInvoices/PurchaseInvoice")
+
+        If Lista.Count = 0 Then
+            XML_PurchaseInvoice = False
+        Else
+            For Each Registro In Lista
+
+                ' These arrays are re-dimensioned for every invoice, so VAT and payment sums from
+                ' one invoice never carry into the next.
+                ReDim FormasDePagoAlmacen(Declaraciones.ConfiguracionFormasDePago.Length - 1)
+                ReDim IvasAlmacen(Declaraciones.ConfiguracionAlmacenes.Length, Declaraciones.ConfiguracionIvas.Length - 1)
+                ReDim IvasEmpresa(Declaraciones.ConfiguracionIvas.Length - 1)
+                ReDim FormasDePagoEmpresa(Declaraciones.ConfiguracionFormasDePago.Length - 1)
+                Dim IvasPorAlmacen(Declaraciones.ConfiguracionAlmacenes.Length) As Integer
+                Dim PagosPorAlmacen(Declaraciones.ConfiguracionAlmacenes.Length) As Integer
+
+                ' Serie is required. GetNamedItem returns Nothing for a missing attribute, and
+                ' reading .Value then throws.
+                Serie = Registro.Attributes.GetNamedItem("Serie").Value
+
+                ' When DocumentType is missing, reading .Value throws and the type is looked up
+                ' from the series instead.
+                Try
+                    TipoDeDocumento = Registro.Attributes.GetNamedItem("DocumentType").Value
+                Catch ex As Exception
+                    TipoDeDocumento = AccesoSql.ObtenerTipoDeDocumento(Serie)
+                End Try
+
+                ' The supplier's own document number is preferred. The internal Number is used
+                ' only when SupplierDocumentNumber is absent.
+                If IsNothing(Registro.Attributes.GetNamedItem("SupplierDocumentNumber")) Then
+                    Documento = Registro.Attributes.GetNamedItem("Number").Value
+                Else
+                    Documento = Registro.Attributes.GetNamedItem("SupplierDocumentNumber").Value
+                End If
+
+                FechaDocumento = Registro.Attributes.GetNamedItem("Date").Value
+                ' CDate parses with the current culture. The result feeds FechaContable as
+                ' yyyyMMdd text.
+                FechaContable = CDate(FechaDocumento).ToString("yyyyMMdd")
+                FechaContableCorta = CDate(FechaDocumento).ToString("dd-MM-yy")
+
+                ' Accounted is read for every invoice, including posted ones. The supplier
+                ' attributes below are read before this flag is checked, so they must be present
+                ' even on invoices that get skipped.
+                Contabilizado = CBool(Registro.Attributes.GetNamedItem("Accounted").Value)
+
+                NodoProveedor = Registro.SelectSingleNode("Supplier")
+                reg.Id = NodoProveedor.Attributes.GetNamedItem("Id").Value
+                reg.FiscalName = NodoProveedor.Attributes.GetNamedItem("FiscalName").Value.ToUpper()
+                reg.Cif = NodoProveedor.Attributes.GetNamedItem("Cif").Value.ToUpper()
+                reg.Street = NodoProveedor.Attributes.GetNamedItem("Street").Value.ToUpper()
+                reg.City = NodoProveedor.Attributes.GetNamedItem("City").Value.ToUpper()
+                reg.Region = NodoProveedor.Attributes.GetNamedItem("Region").Value.ToUpper()
+                reg.ZipCode = NodoProveedor.Attributes.GetNamedItem("ZipCode").Value
+                reg.ApplySurcharge = CBool(NodoProveedor.Attributes.GetNamedItem("ApplySurcharge").Value)
+                reg.SumGrossAmount = CStr(0)
+                reg.SumNetAmount = CStr(0)
+                reg.SumVatAmount = CStr(0)
+
+                ' Only unposted invoices produce entries and use up an entry number.
+                If Not Contabilizado Then
+
+                    NumeroLineasIva = 0
+                    NumeroLineasPago = 0
+                    ImporteProveedor = 0
+
+                    ' Loads each warehouse's VAT accounts into IvasAlmacen with zeroed sums. The
+                    ' per-warehouse purchase and VAT lines are built from these sums.
+                    For IndiceLocal As Integer = 0 To Declaraciones.ConfiguracionAlmacenes.Length - 1
+                        For IndiceCuenta As Integer = 0 To Declaraciones.ConfiguracionAlmacenes(IndiceLocal).NumeroDeCuentasDeIva - 1
+                            IvasAlmacen(IndiceLocal, IndiceCuenta).Id = Declaraciones.ConfiguracionAlmacenes(IndiceLocal).CuentasDeIva(IndiceCuenta).Id
+                            IvasAlmacen(IndiceLocal, IndiceCuenta).Name = Declaraciones.ConfiguracionAlmacenes(IndiceLocal).CuentasDeIva(IndiceCuenta).Name
+                            IvasAlmacen(IndiceLocal, IndiceCuenta).Type = Declaraciones.ConfiguracionAlmacenes(IndiceLocal).CuentasDeIva(IndiceCuenta).Type
+                            IvasAlmacen(IndiceLocal, IndiceCuenta).AccountForPurchase = Declaraciones.ConfiguracionAlmacenes(IndiceLocal).CuentasDeIva(IndiceCuenta).AccountForPurchase
+                            IvasAlmacen(IndiceLocal, IndiceCuenta).sumNetAmount = CStr(0)
+                            IvasAlmacen(IndiceLocal, IndiceCuenta).SumVatAmount = CStr(0)
+                            IvasAlmacen(IndiceLocal, IndiceCuenta).SumGrossAmount = CStr(0)
+                        Next
+                    Next
+
+                    ' At this point IndiceAlmacen still holds the value left by the previous
+                    ' invoice, or 0 for the first one.
+                    Array.Copy(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).FormasDePago, FormasDePagoAlmacen, Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).NumeroDeFormasDePago)
+
+                    ListaAlbaranes = Registro.SelectNodes("IncomingDeliveryNotes/IncomingDeliveryNote")
+
+                    For Each Albaran In ListaAlbaranes
+
+                        CodigoAlmacen = CInt(Albaran.SelectSingleNode("Warehouse").Attributes.GetNamedItem("Id").Value)
+
+                        ' There is no Exit For, so the last matching warehouse wins. If no
+                        ' warehouse matches, IndiceAlmacen keeps its previous value.
+                        For IndiceBusqueda As Integer = 0 To Declaraciones.NumeroDeAlmacenes - 1
+                            If CDbl(Declaraciones.ConfiguracionAlmacenes(IndiceBusqueda).IdAlmacen) = CodigoAlmacen Then
+                                IndiceAlmacen = IndiceBusqueda
+                            End If
+                        Next
+
+                        Almacen = CInt(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IdAlmacen)
+
+                        CuentaProveedor = ""
+
+                        ' In generic mode, every supplier posts to the warehouse's single supplier
+                        ' account, and the supplier's own AccountCode is ignored.
+                        If Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).ModoCuentaGenericaProveedores Then
+                            CuentaProveedor = Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).CuentaGenericaProveedores
+                        Else
+                            reg.AccountCode = ""
+                            If Not IsNothing(NodoProveedor.Attributes.GetNamedItem("AccountCode")) Then
+                                CuentaProveedor = NodoProveedor.Attributes.GetNamedItem("AccountCode").Value
+                            End If
+                            If CuentaProveedor <> "" Then
+                                ' And binds tighter than Or here. A supplier code is kept as given
+                                ' only when it is numeric, non-zero and starts with 40 or 41; any
+                                ' other code is regenerated. Substring runs even when Val is 0, so
+                                ' a non-empty code shorter than two characters throws.
+                                If Val(CuentaProveedor) = 0 Or CuentaProveedor.Substring(0, 2) <> "40" And CuentaProveedor.Substring(0, 2) <> "41" Then
+                                    PrefijoProveedores = Val(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).PrefijoCuentaProveedores)
+                                    LongitudPrefijo = PrefijoProveedores.ToString().Length
+                                    ' Regenerates the account from the warehouse id, the
+                                    ' warehouse's supplier prefix, the chart-of-accounts digit
+                                    ' count of that warehouse's company, and the supplier Id.
+                                    CuentaProveedor = Libreria.GeneraCuentaContable(CInt(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IdAlmacen), Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).PrefijoCuentaProveedores, Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IndiceEmpresa).DigitosPlanContable, reg.Id)
+                                End If
+                            Else
+                                ' With no AccountCode attribute, or an empty one, the account is
+                                ' always generated.
+                                PrefijoProveedores = Val(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).PrefijoCuentaProveedores)
+                                LongitudPrefijo = PrefijoProveedores.ToString().Length
+                                CuentaProveedor = Libreria.GeneraCuentaContable(CInt(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IdAlmacen), Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).PrefijoCuentaProveedores, Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IndiceEmpresa).DigitosPlanContable, reg.Id)
+                            End If
+                        End If
+
+                        reg.AccountCode = CuentaProveedor
+
+                        Nodo = Albaran.SelectSingleNode("Totals")
+                        ' The export uses "." as the decimal point. Replacing it with "," makes
+                        ' CDbl parse it under a culture whose decimal separator is a comma. For
+                        ' example, "12.50" becomes "12,50", which parses as 12.5. Every amount is
+                        ' rounded to 2 decimals before it is summed.
+                        BasesLocal = CDec(Math.Round(CDbl(Nodo.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")), 2))
+                        IvasLocal = CDec(Math.Round(CDbl(Nodo.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")), 2))
+                        ImporteTotalesLocal = CDec(Math.Round(CDbl(Nodo.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ",")), 2))
+
+                        ListaImpuestos = Albaran.SelectNodes("Totals/Taxes/Tax")
+
+                        For Each Impuesto In ListaImpuestos
+                            If Not IsNothing(Impuesto) Then
+                                ImporteTotal = CDec(Math.Round(CDbl(Impuesto.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ",")), 2))
+                                ' VatRate arrives as a fraction, while the configured Type is a
+                                ' percentage. For example, 0.21 * 100 = 21, and that value is
+                                ' compared for exact equality with Type.
+                                PporIva = CDbl(Impuesto.Attributes.GetNamedItem("VatRate").Value.Replace(".", ","))
+                                ImporteBase = CDec(Math.Round(CDbl(Impuesto.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")), 2))
+                                ImporteIva = CDec(Math.Round(CDbl(Impuesto.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")), 2))
+
+                                PorcentajeIva = PporIva * 100
+
+                                IndiceIva = -1
+                                For IndiceTipo As Integer = 0 To Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).NumeroDeCuentasDeIva - 1
+                                    If CDbl(IvasAlmacen(IndiceAlmacen, IndiceTipo).Type) = PorcentajeIva Then
+                                        IndiceIva = IndiceTipo
+                                        Exit For
+                                    End If
+                                Next
+
+                                ' A rate with no matching configured account is logged and its
+                                ' amounts are added to the account at index 1.
+                                If IndiceIva = -1 Then
+                                    Libreria.LineaLog("La tabla de Ivas no se corresponde con la definida en el enlace")
+                                    IndiceIva = 1
+                                End If
+
+                                IvasAlmacen(IndiceAlmacen, IndiceIva).SumGrossAmount += ImporteTotal
+                                IvasAlmacen(IndiceAlmacen, IndiceIva).sumNetAmount += ImporteBase
+                                IvasAlmacen(IndiceAlmacen, IndiceIva).SumVatAmount += ImporteIva
+
+                                ' The supplier credit is the sum of base plus VAT over all
+                                ' delivery notes. It is not built from the GrossAmount attributes.
+                                ImporteProveedor += ImporteBase + ImporteIva
+
+                                IvasPorAlmacen(IndiceAlmacen) += 1
+                            End If
+                        Next
+
+                        ListaFormasDePago = Albaran.SelectNodes("Payments/Payment")
+
+                        ' The cash amount and counters are reset for each delivery note, so after
+                        ' the loop they describe the last note only.
+                        ImporteEnMEtalico = 0
+                        PagosEnEfectivo = 0
+                        OtrosPagos = 0
+
+                        For Each FormadePago In ListaFormasDePago
+                            If FormadePago Is Nothing Then Exit For
+
+                            CodigoFormaDePago = CInt(FormadePago.Attributes.GetNamedItem("MethodId").Value)
+                            ImporteFormaPago = CDbl(FormadePago.Attributes.GetNamedItem("Amount").Value.Replace(".", ","))
+
+                            IndiceFormaDePago = -1
+                            ' Every MethodId must exist in the warehouse's payment table. Without
+                            ' a match, the search either runs past the array bound or leaves the
+                            ' index at -1, and both throw.
+                            For IndiceForma As Integer = 0 To 999
+                                If FormasDePagoAlmacen(IndiceForma).Id = CodigoFormaDePago Then
+                                    IndiceFormaDePago = IndiceForma
+                                    Exit For
+                                End If
+                            Next
+
+                            FormasDePagoAlmacen(IndiceFormaDePago).SumAmount += ImporteFormaPago
+
+                            If FormasDePagoAlmacen(IndiceFormaDePago).Type = "Efectivo" Then
+                                ImporteEnMEtalico += ImporteFormaPago
+                                PagosEnEfectivo += 1
+                            Else
+                                OtrosPagos += 1
+                            End If
+
+                            PagosPorAlmacen(IndiceAlmacen) += 1
+                        Next
+
+                        ' A single non-cash payment marks the note as non-cash. A note with no
+                        ' payments at all leaves EnMetalico at its earlier value.
+                        If OtrosPagos > 0 Then
+                            EnMetalico = False
+                        ElseIf PagosEnEfectivo > 0 Then
+                            EnMetalico = True
+                        End If
+
+                    Next
+
+                    ' With several companies, the accounting warehouse is the one found for the
+                    ' last delivery note. Otherwise warehouse 0's configuration is always used.
+                    If Declaraciones.MySettings.ModoSociedad = Declaraciones.Modo.MultiplesSociedades Then
+                        AlmacenContable = IndiceAlmacen
+                    Else
+                        AlmacenContable = 0
+                    End If
+
+                    ' The company-level VAT and payment tables are copied from the accounting
+                    ' warehouse. The invoice-level totals below are summed into these copies.
+                    Array.Copy(Declaraciones.ConfiguracionAlmacenes(AlmacenContable).CuentasDeIva, IvasEmpresa, Declaraciones.ConfiguracionAlmacenes(AlmacenContable).NumeroDeCuentasDeIva)
+                    Array.Copy(Declaraciones.ConfiguracionAlmacenes(AlmacenContable).FormasDePago, FormasDePagoEmpresa, Declaraciones.ConfiguracionAlmacenes(AlmacenContable).NumeroDeFormasDePago)
+
+                    Nodo = Registro.SelectSingleNode("Totals")
+                    ImporteBaseFactura = CDec(Math.Round(CDbl(Nodo.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")), 2))
+                    ImporteIvaFactura = CDec(Math.Round(CDbl(Nodo.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")), 2))
+                    ImporteTotalFactura = CDec(Math.Round(CDbl(Nodo.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ",")), 2))
+
+                    ' NumeroLineasIva counts the tax nodes at invoice level. Each VAT line reports
+                    ' it as the total number of VAT lines, even though the VAT lines themselves
+                    ' are generated per warehouse and rate.
+                    ListaImpuestos = Registro.SelectNodes("Totals/Taxes/Tax")
+
+                    For Each Impuesto In ListaImpuestos
+                        If Not IsNothing(Impuesto) Then
+                            ImporteTotal = CDec(Math.Round(CDbl(Impuesto.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ",")), 2))
+                            PporIva = CDbl(Impuesto.Attributes.GetNamedItem("VatRate").Value.Replace(".", ","))
+                            ImporteBase = CDec(Math.Round(CDbl(Impuesto.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")), 2))
+                            ImporteIva = CDec(Math.Round(CDbl(Impuesto.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")), 2))
+
+                            PorcentajeIva = PporIva * 100
+
+                            IndiceIva = -1
+                            For IndiceTipo As Integer = 0 To Declaraciones.ConfiguracionAlmacenes(AlmacenContable).NumeroDeCuentasDeIva - 1
+                                If CDbl(IvasEmpresa(IndiceTipo).Type) = PorcentajeIva Then
+                                    IndiceIva = IndiceTipo
+                                    Exit For
+                                End If
+                            Next
+
+                            If IndiceIva = -1 Then
+                                Libreria.LineaLog("La tabla de Ivas no se corresponde con la definida en el enlace")
+                                IndiceIva = 1
+                            End If
+
+                            IvasEmpresa(IndiceIva).SumGrossAmount += ImporteTotal
+                            IvasEmpresa(IndiceIva).sumNetAmount += ImporteBase
+                            IvasEmpresa(IndiceIva).SumVatAmount += ImporteIva
+
+                            NumeroLineasIva += 1
+                        End If
+                    Next
+
+                    ' The invoice-level payments, not the per-note ones, drive the payment lines
+                    ' posted below. NumeroLineasPago counts them.
+                    ListaFormasDePago = Registro.SelectNodes("Payments/Payment")
+
+                    For Each FormadePago In ListaFormasDePago
+                        If FormadePago Is Nothing Then Exit For
+
+                        CodigoFormaDePago = CInt(FormadePago.Attributes.GetNamedItem("MethodId").Value)
+                        ImporteFormaPago = CDbl(FormadePago.Attributes.GetNamedItem("Amount").Value.Replace(".", ","))
+
+                        IndiceFormaDePago = -1
+                        For IndiceForma As Integer = 0 To 999
+                            If FormasDePagoEmpresa(IndiceForma).Id = CodigoFormaDePago Then
+                                IndiceFormaDePago = IndiceForma
+                                Exit For
+                            End If
+                        Next
+
+                        FormasDePagoEmpresa(IndiceFormaDePago).SumAmount += ImporteFormaPago
+
+                        NumeroLineasPago += 1
+                    Next
+
+                    ' The invoice totals are kept as strings on reg. The gross amount comes back
+                    ' as totaldocumento for the rounding check.
+                    reg.SumGrossAmount = CStr(ImporteTotalFactura)
+                    reg.SumNetAmount = CStr(ImporteBaseFactura)
+                    reg.SumVatAmount = CStr(ImporteIvaFactura)
+
+                    Apunte = New Apuntes()
+                    IncrementoAsiento = 1
+                    Apunte.Local = CStr(AlmacenContable)
+                    Apunte.EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(AlmacenContable).IndiceEmpresa).IdEmpresa
+                    Apunte.TipoDeApunte = Apuntes.TiposDeApunte.Proveedor
+                    Apunte.NumeroDeAsiento = NumeroDeLinea
+                    Apunte.NumeroDeApunte = IncrementoAsiento
+                    Apunte.FechaContable = FechaContable
+                    Apunte.Cuenta = reg.AccountCode
+                    Apunte.TituloCuenta = reg.FiscalName
+                    Apunte.Concepto = "S/Fac.Nº: " & SerieAsiento & "/" & Documento
+                    Apunte.ImporteDebe = 0
+                    Apunte.ImporteHaber = CDbl(ImporteProveedor)
+                    Apunte.TipoDeOperacion = Apuntes.TiposDeOperacion.Compras
+                    Apunte.BaseImponible = 0
+                    Apunte.TipoDeIva = ""
+                    Apunte.CuotaDeIva = 0
+                    Apunte.Serie = SerieAsiento
+                    Apunte.ContrapartidaDeIva = ""
+                    Apunte.DesdeNumero = 0
+                    Apunte.HastaNumero = 0
+                    Apunte.Documento = Documento
+                    Apunte.Proyecto = Declaraciones.ConfiguracionAlmacenes(AlmacenContable).DepartamentoProyecto
+                    Apunte.AccountCode = reg.AccountCode
+                    Apunte.FiscalName = reg.FiscalName
+                    Apunte.Cif = reg.Cif
+                    Apunte.Street = reg.Street
+                    Apunte.City = reg.City
+                    Apunte.Region = reg.Region
+                    Apunte.ZipCode = reg.ZipCode
+                    Apunte.CobroEnMetalico = EnMetalico
+                    Apunte.importeEnMetalico = ImporteEnMEtalico
+                    Declaraciones.Asientos.Add(Apunte)
+
+                    totaldocumento = CDec(reg.SumGrossAmount)
+                    TotalBases = 0
+                    TotalIvas = 0
+                    LineaIva = 0
+
+                    ' The VAT-type loop uses warehouse 0's account count for every warehouse.
+                    ' PporIva is reused here as a Double loop counter, so each index goes through
+                    ' CInt.
+                    For IndiceLocal As Integer = 0 To Declaraciones.NumeroDeAlmacenes - 1
+                        If Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(AlmacenContable).IndiceEmpresa).IdEmpresa <> "" Then
+
+                            For PporIva = 0 To Declaraciones.ConfiguracionAlmacenes(0).NumeroDeCuentasDeIva - 1
+
+                                ' One purchase line per warehouse and rate with a non-zero net
+                                ' sum. It debits the net amount to that warehouse's purchase
+                                ' account.
+                                If CDbl(IvasAlmacen(IndiceLocal, CInt(PporIva)).sumNetAmount) <> 0 Then
+                                    Apunte = New Apuntes()
+                                    IncrementoAsiento += 1
+                                    With Apunte
+                                        .Local = CStr(IndiceLocal)
+                                        .EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(AlmacenContable).IndiceEmpresa).IdEmpresa
+                                        .TipoDeApunte = Apuntes.TiposDeApunte.Compras
+                                        .TipoDeOperacion = Apuntes.TiposDeOperacion.Compras
+                                        .ImporteDebe = CDbl(IvasAlmacen(IndiceLocal, CInt(PporIva)).sumNetAmount)
+                                        .NumeroDeAsiento = NumeroDeLinea
+                                        .NumeroDeApunte = IncrementoAsiento
+                                        .FechaContable = FechaContable
+                                        .Cuenta = Declaraciones.ConfiguracionAlmacenes(IndiceLocal).CuentaCompras
+                                        .TituloCuenta = "Compras " & Declaraciones.ConfiguracionAlmacenes(IndiceLocal).NombreDelAlmacen
+                                        .Concepto = "Fac.Nº: " & SerieAsiento & "/" & Documento & " " & reg.AccountCode
+                                        .ImporteHaber = 0
+                                        .BaseImponible = 0
+                                        .TipoDeIva = ""
+                                        .CuotaDeIva = 0
+                                        .Serie = SerieAsiento
+                                        .ContrapartidaDeIva = ""
+                                        .DesdeNumero = 0
+                                        .HastaNumero = 0
+                                        .Documento = Documento
+                                        .Proyecto = Declaraciones.ConfiguracionAlmacenes(IndiceLocal).DepartamentoProyecto
+                                        .AccountCode = reg.AccountCode
+                                        .FiscalName = reg.FiscalName
+                                        .Cif = reg.Cif
+                                        .Street = reg.Street
+                                        .City = reg.City
+                                        .Region = reg.Region
+                                        .ZipCode = reg.ZipCode
+                                        .CobroEnMetalico = EnMetalico
+                                        .importeEnMetalico = ImporteEnMEtalico
+                                    End With
+                                    Declaraciones.Asientos.Add(Apunte)
+                                    TotalBases += CDbl(IvasAlmacen(IndiceLocal, CInt(PporIva)).sumNetAmount)
+                                End If
+
+                                ' A VAT line is written only when the VAT account has a name and
+                                ' the net sum is non-zero. A rate whose account has no name posts
+                                ' no VAT line, so its VAT ends up in the rounding line instead.
+                                If IvasAlmacen(IndiceLocal, CInt(PporIva)).Name <> "" And Not (CDbl(IvasAlmacen(IndiceLocal, CInt(PporIva)).sumNetAmount) = 0) Then
+                                    LineaIva += 1
+                                    Apunte = New Apuntes()
+                                    IncrementoAsiento += 1
+                                    With Apunte
+                                        .Local = CStr(AlmacenContable)
+                                        .EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(AlmacenContable).IndiceEmpresa).IdEmpresa
+                                        .TipoDeApunte = Apuntes.TiposDeApunte.IvaCompras
+                                        .TipoDeOperacion = Apuntes.TiposDeOperacion.Compras
+                                        .NumeroDeAsiento = NumeroDeLinea
+                                        .NumeroDeApunte = IncrementoAsiento
+                                        .FechaContable = FechaContable
+                                        ' Cuenta carries the warehouse purchase account, while
+                                        ' AccountCode carries the VAT account. ContrapartidaDeIva
+                                        ' points back to the supplier.
+                                        .Cuenta = Declaraciones.ConfiguracionAlmacenes(IndiceLocal).CuentaCompras
+                                        .TituloCuenta = "H.P. Iva Soportado " & IvasAlmacen(IndiceLocal, CInt(PporIva)).Type & "%"
+                                        .Concepto = "Fac.Nº: " & SerieAsiento & "/" & Documento & " " & reg.AccountCode
+                                        .ImporteDebe = CDbl(IvasAlmacen(IndiceLocal, CInt(PporIva)).SumVatAmount)
+                                        .ImporteHaber = 0
+                                        .BaseImponible = CDbl(IvasAlmacen(IndiceLocal, CInt(PporIva)).sumNetAmount)
+                                        .LineaIva = LineaIva
+                                        .NumeroLineasIva = NumeroLineasIva
+                                        .TipoDeIva = IvasAlmacen(IndiceLocal, CInt(PporIva)).Type
+                                        .CuotaDeIva = CDbl(IvasAlmacen(IndiceLocal, CInt(PporIva)).SumVatAmount)
+                                        .Serie = SerieAsiento
+                                        .ContrapartidaDeIva = reg.AccountCode
+                                        .DesdeNumero = 0
+                                        .HastaNumero = 0
+                                        .Documento = Documento
+                                        .Proyecto = Declaraciones.ConfiguracionAlmacenes(AlmacenContable).DepartamentoProyecto
+                                        .AccountCode = IvasAlmacen(IndiceLocal, CInt(PporIva)).AccountForPurchase
+                                        .FiscalName = reg.FiscalName
+                                        .Cif = reg.Cif
+                                        .Street = reg.Street
+                                        .City = reg.City
+                                        .Region = reg.Region
+                                        .ZipCode = reg.ZipCode
+                                        .CobroEnMetalico = EnMetalico
+                                        .importeEnMetalico = ImporteEnMEtalico
+                                    End With
+                                    Declaraciones.Asientos.Add(Apunte)
+                                    TotalIvas += CDbl(IvasAlmacen(IndiceLocal, CInt(PporIva)).SumVatAmount)
+                                End If
+
+                            Next
+                        End If
+                    Next
+
+                    ' The rounding line is whatever is needed to reach the document gross. For
+                    ' example, gross 121.01 − bases 100.00 − VAT 21.00 = 0.01, which is debited. A
+                    ' negative difference is posted as a negative debit.
+                    Redondeo = totaldocumento - TotalBases - TotalIvas
+
+                    If Redondeo <> 0 Then
+                        Apunte = New Apuntes()
+                        IncrementoAsiento += 1
+                        With Apunte
+                            .Local = CStr(AlmacenContable)
+                            ' The company here always comes from warehouse 0's configuration,
+                            ' whatever AlmacenContable is.
+                            .EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(0).IndiceEmpresa).IdEmpresa
+                            .TipoDeApunte = Apuntes.TiposDeApunte.Redondeo
+                            .TipoDeOperacion = Apuntes.TiposDeOperacion.OperacionHabitual
+                            .NumeroDeAsiento = NumeroDeLinea
+                            .NumeroDeApunte = IncrementoAsiento
+                            .FechaContable = FechaContable
+                            .Cuenta = Declaraciones.ConfiguracionAlmacenes(AlmacenContable).CuentaDiferenciasPorRedondeo
+                            .TituloCuenta = "Dif.Red. " & Declaraciones.ConfiguracionAlmacenes(AlmacenContable).NombreDelAlmacen
+                            .Concepto = "Aj.Red.Fac.Nº: " & SerieAsiento & "/" & Documento & " " & reg.AccountCode
+                            .ImporteDebe = CDbl(Redondeo)
+                            .ImporteHaber = 0
+                            .BaseImponible = 0
+                            .TipoDeIva = ""
+                            .CuotaDeIva = 0
+                            .Serie = SerieAsiento
+                            .ContrapartidaDeIva = ""
+                            .DesdeNumero = 0
+                            .HastaNumero = 0
+                            .Proyecto = Declaraciones.ConfiguracionAlmacenes(AlmacenContable).DepartamentoProyecto
+                            .AccountCode = ""
+                            .FiscalName = ""
+                            .Cif = ""
+                            .Street = ""
+                            .City = ""
+                            .Region = ""
+                            .ZipCode = ""
+                            .CobroEnMetalico = EnMetalico
+                            .importeEnMetalico = ImporteEnMEtalico
+                        End With
+                        Declaraciones.Asientos.Add(Apunte)
+                    End If
+
+                    LineaPago = 0
+
+                    ' Each payment method with a name, a non-zero sum and a purchase account
+                    ' produces a pair of lines. The payment account is credited and the supplier
+                    ' is debited by the same amount, so each pair nets to zero within the entry.
+                    For IndiceForma As Integer = 0 To Declaraciones.ConfiguracionAlmacenes(AlmacenContable).NumeroDeFormasDePago - 1
+                        If FormasDePagoEmpresa(IndiceForma).Name <> "" And Not (CDbl(FormasDePagoEmpresa(IndiceForma).SumAmount) = 0) And Not IsNothing(FormasDePagoEmpresa(IndiceForma).AccountForPurchase) Then
+
+                            LineaPago += 1
+
+                            Apunte = New Apuntes()
+                            IncrementoAsiento += 1
+                            With Apunte
+                                .Local = CStr(AlmacenContable)
+                                .EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(AlmacenContable).IndiceEmpresa).IdEmpresa
+                                .TipoDeApunte = Apuntes.TiposDeApunte.PagoCompras
+                                .TipoDeOperacion = Apuntes.TiposDeOperacion.Compras
+                                .NumeroDeAsiento = NumeroDeLinea
+                                .NumeroDeApunte = IncrementoAsiento
+                                .FechaContable = FechaContable
+                                .Cuenta = FormasDePagoEmpresa(IndiceForma).AccountForPurchase
+                                .TituloCuenta = FormasDePagoEmpresa(IndiceForma).Name
+                                .Concepto = "Pago Fac.Nº: " & SerieAsiento & "/" & Documento & " " & reg.AccountCode
+                                .Lineapago = LineaPago
+                                .NumeroLineasPago = NumeroLineasPago
+                                .ImporteDebe = 0
+                                .ImporteHaber = CDbl(FormasDePagoEmpresa(IndiceForma).SumAmount)
+                                .BaseImponible = 0
+                                .TipoDeIva = ""
+                                .CuotaDeIva = 0
+                                .Serie = SerieAsiento
+                                .ContrapartidaDeIva = ""
+                                .DesdeNumero = 0
+                                .HastaNumero = 0
+                                .Documento = Documento
+                                .Proyecto = Declaraciones.ConfiguracionAlmacenes(AlmacenContable).DepartamentoProyecto
+                                .AccountCode = reg.AccountCode
+                                .FiscalName = reg.FiscalName
+                                .Cif = reg.Cif
+                                .Street = reg.Street
+                                .City = reg.City
+                                .Region = reg.Region
+                                .ZipCode = reg.ZipCode
+                                ' The payment line's cash flag comes from the method type. The
+                                ' supplier counter-line below uses the invoice-wide EnMetalico
+                                ' instead.
+                                If FormasDePagoEmpresa(IndiceForma).Type = "Efectivo" Then
+                                    .CobroEnMetalico = True
+                                Else
+                                    .CobroEnMetalico = False
+                                End If
+                            End With
+                            Declaraciones.Asientos.Add(Apunte)
+
+                            Apunte = New Apuntes()
+                            IncrementoAsiento += 1
+                            Apunte.Local = CStr(AlmacenContable)
+                            Apunte.EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(AlmacenContable).IndiceEmpresa).IdEmpresa
+                            Apunte.TipoDeApunte = Apuntes.TiposDeApunte.ProveedorPago
+                            Apunte.TipoDeOperacion = Apuntes.TiposDeOperacion.Compras
+                            Apunte.NumeroDeAsiento = NumeroDeLinea
+                            Apunte.NumeroDeApunte = IncrementoAsiento
+                            Apunte.FechaContable = FechaContable
+                            Apunte.Cuenta = reg.AccountCode
+                            Apunte.TituloCuenta = reg.FiscalName
+                            Apunte.Concepto = "Pago S/Fac.Nº: " & SerieAsiento & "/" & Documento
+                            Apunte.Lineapago = LineaPago
+                            Apunte.NumeroLineasPago = NumeroLineasPago
+                            Apunte.ImporteDebe = CDbl(FormasDePagoEmpresa(IndiceForma).SumAmount)
+                            Apunte.ImporteHaber = 0
+                            Apunte.BaseImponible = 0
+                            Apunte.TipoDeIva = ""
+                            Apunte.CuotaDeIva = 0
+                            Apunte.Serie = SerieAsiento
+                            Apunte.ContrapartidaDeIva = ""
+                            Apunte.DesdeNumero = 0
+                            Apunte.HastaNumero = 0
+                            Apunte.Documento = Documento
+                            Apunte.Proyecto = Declaraciones.ConfiguracionAlmacenes(AlmacenContable).DepartamentoProyecto
+                            Apunte.AccountCode = reg.AccountCode
+                            Apunte.FiscalName = reg.FiscalName
+                            Apunte.Cif = reg.Cif
+                            Apunte.Street = reg.Street
+                            Apunte.City = reg.City
+                            Apunte.Region = reg.Region
+                            Apunte.ZipCode = reg.ZipCode
+                            Apunte.CobroEnMetalico = EnMetalico
+                            Apunte.importeEnMetalico = ImporteEnMEtalico
+                            Declaraciones.Asientos.Add(Apunte)
+
+                        End If
+                    Next
+
+                    ' The caller's counter is advanced after each posted invoice. If a later
+                    ' invoice throws, the caller still holds the next unused entry number.
+                    NumeroDeLinea += 1
+                    NumeroAsientoInicial = NumeroDeLinea
+
+                End If
+
+            Next
+
+            ' Returns True whenever at least one invoice node exists, even if every invoice was
+            ' already posted and nothing was added.
+            XML_PurchaseInvoice = True
+        End If
+
+    End Function
+End Class

@@ -1,0 +1,654 @@
+Imports System.Xml
+
+Partial Public Class XmlGeneral
+
+    ''' <summary>
+    ''' Books every BasicRefund invoice in the file whose Workplace matches this store as a single
+    ''' entry numbered NumeroAsientoInicial. The lines are added in this order: customer, sales per
+    ''' terminal, VAT per rate, rounding if non-zero, one line per payment method, then one customer
+    ''' line per payment method. Returns False when the file has no invoices or none match. On
+    ''' success it returns True and advances NumeroAsientoInicial by one.
+    ''' </summary>
+    Public Function XML_BasicRefundsGrouped(Fichero As String, ByRef NumeroAsientoInicial As Integer, Local As Integer) As Boolean
+
+        Dim Ivas() As Tax
+        Dim Tpvs() As Pos
+        Dim GrossAmount As Decimal
+        Dim cliente As Clientes
+
+        Dim PaymentsRefund As XmlNodeList
+        Dim TaxRefund As XmlNodeList
+        Dim reader As XmlDocument
+        Dim Documento As XmlNode
+        Dim documentop As XmlNode
+        Dim documentoI As XmlNode
+
+        Dim Refunds As XmlNodeList
+        Dim Refund As XmlNode
+
+        Dim Numero As Integer
+        Dim FechaAsiento As String
+        Dim SerieFactura As String
+        Dim NumeroFactura As Integer
+        Dim FechaFactura As String
+        Dim FechaFacturada As String
+        Dim BaseImponible As Decimal
+        Dim NombdeSerie As String
+        Dim ConceptoTotal As String
+        Dim NumeroDeTotales As Integer
+        Dim amount As Double, PaymentCode As Integer
+        Dim PaymentMethodCode As Integer
+        Dim numerotpv As Integer, numero1 As Integer
+        Dim NumeroLocal As Integer
+        Dim indice As Integer
+        Dim TotalVAmount As Decimal
+        Dim TvA As Double
+        Dim TbA As Decimal
+        Dim ToA As Decimal
+        Dim NumeroDelIva As Integer
+
+        Dim PaymentAmount As Decimal
+        Dim TaxAmount As Decimal
+        Dim TotalAmount As Decimal
+        Dim CuotaCalculada As Decimal
+        Dim TotalGAmount As Double
+        Dim DesdeNumero As String = "9999999"
+        Dim DesdeNumeroRectificada As String = "9999999"
+        Dim HastaNumeroRectificada As String = "0"
+        Dim HastaNumero As String = "0"
+        Dim DEmpresa As String = ""
+
+        Dim NumeroDeApuntes As Integer, ii As Integer, II2 As Integer
+        Dim apunte As Apuntes
+        Dim TipoOperacion As String
+        Dim NumeroLineasPago As Integer
+        Dim Formadepago() As PaymentMethod
+        Dim NumeroLineasIva As Integer
+        Dim TotalVentasIva As Decimal
+        Dim Dif As Decimal
+        Dim DiferenciasPorRedondeo As Decimal
+
+
+        ReDim Formadepago(Declaraciones.NumeroDeFormasDePago - 1)
+        ReDim Ivas(Declaraciones.NumeroDeTiposDeIva - 1)
+        ReDim Tpvs(Declaraciones.NumeroDeTpvs - 1)
+
+        ' The arrays are resized to the store's configuration and filled from it. All sums below
+        ' accumulate into these arrays.
+        ReDim Ivas(ConfiguracionLocales(Local).NumeroDeCuentasDeIva)
+
+        Array.Copy(Declaraciones.ConfiguracionLocales(Local).CuentasDeIva, Ivas, Declaraciones.ConfiguracionLocales(Local).CuentasDeIva.Length)
+        ReDim Formadepago(ConfiguracionLocales(Local).CountPaymentMethod)
+        Array.Copy(Declaraciones.ConfiguracionLocales(Local).PaymentMethod, Formadepago, Declaraciones.ConfiguracionLocales(Local).PaymentMethod.Length)
+
+        ReDim Tpvs(ConfiguracionLocales(Local).NumeroDeTpvs)
+        Array.Copy(Declaraciones.ConfiguracionLocales(Local).Tpvs, Tpvs, Declaraciones.ConfiguracionLocales(Local).Tpvs.Length)
+
+
+        reader = New XmlDocument()
+        reader.Load(Fichero)
+
+        Refunds = reader.SelectNodes("//Invoices/Invoice")
+        If Refunds.Count = 0 Then Return False
+
+        NumeroDeApuntes = 1
+        II2 = NumeroAsientoInicial
+        For Each Refund In Refunds
+            SerieFactura = Refund.Attributes.GetNamedItem("Serie").Value
+
+            ' When DocumentType is absent, GetNamedItem returns Nothing and reading Value throws.
+            ' The catch then derives the type from the series instead.
+            Try
+                TipoOperacion = Refund.Attributes.GetNamedItem("DocumentType").Value
+            Catch ex As Exception
+                TipoOperacion = ObtenerTipoDeDocumento(SerieFactura)
+            End Try
+
+            NumeroFactura = Refund.Attributes.GetNamedItem("Number").Value
+            FechaFacturada = (Refund.Attributes.GetNamedItem("BusinessDay").Value)
+            ' CDate parses BusinessDay with the current culture. FechaFactura in yyyyMMdd form
+            ' becomes FechaContable on every line, taken from the last invoice read.
+            FechaFactura = CDate(FechaFacturada).ToString("yyyyMMdd")
+            FechaAsiento = CDate(FechaFacturada).ToString("dd-MM-yy")
+
+            NumeroLocal = Refund.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value
+
+            NumeroDeTotales = ConfiguracionLocales(Local).IdLocal
+
+            DEmpresa = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
+
+            If TipoOperacion = "BasicRefund" And NumeroDeTotales = NumeroLocal Then
+                ' NombdeSerie is the first two characters of Serie and ends up holding the value
+                ' from the last matching refund. Every line's Serie and ConceptoTotal use it.
+                NombdeSerie = Microsoft.VisualBasic.Left(SerieFactura, 2)
+                ' Comparing an Integer with a String converts the string to a number, so the
+                ' bounds track numeric order, not text order.
+                If NumeroFactura < DesdeNumero Then DesdeNumero = NumeroFactura
+                If NumeroFactura > HastaNumero Then HastaNumero = NumeroFactura
+
+                Documento = Refund.SelectSingleNode("Totals")
+
+                ' The export uses "." as the decimal point. Swapping it for "," lets the implicit
+                ' Decimal conversion parse it under a comma-decimal culture, turning "12.50" into
+                ' "12,50" and then 12.5. The other amount attributes below follow the same rule.
+                GrossAmount = Documento.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ",")
+                BaseImponible = Documento.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")
+                TaxAmount = Documento.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
+
+                ' Refunds carrying a RelatedInvoice element widen a second number range, which is
+                ' written out as FacturaRectificada on the customer line.
+                If Not IsNothing(Refund.SelectSingleNode("RelatedInvoice")) Then
+                    SerieFactura = Refund.Attributes.GetNamedItem("Serie").Value
+                    If NumeroFactura < DesdeNumeroRectificada Then DesdeNumeroRectificada = Refund.Attributes.GetNamedItem("Number").Value
+                    If NumeroFactura > HastaNumeroRectificada Then HastaNumeroRectificada = Refund.Attributes.GetNamedItem("Number").Value
+
+
+                End If
+
+                TaxRefund = Refund.SelectNodes("Totals/Taxes/Tax")
+
+                For Each documentoI In TaxRefund
+                    If Not (IsNothing(documentoI)) Then
+
+                        TotalVAmount = documentoI.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ",")
+                        TvA = documentoI.Attributes.GetNamedItem("VatRate").Value.Replace(".", ",")
+
+                        TbA = documentoI.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")
+                        ToA = documentoI.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
+                        TvA = TvA * 100
+                        NumeroDelIva = -1
+                        For ii = 0 To ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
+                            If Ivas(ii).Type = TvA Then
+                                NumeroDelIva = ii
+                                Exit For
+                            End If
+                        Next
+                        ' A rate missing from the store's VAT table is logged and its amounts are
+                        ' summed into slot 1.
+                        If NumeroDelIva = -1 Then
+                            LineaLog("La tabla de Ivas no se corresponde con la definida en el enlace")
+                            NumeroDelIva = 1
+                        End If
+                        Ivas(NumeroDelIva).SumGrossAmount += Convert.ToDouble(TotalVAmount)
+                        Ivas(NumeroDelIva).sumNetAmount += Convert.ToDouble(TbA)
+                        Ivas(NumeroDelIva).SumVatAmount += Convert.ToDouble(ToA)
+                    End If
+                Next
+
+                PaymentsRefund = Refund.SelectNodes("Payments/Payment")
+
+                ' Any error while reading payments is shown and logged with the series and number.
+                ' The refund's totals are still accumulated after the catch.
+                Try
+                    For Each documentop In PaymentsRefund
+                        If documentop Is Nothing Then Exit For
+                        PaymentCode = documentop.Attributes.GetNamedItem("MethodId").Value
+                        amount = documentop.Attributes.GetNamedItem("Amount").Value.Replace(".", ",")
+                        PaymentMethodCode = -1
+                        ' The upper bound is inclusive here because ReDim to CountPaymentMethod
+                        ' created CountPaymentMethod + 1 elements.
+                        For indice = 0 To ConfiguracionLocales(Local).CountPaymentMethod
+                            If Formadepago(indice).Id = PaymentCode Then
+                                PaymentMethodCode = indice
+                                Exit For
+                            End If
+                        Next
+                        Formadepago(PaymentMethodCode).SumAmount += amount
+
+                        numerotpv = documentop.Attributes.GetNamedItem("PosId").Value
+
+                        numero1 = -1
+
+                        ' The terminal index comes from the PosId of the last payment read for
+                        ' this refund. The Tpvs copy is indexed in the same order as the
+                        ' configuration.
+                        For indice = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
+                            If ConfiguracionLocales(Local).Tpvs(indice).Id = numerotpv Then
+                                numero1 = indice
+                                Exit For
+                            End If
+                        Next
+                    Next
+                Catch ex As Exception
+                    MsgBox(ex.ToString, MsgBoxStyle.OkOnly, "Error al Contabilizar el documento")
+                    Errores_Log(ex.ToString & " Documento: " & SerieFactura & "-" & NumeroFactura)
+                End Try
+
+                ' Terminal sales lines carry the net amount and the customer line carries the
+                ' gross. VAT lines and rounding account for the difference.
+                TotalGAmount += Convert.ToDouble(BaseImponible)
+                Tpvs(numero1).SumAmmount += Convert.ToDouble(BaseImponible)
+                Tpvs(numero1).SumBasicInvoice += Convert.ToDouble(BaseImponible)
+                cliente.Id = 0
+                cliente.Tax = 0
+                cliente.SumGrossAmount += Convert.ToDouble(GrossAmount)
+                cliente.SumNetAmount += Convert.ToDouble(BaseImponible)
+                cliente.SumVatAmount += Convert.ToDouble(TaxAmount)
+
+            End If
+
+        Next
+
+        ' With series "AB" and numbers 15 to 42, this gives "AB: 15-42".
+        ConceptoTotal = NombdeSerie & ": " & DesdeNumero & "-" & HastaNumero
+
+        ' With no matching refund, the method returns before anything is added to Asientos and
+        ' leaves NumeroAsientoInicial unchanged.
+        If DesdeNumero = "9999999" Then
+            Return False
+        End If
+
+        ' This count is written as NumeroLineasIva on each VAT line, while LineaIva numbers the
+        ' lines in order.
+        NumeroDeTotales = 0
+
+        For Numero = 0 To ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
+            If Not (IsNothing(Ivas(Numero).SumGrossAmount)) Then
+                NumeroDeTotales += 1
+            End If
+        Next
+
+        ' This count is written as NumeroLineasPago on both kinds of payment line.
+        Dim NumeroDeLineasDePago As Integer = 0
+        For Numero = 0 To ConfiguracionLocales(Local).CountPaymentMethod
+            If Not IsNothing(Formadepago(Numero).SumAmount) Then
+                NumeroDeLineasDePago += 1
+            End If
+        Next
+
+        apunte = New Apuntes
+        NumeroDeApuntes = 1
+        With apunte
+            .Local = Local
+            .EmpresaContable = DEmpresa
+            .TipoDeApunte = Apuntes.TiposDeApunte.Cliente
+            .TipoDeOperacion = Apuntes.TiposDeOperacion.ResumenDeRectificativas
+            ' Every line shares II2 as the entry number. NumeroDeApuntes numbers the lines in the
+            ' order they are added.
+            .NumeroDeAsiento = II2
+            .NumeroDeApunte = NumeroDeApuntes
+            .FechaContable = FechaFactura
+            .Cuenta = ConfiguracionLocales(Local).CuentaClientes
+            .TituloCuenta = "Contados " & ConfiguracionLocales(Local).NombreDelLocal
+            .Concepto = "Abo.: " & ConceptoTotal
+            ' Contaplus and SaecData take refunds as negated amounts. Contasol takes positive
+            ' amounts on the opposite side. A gross of 30 becomes Haber -30 for the first two and
+            ' Debe 30 for Contasol. Any other package leaves both amounts unset. Each line below
+            ' follows the same split.
+            If MySettings.AplicacionContable = AplicacionContable.Contaplus Or
+                MySettings.AplicacionContable = AplicacionContable.SaecData Then
+                .ImporteDebe = 0
+                .ImporteHaber = -cliente.SumGrossAmount
+            End If
+            If MySettings.AplicacionContable = AplicacionContable.Contasol Then
+                .ImporteDebe = cliente.SumGrossAmount
+                .ImporteHaber = 0
+            End If
+            .BaseImponible = 0
+            .TipoDeIva = ""
+            .CuotaDeIva = 0
+            .Serie = NombdeSerie
+            .ContrapartidaDeIva = ""
+            If MySettings.AplicacionContable = AplicacionContable.Contaplus Or
+                MySettings.AplicacionContable = AplicacionContable.SaecData Then
+                ' Contaplus and SaecData concatenate the last 4 digits of each bound, zero-padded,
+                ' so 15 to 1042 gives "00151042". Contasol uses 5 digits with a hyphen, giving
+                ' "00015-01042".
+                .Documento = Microsoft.VisualBasic.Right(DesdeNumero, 4).PadLeft(4, "0") & Microsoft.VisualBasic.Right(HastaNumero, 4).PadLeft(4, "0")
+            End If
+            If MySettings.AplicacionContable = AplicacionContable.Contasol Then
+                .Documento = Microsoft.VisualBasic.Right(DesdeNumero, 5).PadLeft(5, "0") & "-" & Microsoft.VisualBasic.Right(HastaNumero, 5).PadLeft(5, "0")
+            End If
+            If MySettings.AplicacionContable = AplicacionContable.Contaplus Or
+                MySettings.AplicacionContable = AplicacionContable.SaecData Then
+                .FacturaRectificada = Microsoft.VisualBasic.Right(DesdeNumeroRectificada, 4).PadLeft(4, "0") & Microsoft.VisualBasic.Right(HastaNumeroRectificada, 4).PadLeft(4, "0")
+            End If
+            If MySettings.AplicacionContable = AplicacionContable.Contasol Then
+                .FacturaRectificada = Microsoft.VisualBasic.Right(DesdeNumeroRectificada, 5).PadLeft(5, "0") & "-" & Microsoft.VisualBasic.Right(HastaNumeroRectificada, 5).PadLeft(5, "0")
+            End If
+            .DesdeNumero = DesdeNumero
+            .HastaNumero = HastaNumero
+            .Proyecto = Declaraciones.ConfiguracionLocales(Local).DepartamentoProyecto
+            .AccountCode = Declaraciones.ConfiguracionLocales(Local).CuentaClientes
+            .FiscalName = "Contados " & ConfiguracionLocales(Local).NombreDelLocal
+            .Cif = ""
+            .Street = ""
+            .City = ""
+            .Region = ""
+            .ZipCode = ""
+            .DepartamentoProyecto = Declaraciones.ConfiguracionLocales(Local).DepartamentoProyecto
+        End With
+
+        Asientos.Add(apunte)
+        TotalAmount = cliente.SumGrossAmount
+
+        PaymentAmount = 0
+        For Numero = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
+            ' Terminals without a name or with zero refunds get no line. Their net then falls into
+            ' the rounding difference.
+            If Tpvs(Numero).Name <> "" And Tpvs(Numero).SumBasicInvoice <> 0 Then
+                apunte = New Apuntes
+                NumeroDeApuntes += 1
+                With apunte
+                    .Local = Local
+                    .EmpresaContable = DEmpresa
+                    .TipoDeApunte = Apuntes.TiposDeApunte.Ventas
+                    .TipoDeOperacion = Apuntes.TiposDeOperacion.ResumenDeRectificativas
+                    .NumeroDeAsiento = II2
+                    .NumeroDeApunte = NumeroDeApuntes
+                    .FechaContable = FechaFactura
+                    ' The sales account is built from the prefix of the third configured series
+                    ' plus the terminal's suffix.
+                    .Cuenta = ConfiguracionLocales(Local).Series(2).Prefix & Tpvs(Numero).Suffix
+                    .TituloCuenta = "Vtas. " & Tpvs(Numero).Name
+                    .Concepto = "Abo.: " & ConceptoTotal
+                    If MySettings.AplicacionContable = AplicacionContable.Contaplus Or
+                        MySettings.AplicacionContable = AplicacionContable.SaecData Then
+                        .ImporteDebe = -Tpvs(Numero).SumAmmount
+                        .ImporteHaber = 0
+                    End If
+                    If MySettings.AplicacionContable = AplicacionContable.Contasol Then
+                        .ImporteDebe = 0
+                        .ImporteHaber = Tpvs(Numero).SumAmmount
+                    End If
+                    .BaseImponible = 0
+                    .TipoDeIva = ""
+                    .CuotaDeIva = 0
+                    .Serie = NombdeSerie
+                    .ContrapartidaDeIva = ""
+                    If MySettings.AplicacionContable = AplicacionContable.Contaplus Or
+                        MySettings.AplicacionContable = AplicacionContable.SaecData Then
+                        .Documento = Microsoft.VisualBasic.Right(DesdeNumero, 4).PadLeft(4, "0") & Microsoft.VisualBasic.Right(HastaNumero, 4).PadLeft(4, "0")
+                    End If
+                    If MySettings.AplicacionContable = AplicacionContable.Contasol Then
+                        .Documento = Microsoft.VisualBasic.Right(DesdeNumero, 5).PadLeft(5, "0") & "-" & Microsoft.VisualBasic.Right(HastaNumero, 5).PadLeft(5, "0")
+                    End If
+                    .DesdeNumero = DesdeNumero
+                    .HastaNumero = HastaNumero
+                    .Proyecto = Declaraciones.ConfiguracionLocales(Local).DepartamentoProyecto
+                    .AccountCode = ""
+                    .FiscalName = ""
+                    .Cif = ""
+                    .Street = ""
+                    .City = ""
+                    .Region = ""
+                    .ZipCode = ""
+                    .DepartamentoProyecto = Declaraciones.ConfiguracionLocales(Local).DepartamentoProyecto
+                End With
+                Asientos.Add(apunte)
+                ' Only terminals that produced a line count toward PaymentAmount, so the rounding
+                ' balance matches what was posted.
+                PaymentAmount += Tpvs(Numero).SumBasicInvoice
+            End If
+        Next
+
+        TotalVentasIva = 0
+
+        For Numero = 0 To ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
+            ' Each configured rate with non-zero gross gets one output VAT line, whose counterpart
+            ' is the customer account.
+            If Ivas(Numero).Name <> "" And Ivas(Numero).SumGrossAmount <> 0 Then
+
+                ' Tax is recomputed from the summed gross at the configured percentage. For
+                ' example, a gross of 121.00 at Type 21 gives 121 / 121 * 21 = 21.00. Dif is the
+                ' recomputed tax minus the tax summed from the file.
+                CuotaCalculada = Math.Round(Ivas(Numero).SumGrossAmount / (100 + Ivas(Numero).Type) * Ivas(Numero).Type, 2)
+                Dif = Math.Round(CuotaCalculada - Ivas(Numero).SumVatAmount, 2)
+                ' And binds tighter than Or, so this reads as RecalcularIva and |Dif| >= 0.04.
+                ' With a recomputed 21.00, a file sum of 20.97 (Dif 0.03) is kept, while 20.95
+                ' (Dif 0.05) is replaced by 21.00. Without RecalcularIva the file sum is always
+                ' used.
+                If ConfiguracionLocales(Local).RecalcularIva And Dif >= 0.04 Or
+                        ConfiguracionLocales(Local).RecalcularIva And Dif <= -0.04 Then
+                    TaxAmount = CuotaCalculada
+                Else
+                    TaxAmount = Ivas(Numero).SumVatAmount
+                End If
+                NumeroLineasIva += 1
+                apunte = New Apuntes
+                NumeroDeApuntes += 1
+                With apunte
+                    .Local = Local
+                    .EmpresaContable = DEmpresa
+                    .TipoDeApunte = Apuntes.TiposDeApunte.IvaVentas
+                    .TipoDeOperacion = Apuntes.TiposDeOperacion.ResumenDeRectificativas
+                    .NumeroDeAsiento = II2
+                    .NumeroDeApunte = NumeroDeApuntes
+                    .FechaContable = FechaFactura
+                    .Cuenta = Ivas(Numero).Account
+                    .TituloCuenta = "H.P. Iva Repercutido " & Ivas(Numero).Type
+                    .Concepto = "Abo.: " & ConceptoTotal
+                    .LineaIva = NumeroLineasIva
+                    .NumeroLineasIva = NumeroDeTotales
+                    If MySettings.AplicacionContable = AplicacionContable.Contaplus Or
+                        MySettings.AplicacionContable = AplicacionContable.SaecData Then
+                        .ImporteDebe = -TaxAmount
+                        .ImporteHaber = 0
+                        .BaseImponible = -Ivas(Numero).sumNetAmount
+                        .TipoDeIva = Ivas(Numero).Type
+                        .CuotaDeIva = -TaxAmount
+                    End If
+                    If MySettings.AplicacionContable = AplicacionContable.Contasol Then
+                        .ImporteDebe = 0
+                        .ImporteHaber = TaxAmount
+                        .BaseImponible = Ivas(Numero).sumNetAmount
+                        .TipoDeIva = Ivas(Numero).Type
+                        .CuotaDeIva = TaxAmount
+                    End If
+                    .Serie = NombdeSerie
+                    .ContrapartidaDeIva = ConfiguracionLocales(Local).CuentaClientes
+                    If MySettings.AplicacionContable = AplicacionContable.Contaplus Or
+                        MySettings.AplicacionContable = AplicacionContable.SaecData Then
+                        .Documento = Microsoft.VisualBasic.Right(DesdeNumero, 4).PadLeft(4, "0") & Microsoft.VisualBasic.Right(HastaNumero, 4).PadLeft(4, "0")
+
+                    End If
+                    If MySettings.AplicacionContable = AplicacionContable.Contasol Then
+                        .Documento = Microsoft.VisualBasic.Right(DesdeNumero, 5).PadLeft(5, "0") & "-" & Microsoft.VisualBasic.Right(HastaNumero, 5).PadLeft(5, "0")
+                    End If
+                    .DesdeNumero = DesdeNumero
+                    .HastaNumero = HastaNumero
+                    .Proyecto = Declaraciones.ConfiguracionLocales(Local).DepartamentoProyecto
+                    .AccountCode = Ivas(Numero).Account
+                    .FiscalName = "Contados " & ConfiguracionLocales(Local).NombreDelLocal
+                    .Cif = ""
+                    .Street = ""
+                    .City = ""
+                    .Region = ""
+                    .ZipCode = ""
+                    .DepartamentoProyecto = Declaraciones.ConfiguracionLocales(Local).DepartamentoProyecto
+                End With
+
+                Asientos.Add(apunte)
+
+                TotalVentasIva += TaxAmount
+            End If
+        Next
+
+        ' This is the customer gross minus the terminal net lines minus the VAT actually booked.
+        ' For example, 121.00 - 100.00 - 20.97 = 0.03 goes to the rounding account, which keeps
+        ' the entry balanced when recomputed or per-invoice rounded tax differs from gross minus
+        ' net.
+        DiferenciasPorRedondeo = TotalAmount - PaymentAmount - TotalVentasIva
+
+        If DiferenciasPorRedondeo <> 0 Then
+            apunte = New Apuntes
+            NumeroDeApuntes += 1
+            With apunte
+                .Local = Local
+                .EmpresaContable = DEmpresa
+                .TipoDeApunte = Apuntes.TiposDeApunte.Redondeo
+                .TipoDeOperacion = Apuntes.TiposDeOperacion.ResumenDeRectificativas
+                .NumeroDeAsiento = II2
+                .NumeroDeApunte = NumeroDeApuntes
+                .FechaContable = FechaFactura
+                .Cuenta = ConfiguracionLocales(Local).CuentaDiferenciasPorRedondeo
+                .TituloCuenta = "Diferencias por redondeo"
+                .Concepto = "Aj.Red." & ConceptoTotal
+                If MySettings.AplicacionContable = AplicacionContable.Contaplus Or
+                    MySettings.AplicacionContable = AplicacionContable.SaecData Then
+                    .ImporteDebe = 0
+                    ' Unlike the other Contaplus/SaecData lines, the rounding amount is posted on
+                    ' Haber without negation.
+                    .ImporteHaber = DiferenciasPorRedondeo
+                End If
+                If MySettings.AplicacionContable = AplicacionContable.Contasol Then
+                    .ImporteDebe = DiferenciasPorRedondeo
+                    .ImporteHaber = 0
+
+                End If
+                .BaseImponible = 0
+                .TipoDeIva = ""
+                .CuotaDeIva = 0
+                .Serie = NombdeSerie
+                .ContrapartidaDeIva = ""
+                If MySettings.AplicacionContable = AplicacionContable.Contaplus Or
+                    MySettings.AplicacionContable = AplicacionContable.SaecData Then
+                    .Documento = Microsoft.VisualBasic.Right(DesdeNumero, 4).PadLeft(4, "0") & Microsoft.VisualBasic.Right(HastaNumero, 4).PadLeft(4, "0")
+                End If
+                If MySettings.AplicacionContable = AplicacionContable.Contasol Then
+                    .Documento = Microsoft.VisualBasic.Right(DesdeNumero, 5).PadLeft(5, "0") & "-" & Microsoft.VisualBasic.Right(HastaNumero, 5).PadLeft(5, "0")
+                End If
+                .DesdeNumero = DesdeNumero
+                .HastaNumero = HastaNumero
+                .Proyecto = Declaraciones.ConfiguracionLocales(Local).DepartamentoProyecto
+                .AccountCode = ""
+                .FiscalName = ""
+                .Cif = ""
+                .Street = ""
+                .City = ""
+                .Region = ""
+                .ZipCode = ""
+                .DepartamentoProyecto = Declaraciones.ConfiguracionLocales(Local).DepartamentoProyecto
+            End With
+
+            Asientos.Add(apunte)
+
+        End If
+        NumeroLineasPago = 0
+        For Numero = 0 To ConfiguracionLocales(Local).CountPaymentMethod
+            If Formadepago(Numero).Name <> "" And Formadepago(Numero).SumAmount <> 0 And Formadepago(Numero).Account <> "" Then
+                apunte = New Apuntes
+                NumeroLineasPago += 1
+                NumeroDeApuntes += 1
+                With apunte
+                    .Local = Local
+                    .EmpresaContable = DEmpresa
+                    .TipoDeApunte = Apuntes.TiposDeApunte.Cobro
+                    .TipoDeOperacion = Apuntes.TiposDeOperacion.ResumenDeRectificativas
+                    .NumeroDeAsiento = II2
+                    .NumeroDeApunte = NumeroDeApuntes
+                    .FechaContable = FechaFactura
+                    .Cuenta = Formadepago(Numero).Account
+                    .TituloCuenta = Formadepago(Numero).Name
+                    .Concepto = "Dev. " & ConceptoTotal
+                    .Lineapago = NumeroLineasPago
+                    .NumeroLineasPago = NumeroDeLineasDePago
+                    If MySettings.AplicacionContable = AplicacionContable.Contaplus Or
+                        MySettings.AplicacionContable = AplicacionContable.SaecData Then
+                        .ImporteDebe = 0
+                        .ImporteHaber = -Formadepago(Numero).SumAmount
+                    End If
+                    If MySettings.AplicacionContable = AplicacionContable.Contasol Then
+                        .ImporteDebe = Formadepago(Numero).SumAmount
+                        .ImporteHaber = 0
+                    End If
+                    .BaseImponible = 0
+                    .TipoDeIva = ""
+                    .CuotaDeIva = 0
+                    .Serie = NombdeSerie
+                    .ContrapartidaDeIva = ""
+                    If MySettings.AplicacionContable = AplicacionContable.Contaplus Or
+                        MySettings.AplicacionContable = AplicacionContable.SaecData Then
+                        .Documento = Microsoft.VisualBasic.Right(DesdeNumero, 4).PadLeft(4, "0") & Microsoft.VisualBasic.Right(HastaNumero, 4).PadLeft(4, "0")
+                    End If
+                    If MySettings.AplicacionContable = AplicacionContable.Contasol Then
+                        .Documento = Microsoft.VisualBasic.Right(DesdeNumero, 5).PadLeft(5, "0") & "-" & Microsoft.VisualBasic.Right(HastaNumero, 5).PadLeft(5, "0")
+                    End If
+                    .DesdeNumero = DesdeNumero
+                    .HastaNumero = HastaNumero
+                    .Proyecto = Declaraciones.ConfiguracionLocales(Local).DepartamentoProyecto
+                    .AccountCode = ConfiguracionLocales(Local).CuentaClientes
+                    .FiscalName = ""
+                    .Cif = ""
+                    .Street = ""
+                    .City = ""
+                    .Region = ""
+                    .ZipCode = ""
+                    .DepartamentoProyecto = Declaraciones.ConfiguracionLocales(Local).DepartamentoProyecto
+                    ' Only methods whose Type is "Efectivo" are flagged as cash collections.
+                    If Formadepago(Numero).Type = "Efectivo" Then
+                        .CobroEnMetalico = True
+                    Else
+                        .CobroEnMetalico = False
+                    End If
+                End With
+                Asientos.Add(apunte)
+            End If
+        Next
+
+        ' This second pass puts the reverse of each payment on the customer account. All these
+        ' lines carry the final NumeroLineasPago from the previous loop.
+        For Numero = 0 To ConfiguracionLocales(Local).CountPaymentMethod
+            If Formadepago(Numero).Name <> "" And Formadepago(Numero).SumAmount <> 0 And Formadepago(Numero).Account <> "" Then
+                apunte = New Apuntes
+                NumeroDeApuntes += 1
+                With apunte
+                    .Local = Local
+                    .EmpresaContable = DEmpresa
+                    .TipoDeApunte = Apuntes.TiposDeApunte.ClienteCobro
+                    .TipoDeOperacion = Apuntes.TiposDeOperacion.ResumenDeRectificativas
+                    .NumeroDeAsiento = II2
+                    .NumeroDeApunte = NumeroDeApuntes
+                    .FechaContable = FechaFactura
+                    .Cuenta = Declaraciones.ConfiguracionLocales(Local).CuentaClientes
+                    .TituloCuenta = "Contados " & Declaraciones.ConfiguracionLocales(Local).NombreDelLocal
+                    .Concepto = "Dev. " & Formadepago(Numero).Name & ConceptoTotal
+                    .Lineapago = NumeroLineasPago
+                    .NumeroLineasPago = NumeroDeLineasDePago
+                    If MySettings.AplicacionContable = AplicacionContable.Contaplus Or
+                        MySettings.AplicacionContable = AplicacionContable.SaecData Then
+                        .ImporteDebe = -Formadepago(Numero).SumAmount
+                        .ImporteHaber = 0
+                    End If
+                    If MySettings.AplicacionContable = AplicacionContable.Contasol Then
+                        .ImporteDebe = 0
+                        .ImporteHaber = Formadepago(Numero).SumAmount
+                    End If
+                    .BaseImponible = 0
+                    .TipoDeIva = ""
+                    .CuotaDeIva = 0
+                    .Serie = NombdeSerie
+                    .ContrapartidaDeIva = ""
+                    If MySettings.AplicacionContable = AplicacionContable.Contaplus Or
+                        MySettings.AplicacionContable = AplicacionContable.SaecData Then
+                        .Documento = Microsoft.VisualBasic.Right(DesdeNumero, 4).PadLeft(4, "0") & Microsoft.VisualBasic.Right(HastaNumero, 4).PadLeft(4, "0")
+                    End If
+                    If MySettings.AplicacionContable = AplicacionContable.Contasol Then
+                        .Documento = Microsoft.VisualBasic.Right(DesdeNumero, 5).PadLeft(5, "0") & "-" & Microsoft.VisualBasic.Right(HastaNumero, 5).PadLeft(5, "0")
+                    End If
+                    .DesdeNumero = DesdeNumero
+                    .HastaNumero = HastaNumero
+                    .Proyecto = Declaraciones.ConfiguracionLocales(Local).DepartamentoProyecto
+                    .AccountCode = ""
+                    .FiscalName = ""
+                    .Cif = ""
+                    .Street = ""
+                    .City = ""
+                    .Region = ""
+                    .ZipCode = ""
+                    .DepartamentoProyecto = Declaraciones.ConfiguracionLocales(Local).DepartamentoProyecto
+                End With
+                Asientos.Add(apunte)
+            End If
+        Next
+
+        ' Each call consumes exactly one entry number, and the caller receives the next free one
+        ' through the ByRef parameter.
+        II2 += 1
+        NumeroAsientoInicial = II2
+
+        Return True
+
+    End Function
+
+End Class
