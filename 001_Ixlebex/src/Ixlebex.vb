@@ -197,7 +197,7 @@ Public Class Ixlebex
 
         Panel1.Visible = True
         Me.BackColor = Color.White
-        If MySettings.TipoInstalacion = TipoAplicacion.Agora Then label_EnlaceContable.Text = "enlace contable acms" Else label_EnlaceContable.Text = "enlace contable"
+        If MySettings.TipoInstalacion = InstalacionTipo.Hub Then label_EnlaceContable.Text = "enlace contable acms" Else label_EnlaceContable.Text = "enlace contable"
         Me.Refresh()
         If NoExisteFichero = Errores.FicheroCuentasNoexiste Then
             MsgBox("No existe el fichero de configuración de cuentas. Debe realizar la configuración de cuentas")
@@ -266,7 +266,7 @@ Public Class Ixlebex
                 Form.Dispose()
             End If
         End If
-        If MySettings.TipoInstalacion = TipoAplicacion.Agora Then
+        If MySettings.TipoInstalacion = InstalacionTipo.Hub Then
             NuevoForm = New frmLocales
             NuevoForm.ShowDialog()
             NuevoForm.Dispose()
@@ -393,7 +393,7 @@ Public Class Ixlebex
 
         Do
             System.Threading.Thread.Sleep(80)
-            If MySettings.TipoInstalacion = TipoAplicacion.Agora Then
+            If MySettings.TipoInstalacion = InstalacionTipo.Hub Then
                 logoEnlaceAgora.Image = My.Resources._3_7_enlace_contable_1221
             Else
                 logoEnlaceAgora.Image = My.Resources._3_7_enlace_contable_122

@@ -54,7 +54,7 @@ Public Class frmCuentasAlmacen
             mtbPrefijoProveedores.Enabled = False
         End If
 
-        If MySettings.ModoSociedad = ModoSociedad.Monoempresa Then
+        If MySettings.ModoSociedad = Modo.SociedadUnica Then
             cboxEmpresa.Enabled = False
         End If
 

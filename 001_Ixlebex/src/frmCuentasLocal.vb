@@ -48,7 +48,7 @@ Public Class frmCuentasLocal
         ' both clear. This line then falls back to Agrupados.
         If rbTicketsAgrupados.Checked = False And rbTicketsIndividual.Checked = False Then rbTicketsAgrupados.Checked = True
         ' In Agencia mode the company cannot be changed here.
-        If MySettings.ModoSociedad = ModosDeSociedad.Agencia Then
+        If MySettings.ModoSociedad = Modo.SociedadUnica Then
             cboxEmpresa.Enabled = False
         End If
 

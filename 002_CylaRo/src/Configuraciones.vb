@@ -289,9 +289,9 @@ Module Configuraciones
             Nodo = Xml.SelectSingleNode("/Config/TipoInstalacion")
             If IsNothing(Nodo) Then
                 ' When the element is absent, TipoInstalacion is assigned only if
-                ' LeeTipoDeInstalacion reports Hub. Otherwise it keeps whatever value it already
-                ' had.
-                If LeeTipoDeInstalacion(Declaraciones.MySettings.RutaAis) = InstalacionTipo.Hub Then Declaraciones.MySettings.TipoInstalacion = InstalacionTipo.Standalone
+                ' LeeTipoDeInstalacion reports no installation. Otherwise it keeps the value that
+                ' LeeTipoDeInstalacion read.
+                If LeeTipoDeInstalacion(Declaraciones.MySettings.RutaAis) = InstalacionTipo.ninguna Then Declaraciones.MySettings.TipoInstalacion = InstalacionTipo.Standalone
             Else
                 ' The comparison is case-sensitive, and any text other than "Hub" gives
                 ' Standalone.

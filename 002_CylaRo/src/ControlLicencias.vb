@@ -433,7 +433,7 @@ Module ControlLicencias
     Public Function LeeTipoDeInstalacion(RutaAgora As String) As InstalacionTipo
 
         If RutaAgora = "" Then
-            Return InstalacionTipo.Hub
+            Return InstalacionTipo.ninguna
         End If
 
         If System.IO.File.Exists(RutaAgora & "\Server.settings.xml") Then
@@ -456,10 +456,10 @@ Module ControlLicencias
                 End If
             Catch ex As Exception
                 Errores_Log(ex.ToString())
-                Return InstalacionTipo.Hub
+                Return InstalacionTipo.ninguna
             End Try
         Else
-            Return InstalacionTipo.Hub
+            Return InstalacionTipo.ninguna
         End If
         Return True
     End Function

@@ -134,6 +134,7 @@ Module Declaraciones
     Public Enum InstalacionTipo
         Hub
         Standalone
+        ninguna
     End Enum
 
     ''' <summary>
@@ -218,6 +219,14 @@ Module Declaraciones
         BasicRefund = 2
         StandardRefund = 3
         PurchaseInvoice = 4
+    End Enum
+
+    Public Enum TipoDoc
+        BasicInvoice = 0
+        StandardInvoice = 1
+        BasicRefund = 2
+        StandardRefund = 3
+        CashClosure = 4
     End Enum
 
     Public Enum TiposDeDocumento
