@@ -5,13 +5,13 @@ Imports MimeKit
 
 Public Class FrmCorreo
     Private Sub FrmCorreo_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        mtbCuentaEnvio.Text = MySettings.CuentaEnvio
-        mtbUsuario.Text = MySettings.Usuario
-        mtbContrasena.Text = MySettings.Contraseña
-        mtbServidor.Text = MySettings.Servidor
-        mtbPuerto.Text = MySettings.Puerto
-        mtbCorreo.Text = MySettings.Correo
-        mtbAsunto.Text = MySettings.Asunto
+        mtbCuentaEnvio.Text = MySettings.CuentaEnvio & ""
+        mtbUsuario.Text = MySettings.Usuario & ""
+        mtbContrasena.Text = MySettings.Contraseña & ""
+        mtbServidor.Text = MySettings.Servidor & ""
+        mtbPuerto.Text = MySettings.Puerto & ""
+        mtbCorreo.Text = MySettings.Correo & ""
+        mtbAsunto.Text = MySettings.Asunto & ""
         cbSSL.Checked = MySettings.SSl
     End Sub
     ''' <summary>

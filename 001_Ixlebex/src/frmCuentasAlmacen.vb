@@ -259,11 +259,11 @@ Public Class frmCuentasAlmacen
         Dim j As Integer
         Dim k As Integer
 
-        mtbCuentaGenericaProveedores.Text = ConfiguracionAlmacenes(Almacen).CuentaGenericaProveedores
+        mtbCuentaGenericaProveedores.Text = ConfiguracionAlmacenes(Almacen).CuentaGenericaProveedores & ""
         ' An empty prefix falls back to "400" plus DigitosPlanContable - 5 zeros, for example
         ' "400000" for 8 digits. Below 5 digits StrDup throws.
         If ConfiguracionAlmacenes(Almacen).PrefijoCuentaProveedores <> "" Then
-            mtbPrefijoProveedores.Text = ConfiguracionAlmacenes(Almacen).PrefijoCuentaProveedores
+            mtbPrefijoProveedores.Text = ConfiguracionAlmacenes(Almacen).PrefijoCuentaProveedores & ""
         Else
             mtbPrefijoProveedores.Text = "400" & StrDup(DigitosPlanContable - 5, "0")
         End If
@@ -314,8 +314,8 @@ Public Class frmCuentasAlmacen
         ' off. Only packages not listed keep the saved value.
         cbRecalcular.Checked = ConfiguracionAlmacenes(Almacen).RecalcularIva
         mtbDiferenciasRedondeo.Mask = "000000000000".Substring(0, DigitosPlanContable)
-        mtbDiferenciasRedondeo.Text = ConfiguracionAlmacenes(Almacen).CuentaDiferenciasPorRedondeo
-        tbDepartamento.Text = ConfiguracionAlmacenes(Almacen).DepartamentoProyecto
+        mtbDiferenciasRedondeo.Text = ConfiguracionAlmacenes(Almacen).CuentaDiferenciasPorRedondeo & ""
+        tbDepartamento.Text = ConfiguracionAlmacenes(Almacen).DepartamentoProyecto & ""
 
         cbCompras.Checked = ConfiguracionAlmacenes(Almacen).TraspasarCompras
 

@@ -228,9 +228,9 @@ Public Class frmCuentasLocal
     Sub CargaConfiguracionDeCuentasVentas()
 
 
-        mtbCuentaClientes.Text = ConfiguracionLocales(local).CuentaClientes
+        mtbCuentaClientes.Text = ConfiguracionLocales(local).CuentaClientes & ""
         mtbCuentaGenerica.Text = ConfiguracionLocales(local).CuentaGenerica
-        mtbPrefijoClientes.Text = ConfiguracionLocales(local).PrefijoCuentaClientes
+        mtbPrefijoClientes.Text = ConfiguracionLocales(local).PrefijoCuentaClientes & ""
 
         dgvModosDePagoVentas.Rows.Clear()
         dgvTiposDeIvaVentas.Rows.Clear()
@@ -245,9 +245,9 @@ Public Class frmCuentasLocal
         rbCuentaGenericaClientes.Checked = ConfiguracionLocales(local).ModoCuentaGenerica
         mtbCuentaGenerica.Enabled = ConfiguracionLocales(local).ModoCuentaGenerica
 
-        mtbDiferenciasRedondeo.Text = ConfiguracionLocales(local).CuentaDiferenciasPorRedondeo
-        mtbInvitaciones.Text = ConfiguracionLocales(local).CuentaInvitaciones
-        mtbPropinas.Text = ConfiguracionLocales(local).CuentaPropinas
+        mtbDiferenciasRedondeo.Text = ConfiguracionLocales(local).CuentaDiferenciasPorRedondeo & ""
+        mtbInvitaciones.Text = ConfiguracionLocales(local).CuentaInvitaciones & ""
+        mtbPropinas.Text = ConfiguracionLocales(local).CuentaPropinas & ""
         cbVentas.Checked = ConfiguracionLocales(local).TraspasarVentas
         rbTicketsAgrupados.Checked = ConfiguracionLocales(local).TicketsAgrupados
         ' Formas de pago

@@ -274,10 +274,10 @@ Public Class frmDatosEmpresa
 
         tbNombreEmpresa.Text = ConfiguracionEmpresas(Empresa).NombreDeLaEmpresa
 
-        tbCodigoEmpresa.Text = ConfiguracionEmpresas(Empresa).idEmpresa
+        tbCodigoEmpresa.Text = ConfiguracionEmpresas(Empresa).idEmpresa & ""
         ' The '.' in the "&&&.&&&&&&" mask is the culture's decimal separator. The text holds
         ' three characters, that separator, then six characters.
-        tbDepartamento.Text = ConfiguracionEmpresas(Empresa).DepartamentoProyecto
+        tbDepartamento.Text = ConfiguracionEmpresas(Empresa).DepartamentoProyecto & ""
         cbCompras.Checked = ConfiguracionEmpresas(Empresa).TraspasarCompras
         cbVentas.Checked = ConfiguracionEmpresas(Empresa).TraspasarVentas
 
