@@ -121,8 +121,8 @@ Module AccesoSql
     End Function
     ''' <summary>
     ''' Its fallback uses FechaPrimerTicket, so LeePrimerTicket must run first. Only closings with a
-    ''' CloseDate count, and the one with the latest business day wins. Without a connection, the
-    ''' fallback is the day before the first ticket.
+    ''' CloseDate count, and the one with the latest business day wins. Without a connection or
+    ''' without a closing, the fallback is the day before the first ticket.
     ''' </summary>
     Public Function LeeUltimoCierre() As Boolean
         Try
@@ -132,7 +132,7 @@ Module AccesoSql
                 Dim myReader As SqlDataReader = comm.ExecuteReader
                 myReader.Read()
 
-                If IsNothing(myReader.Item("CloseDate")) = False And IsDBNull(myReader.Item("CloseDate")) = False Then
+                If myReader.HasRows AndAlso (IsNothing(myReader.Item("CloseDate")) = False And IsDBNull(myReader.Item("CloseDate")) = False) Then
                     FechaDelUltimoCierre = myReader.Item("CloseDate")
                 Else
                     FechaDelUltimoCierre = FechaPrimerTicket.AddDays(-1)
@@ -150,9 +150,9 @@ Module AccesoSql
     End Function
 
     ''' <summary>
-    ''' Maps a series name to its document type. The enum default is returned if the connection
-    ''' fails, if no series has that name (reading the column then throws into the catch), or if the
-    ''' stored value matches no listed member.
+    ''' Maps a series name to the name of its document type. The enum default's name is returned if
+    ''' the connection fails, if no series has that name (reading the column then throws into the
+    ''' catch), or if the stored value matches no listed member.
     ''' </summary>
     Public Function ObtenerTipoDeDocumento(ByVal Serie As String) As String
         Dim TipoDeDocumento As TipoDocumetoEnAgora
@@ -189,11 +189,11 @@ Module AccesoSql
 
                 DesconectaSqlServer()
             End If
-            Return TipoDeDocumento
+            Return TipoDeDocumento.ToString()
         Catch ex As Exception
             Errores_Log(ex.ToString)
         End Try
-        Return TipoDeDocumento
+        Return TipoDeDocumento.ToString()
     End Function
     ''' <summary>
     ''' Rereads hibernate.cfg.xml from RutaAis on every call and replaces myConn. An unreadable file
