@@ -1,0 +1,15 @@
+#!/bin/bash
+# Compila todo, arranca los sustitutos que necesitan las pruebas, ejecuta las pruebas y para los sustitutos.
+set -e
+cd "$(dirname "$0")/.."
+export MONO_IOMAP=all LANG=es_ES.UTF-8
+dotnet build tests/Tests.vbproj
+dotnet build stubs/SqlServer/SqlServer.vbproj
+
+# Sustituto de SQL Server (stubs/SqlServer) en 127.0.0.1:14330 mientras corren las pruebas.
+dotnet stubs/SqlServer/bin/SqlServer.dll 14330 > stubs/SqlServer/bin/SqlServer.log 2>&1 &
+SUSTITUTOS="$!"
+trap 'kill $SUSTITUTOS' EXIT
+for i in $(seq 100); do grep -q Escuchando stubs/SqlServer/bin/SqlServer.log 2>/dev/null && break; sleep 0.2; done
+
+cd tests/bin && xvfb-run -a mono xunit.console.exe Tests.dll -noappdomain
