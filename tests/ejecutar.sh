@@ -5,11 +5,16 @@ cd "$(dirname "$0")/.."
 export MONO_IOMAP=all LANG=es_ES.UTF-8
 dotnet build tests/Tests.vbproj
 dotnet build stubs/SqlServer/SqlServer.vbproj
+dotnet build stubs/Smtp/Smtp.vbproj
 
 # Sustituto de SQL Server (stubs/SqlServer) en 127.0.0.1:14330 mientras corren las pruebas.
 dotnet stubs/SqlServer/bin/SqlServer.dll 14330 > stubs/SqlServer/bin/SqlServer.log 2>&1 &
 SUSTITUTOS="$!"
+# Sustituto SMTP (stubs/Smtp) en 127.0.0.1:2525; las pruebas leen los mensajes en tests/bin/correo.
+dotnet stubs/Smtp/bin/Smtp.dll 2525 tests/bin/correo > stubs/Smtp/bin/Smtp.log 2>&1 &
+SUSTITUTOS="$SUSTITUTOS $!"
 trap 'kill $SUSTITUTOS' EXIT
 for i in $(seq 100); do grep -q Escuchando stubs/SqlServer/bin/SqlServer.log 2>/dev/null && break; sleep 0.2; done
+for i in $(seq 100); do (echo > /dev/tcp/127.0.0.1/2525) 2>/dev/null && break; sleep 0.2; done
 
 cd tests/bin && xvfb-run -a mono xunit.console.exe Tests.dll -noappdomain
