@@ -81,7 +81,7 @@ Public Class Ixlebex
                     Me.Close()
                     End
                 End If
-                If Not LeeConfiguracionDeCuentas(fichero) Then
+                If Not LeeConfiguracionDeCuentas(System.Windows.Forms.Application.StartupPath & "\Garnonor.accounts.xml") Then
                     frmLocales.ShowDialog()
                 End If
             ElseIf EstadoDeError = Errores.FicheroConfigDañado Then
