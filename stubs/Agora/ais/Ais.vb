@@ -7,8 +7,9 @@ Module Ais
     ' 0 correcto, -1 parámetros incorrectos, -2 error en la exportación de ventas, -5 error en la de datos maestros.
     Function Main(Argumentos As String()) As Integer
         If Argumentos.Length <> 3 Then Return -1
-        Dim Datos As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Datos")
-        ' Bajo Mono la ruta llega con las "\" que compone el programa.
+        ' Bajo Mono las rutas llegan con las "\" que compone el programa, también la de este ejecutable
+        ' (RutaAis & "\ais.exe"): se pasan a la ruta real.
+        Dim Datos As String = Path.Combine(Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location.Replace("\"c, Path.DirectorySeparatorChar)), "Datos")
         Dim Fichero As String = Argumentos(1).Replace("\"c, Path.DirectorySeparatorChar)
 
         Select Case Argumentos(0)
