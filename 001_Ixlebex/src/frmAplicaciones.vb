@@ -37,7 +37,7 @@ Public Class frmAplicaciones
         Else
             tbCarpetaDeTrabajo.Text = MySettings.CarpetaDeTrabajo
         End If
-        tbCodigoEmpresa.Text = MySettings.CodigoEmpresaUnico
+        tbCodigoEmpresa.Text = MySettings.CodigoEmpresaUnico & ""
     End Sub
 
     Private Sub btnRutaAIS_Click(sender As Object, e As EventArgs) Handles btnRutaAIS.Click

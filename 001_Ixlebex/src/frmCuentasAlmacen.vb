@@ -273,7 +273,7 @@ Public Class frmCuentasAlmacen
         dgvModosDePagoCompras.Rows.Clear()
         dgvTiposDeIvaCompras.Rows.Clear()
 
-        mtbCuentaCompras.Text = ConfiguracionAlmacenes(Almacen).CuentaCompras
+        mtbCuentaCompras.Text = ConfiguracionAlmacenes(Almacen).CuentaCompras & ""
 
         If ConfiguracionAlmacenes(Almacen).ModoCuentaGenericaProveedores Then
             rbCuentaGenericaProveedores.Checked = True

@@ -229,17 +229,17 @@ Public Class frmCuentasLocal
 
 
         mtbCuentaClientes.Text = ConfiguracionLocales(local).CuentaClientes & ""
-        mtbCuentaGenerica.Text = ConfiguracionLocales(local).CuentaGenerica
+        mtbCuentaGenerica.Text = ConfiguracionLocales(local).CuentaGenerica & ""
         mtbPrefijoClientes.Text = ConfiguracionLocales(local).PrefijoCuentaClientes & ""
 
         dgvModosDePagoVentas.Rows.Clear()
         dgvTiposDeIvaVentas.Rows.Clear()
         dgvVentas.Rows.Clear()
         ' Rutas
-        mtbPrefijoTickets.Text = ConfiguracionLocales(local).Series(0).Prefix
-        mtbPrefijoFacturas.Text = ConfiguracionLocales(local).Series(1).Prefix
-        mtbPrefijoAbonoTickets.Text = ConfiguracionLocales(local).Series(2).Prefix
-        mtbPrefijoAbonos.Text = ConfiguracionLocales(local).Series(3).Prefix
+        mtbPrefijoTickets.Text = ConfiguracionLocales(local).Series(0).Prefix & ""
+        mtbPrefijoFacturas.Text = ConfiguracionLocales(local).Series(1).Prefix & ""
+        mtbPrefijoAbonoTickets.Text = ConfiguracionLocales(local).Series(2).Prefix & ""
+        mtbPrefijoAbonos.Text = ConfiguracionLocales(local).Series(3).Prefix & ""
 
 
         rbCuentaGenericaClientes.Checked = ConfiguracionLocales(local).ModoCuentaGenerica
