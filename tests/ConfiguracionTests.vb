@@ -1,4 +1,5 @@
 ' Pruebas de la configuración general (Garnonor.config.xml): GuardaConfiguracion y LeeConfiguracion.
+<Collection("Global")>
 Public Class ConfiguracionTests
 
     <Fact>

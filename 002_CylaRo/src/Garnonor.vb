@@ -127,9 +127,9 @@ Public Class Garnonor
     ''' One tick: it checks the licence, works out the period for the frequency, generates and mails
     ''' the entries, then saves progress to the configuration file.
     ''' </summary>
-    Private Shared Sub OnTimedEvent(source As Object, e As ElapsedEventArgs) Handles Temporizador.Elapsed
+    Private Shared Sub OnTimedEvent(source As Object, e As ElapsedEventArgs)
         Dim ficheroConfiguracion As String
-        Dim modoDepuracion As Boolean
+        Dim modoDepuracion As Boolean = ModoDebug
 
         ficheroConfiguracion = Path.GetDirectoryName(Reflection.Assembly.GetEntryAssembly.Location) & "\Garnonor.config.xml"
         '[09-10-2019]

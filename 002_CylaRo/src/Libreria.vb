@@ -196,8 +196,8 @@ Module Libreria
 
     Public Function ProcesaFechas(ByVal DesdeFecha As Date, ByVal HastaFecha As Date, Optional ModeDebug As Boolean = False) As Integer
 
-        ' contfechas is the running entry number for the whole range. It starts at 1, is shared by
-        ' every day, and is what the function returns.
+        ' contfechas is the running entry number for the whole range. It starts at 1 and is shared by
+        ' every day. The function returns contfechas - 1, the number of entries made (0 when none).
         Dim contfechas As Integer = 1
         Dim fecha As String
 
@@ -243,7 +243,7 @@ Module Libreria
 
         If ModeDebug = True Then Debug_log("Si asientonumero > 0 " & contfechas)
 
-        If contfechas > 0 Then 'Si hay un asiento
+        If contfechas > 1 Then 'Si hay un asiento
 
             Select Case MySettings.AplicacionContable
                 Case AplicacionContable.Contaplus
@@ -341,7 +341,7 @@ Module Libreria
 
         LineaLog("Tiempo de Proceso: " & Result)
 
-        Return contfechas
+        Return contfechas - 1
     End Function
 
     Public Sub LineaLog(ByVal Texto As String)
