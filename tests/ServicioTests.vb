@@ -31,6 +31,7 @@ Public Class ServicioTests
             Dim manejadores = GetType(Timers.Timer).GetFields(Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
                 Where(Function(f) f.FieldType Is GetType(Timers.ElapsedEventHandler)).Select(Function(f) CType(f.GetValue(temporizador), [Delegate]))
             Assert.Equal(1, manejadores.Single().GetInvocationList().Length)
+            ' El tick (OnTimedEvent) empieza por VerificaLicencia, que pide los sustitutos WMI y SQL: se sigue bajo mono-service.
 
             File.WriteAllText(config, "<Config><DateDebug Value=""2024-03-05""/><Periodicidad Value=""3""/></Config>")
             Dim limite As Date = Now.AddSeconds(15)
