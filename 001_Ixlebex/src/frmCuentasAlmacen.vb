@@ -21,7 +21,7 @@ Public Class frmCuentasAlmacen
     Private Sub frmCuentasAlmacen_Shown(sender As Object, e As EventArgs) Handles Me.Shown
 
         CargaEmpresasEnCombo() ' Carga las empresas de la configuración de la aplicación
-        Empresa = ConfiguracionLocales(Almacen).IndiceEmpresa
+        Empresa = ConfiguracionAlmacenes(Almacen).IndiceEmpresa
         If Empresa > (cboxEmpresa.Items.Count - 1) Then
             MsgBox("Empresa seleccionada por defecto. " & ConfiguracionEmpresas(0).IdEmpresa, MsgBoxStyle.Critical)
             cboxEmpresa.SelectedIndex = 0
@@ -183,7 +183,7 @@ Public Class frmCuentasAlmacen
         Next
 
         NumeroDeModosDePago = 0
-        For i = 0 To ConfiguracionAlmacenes(Almacen).NumeroDeFormasDePago - 1
+        For i = 0 To ConfiguracionAlmacenes(Almacen).NumeroDeFormasDePago
             ' Methods not valid for purchases keep whatever account they had.
             If ConfiguracionAlmacenes(Almacen).FormasDePago(i).Id <> 0 AndAlso
                 ConfiguracionAlmacenes(Almacen).FormasDePago(i).IsValidForPurchase Then
@@ -285,7 +285,7 @@ Public Class frmCuentasAlmacen
             mtbCuentaGenericaProveedores.Enabled = False
         End If
 
-        For i = 0 To ConfiguracionAlmacenes(Almacen).NumeroDeFormasDePago - 1
+        For i = 0 To ConfiguracionAlmacenes(Almacen).NumeroDeFormasDePago
             If ConfiguracionAlmacenes(Almacen).FormasDePago(i).Id <> 0 AndAlso
                 ConfiguracionAlmacenes(Almacen).FormasDePago(i).IsValidForPurchase Then
                 dgvModosDePagoCompras.Rows.Add()
@@ -376,7 +376,7 @@ Public Class frmCuentasAlmacen
                 DigitosPlanContable = ConfiguracionEmpresas(Empresa).DigitosPlanContable
                 ReiniciaDatos()
             Else
-                cboxEmpresa.SelectedIndex = ConfiguracionLocales(Almacen).IndiceEmpresa
+                cboxEmpresa.SelectedIndex = ConfiguracionAlmacenes(Almacen).IndiceEmpresa
                 lblNombreEmpresa.Text = ConfiguracionEmpresas(cboxEmpresa.SelectedIndex).NombreDeLaEmpresa
             End If
         End If

@@ -54,7 +54,7 @@ Public Class frmCuentasLocal
 
     End Sub
 
-    Private Sub rbCuentaGenericaClientes_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub rbCuentaGenericaClientes_CheckedChanged(sender As Object, e As EventArgs) Handles rbCuentaGenericaClientes.CheckedChanged
 
         If rbCuentaGenericaClientes.Checked Then
             mtbCuentaGenerica.Enabled = True
@@ -62,7 +62,7 @@ Public Class frmCuentasLocal
         End If
     End Sub
 
-    Private Sub rbCuentaIndividualClientes_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub rbCuentaIndividualClientes_CheckedChanged(sender As Object, e As EventArgs) Handles rbCuentaIndividualClientes.CheckedChanged
         If rbCuentaIndividualClientes.Checked Then
             mtbCuentaGenerica.Text = ""
             mtbCuentaGenerica.Enabled = False
@@ -87,7 +87,7 @@ Public Class frmCuentasLocal
     End Sub
 
 
-    Private Sub cbRecalcular_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub cbRecalcular_CheckedChanged(sender As Object, e As EventArgs) Handles cbRecalcular.CheckedChanged
         mtbDiferenciasRedondeo.Enabled = cbRecalcular.Checked
     End Sub
 
@@ -248,6 +248,8 @@ Public Class frmCuentasLocal
         mtbDiferenciasRedondeo.Text = ConfiguracionLocales(local).CuentaDiferenciasPorRedondeo & ""
         mtbInvitaciones.Text = ConfiguracionLocales(local).CuentaInvitaciones & ""
         mtbPropinas.Text = ConfiguracionLocales(local).CuentaPropinas & ""
+        cbRecalcular.Checked = ConfiguracionLocales(local).RecalcularIva
+        tbDepartamento.Text = ConfiguracionLocales(local).DepartamentoProyecto & ""
         cbVentas.Checked = ConfiguracionLocales(local).TraspasarVentas
         rbTicketsAgrupados.Checked = ConfiguracionLocales(local).TicketsAgrupados
         ' Formas de pago
@@ -453,7 +455,7 @@ Public Class frmCuentasLocal
     End Sub
 
     ''' <summary>
-    ''' This is the handler wired to the option; it only toggles the generic account box.
+    ''' Runs together with rbCuentaGenericaClientes_CheckedChanged; it only toggles the generic account box.
     ''' </summary>
     Private Sub rbCuentaGenericaClientes_CheckedChanged_1(sender As Object, e As EventArgs) Handles rbCuentaGenericaClientes.CheckedChanged
         mtbCuentaGenerica.Enabled = rbCuentaGenericaClientes.Checked

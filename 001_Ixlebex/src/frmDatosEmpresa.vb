@@ -66,12 +66,10 @@ Public Class frmDatosEmpresa
         ' VerificaDatos can return True after the user accepts leaving with neither sales nor
         ' purchases selected.
         If VerificaDatos() Then
+            GuardaConfiguracionEmpresa()
+            GuardaConfiguracion(Application.StartupPath & "\Garnonor.config.xml")
             Me.Close()
         End If
-
-        GuardaConfiguracionEmpresa()
-
-        GuardaConfiguracion(Application.StartupPath & "\Garnonor.config.xml")
 
     End Sub
 
@@ -283,6 +281,7 @@ Public Class frmDatosEmpresa
 
         mtbUltimoRepercutido.Text = ConfiguracionEmpresas(Empresa).UltimoNumeroRegistroIvaRepercutido
         mtbUltimoSoportado.Text = ConfiguracionEmpresas(Empresa).UltimoNumeroRegistroIvaSoportado
+        mtbLibroDeIva.Text = ConfiguracionEmpresas(Empresa).LibroDeIva
 
         ' ---------------------------------------------------------------------------------------------------------------------------------------------------------------
         ' ---------------------------------------------------------------------------------------------------------------------------------------------------------------

@@ -28,7 +28,7 @@ Public Class frmLocales
                     .Rows.Add()
                     .Rows(c).Cells("dgvIdLocal").Value = ConfiguracionLocales(local).IdLocal
                     .Rows(c).Cells("dgvNombreLocal").Value = ConfiguracionLocales(local).NombreDelLocal
-                    If local > NumeroDeLocalesConLicencia Then
+                    If local >= NumeroDeLocalesConLicencia Then
                         .Rows(c).Cells("dgvSeleccionar").Value = "Sin licencia"
                     Else
                         .Rows(c).Cells("dgvSeleccionar").Value = "Editar"

@@ -958,7 +958,7 @@ Module Configuraciones
 
                 ' The bound is the global payment count rather than a per-warehouse count. The Id
                 ' 0 check ends it early.
-                For ii As Integer = 0 To NumeroDeFormasDePago - 1
+                For ii As Integer = 0 To NumeroDeFormasDePago
 
                     If ConfiguracionAlmacenes(i).FormasDePago(ii).Id = 0 Then Exit For
                     Xml.WriteStartElement("PaymentMethod")
