@@ -1,0 +1,130 @@
+' Pruebas de los diálogos de empresas, locales y almacenes y de la configuración de cuentas (Garnonor.accounts.xml).
+' Los formularios necesitan una pantalla (DISPLAY) bajo Mono.
+<Collection("Global")>
+Public Class DialogosTests
+
+    ' Exportación maestra de ejemplo: efectivo incorporado más "Tarjeta" (válida para compras), dos IVA,
+    ' un local con un TPV y dos almacenes (más almacenes que locales).
+    Private Const Maestro As String =
+        "<Export><PaymentMethods><PaymentMethod Id=""2"" Name=""Tarjeta"" IncludeInBalance=""false"" IsValidForSale=""true"" IsValidForPurchase=""true""/></PaymentMethods>" &
+        "<Vats><Vat Id=""1"" Name=""General"" VatRate=""0.21"" Enabled=""true""/><Vat Id=""2"" Name=""Reducido"" VatRate=""0.10"" Enabled=""true""/></Vats>" &
+        "<WorkplacesSummary><WorkplaceSummary Id=""1"" Name=""Local Uno""><PosGroups><PosGroup><PointsOfSale><PointOfSale Id=""1"" Name=""TPV 1""/>" &
+        "</PointsOfSale></PosGroup></PosGroups></WorkplaceSummary></WorkplacesSummary><Warehouses>" &
+        "<Warehouse Id=""1"" Name=""Almacen 1""><FiscalInfo Cif=""B00000000"" UseInDocuments=""false""/></Warehouse>" &
+        "<Warehouse Id=""2"" Name=""Almacen 2""><FiscalInfo Cif=""B00000000"" UseInDocuments=""false""/></Warehouse></Warehouses></Export>"
+
+    ' Carga la exportación maestra y da a cada ajuste de locales y almacenes un valor distinto del que
+    ' LeeConfiguracionDeCuentas pondría por defecto.
+    Private Shared Sub Prepara()
+        MySettings = New Configuracion
+        ReDim ConfiguracionEmpresas(999)
+        ConfiguracionEmpresas(0) = New ConfiguracionEmpresa With {.IdEmpresa = "EMP", .NombreDeLaEmpresa = "Empresa SL", .DigitosPlanContable = 8,
+            .LibroDeIva = 4, .UltimoNumeroRegistroIvaRepercutido = 10, .UltimoNumeroRegistroIvaSoportado = 20, .TraspasarVentas = True}
+        ConfiguracionEmpresas(1) = New ConfiguracionEmpresa With {.IdEmpresa = "EMP2", .NombreDeLaEmpresa = "Otra SL", .DigitosPlanContable = 8}
+        NumeroDeEmpresas = 2
+        Dim fichero As String = Path.GetTempFileName()
+        File.WriteAllText(fichero, Maestro)
+        Assert.True(XmlDatosGenerales(fichero))
+        File.Delete(fichero)
+        With ConfiguracionLocales(0)
+            .CuentaClientes = "43001999" : .CuentaGenerica = "43000099" : .ModoCuentaGenerica = True : .PrefijoCuentaClientes = "431"
+            .CuentaDiferenciasPorRedondeo = "76901999" : .CuentaInvitaciones = "62901999" : .CuentaPropinas = "46501999"
+            .RecalcularIva = True : .DepartamentoProyecto = "001,000002" : .TraspasarVentas = True : .IndiceEmpresa = 1 : .TicketsAgrupados = False
+            For s = 0 To 3 : .Series(s).Prefix = "7090" & s : Next
+            For k = 0 To 1 : .CuentasDeIva(k).Account = "4770009" & k : .PaymentMethod(k).Account = "5720009" & k : Next
+            .Tpvs(0).Suffix = "07"
+        End With
+        For a = 0 To 1
+            With ConfiguracionAlmacenes(a)
+                .CuentaGenericaProveedores = "4000099" & a : .PrefijoCuentaProveedores = "401" : .CuentaDiferenciasPorRedondeo = "6690199" & a
+                .CuentaCompras = "6000099" & a : .RecalcularIva = True : .DepartamentoProyecto = "002,00000" & a
+                .ModoCuentaGenericaProveedores = True : .TraspasarCompras = True : .IndiceEmpresa = 1
+                For k = 0 To 1 : .CuentasDeIva(k).AccountForPurchase = "472009" & a & k : .FormasDePago(k).AccountForPurchase = "572009" & a & k : Next
+            End With
+        Next
+    End Sub
+
+    ' Compara campo a campo dos configuraciones (las tablas, elemento a elemento).
+    Private Shared Sub Iguales(Of T)(esperado As T, real As T)
+        For Each campo In GetType(T).GetFields()
+            Dim a As Object = campo.GetValue(esperado), b As Object = campo.GetValue(real)
+            If TypeOf a Is Array Then
+                Assert.Equal(CType(a, Array).Cast(Of Object)(), CType(b, Array).Cast(Of Object)())
+            Else
+                Assert.Equal(campo.Name & "=" & CStr(a), campo.Name & "=" & CStr(b))
+            End If
+        Next
+    End Sub
+
+    ' Pulsa un control como lo haría el usuario (pasa por su cláusula Handles).
+    Private Shared Sub Pulsa(formulario As System.Windows.Forms.Form, nombre As String)
+        Dim control = formulario.Controls.Find(nombre, True)(0)
+        GetType(System.Windows.Forms.Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, {EventArgs.Empty})
+    End Sub
+
+    <Fact>
+    Public Sub GuardaYLeeCuentas_ConservaLocalesYAlmacenesConLaUltimaFormaDePagoDeCompras()
+        Prepara()
+        Dim locales = ConfiguracionLocales, almacenes = ConfiguracionAlmacenes
+        Dim fichero As String = Path.GetTempFileName()
+
+        Assert.True(GuardaConfiguracionDeCuentas(fichero))
+        Dim ficheroMaestro As String = Path.GetTempFileName()
+        File.WriteAllText(ficheroMaestro, Maestro)
+        Assert.True(XmlDatosGenerales(ficheroMaestro))
+        Assert.True(LeeConfiguracionDeCuentas(fichero))
+
+        Iguales(locales(0), ConfiguracionLocales(0))
+        Iguales(almacenes(0), ConfiguracionAlmacenes(0))
+        Iguales(almacenes(1), ConfiguracionAlmacenes(1))
+        Assert.Equal("57200911", ConfiguracionAlmacenes(1).FormasDePago(1).AccountForPurchase)
+        File.Delete(fichero)
+        File.Delete(ficheroMaestro)
+    End Sub
+
+    <Fact>
+    Public Sub DatosEmpresa_CargaYGuardaConservanElLibroDeIva()
+        Prepara()
+        Dim fichero As String = Path.Combine(System.Windows.Forms.Application.StartupPath, "Garnonor.config.xml")
+        Using formulario As New Global.Ixlebex.frmDatosEmpresa With {.Empresa = 0}
+            formulario.Show()
+            Pulsa(formulario, "label_Salir")
+        End Using
+        Assert.Equal(4, ConfiguracionEmpresas(0).LibroDeIva)
+
+        ReDim ConfiguracionEmpresas(999)
+        Assert.True(LeeConfiguracion(fichero))
+        Assert.Equal(4, ConfiguracionEmpresas(0).LibroDeIva)
+        Assert.Equal(10, ConfiguracionEmpresas(0).UltimoNumeroRegistroIvaRepercutido)
+        File.Delete(fichero)
+    End Sub
+
+    <Fact>
+    Public Sub CuentasLocal_CargaYGuardaConservanRecalcularIvaYDepartamento()
+        Prepara()
+        ConfiguracionLocales(0).RecalcularIva = False
+        Using formulario As New Global.Ixlebex.frmCuentasLocal With {.local = 0}
+            formulario.Show()
+            ' Sin recalcular IVA la cuenta de diferencias por redondeo queda inactiva.
+            Assert.False(formulario.Controls.Find("mtbDiferenciasRedondeo", True)(0).Enabled)
+            Pulsa(formulario, "label_Salir")
+        End Using
+        Assert.False(ConfiguracionLocales(0).RecalcularIva)
+        Assert.Equal("001,000002", ConfiguracionLocales(0).DepartamentoProyecto)
+    End Sub
+
+    <Fact>
+    Public Sub CuentasAlmacen_ConMasAlmacenesQueLocales_MuestraYGuardaLaUltimaFormaDePago()
+        Prepara()
+        Using formulario As New Global.Ixlebex.frmCuentasAlmacen With {.Almacen = 1}
+            formulario.Show()
+            Dim rejilla = CType(formulario.Controls.Find("dgvModosDePagoCompras", True)(0), System.Windows.Forms.DataGridView)
+            Assert.Equal({"Efectivo", "Tarjeta"}, rejilla.Rows.Cast(Of System.Windows.Forms.DataGridViewRow).Select(Function(f) CStr(f.Cells("NombreFormaPagoCompra").Value)))
+            rejilla.Rows(1).Cells("CuentaFormaPagoCompra").Value = "57200777"
+            Pulsa(formulario, "label_Salir")
+        End Using
+        Assert.Equal("57200777", ConfiguracionAlmacenes(1).FormasDePago(1).AccountForPurchase)
+        Assert.Equal(1, ConfiguracionAlmacenes(1).IndiceEmpresa)
+    End Sub
+
+End Class
