@@ -100,7 +100,7 @@ Public Class DialogosTests
     End Sub
 
     <Fact>
-    Public Sub CuentasLocal_CargaYGuardaConservanRecalcularIvaYDepartamento()
+    Public Sub CuentasLocal_CargaYGuardaConservanRecalcularIvaDepartamentoYCuentaGenerica()
         Prepara()
         ConfiguracionLocales(0).RecalcularIva = False
         Using formulario As New Global.Ixlebex.frmCuentasLocal With {.local = 0}
@@ -111,6 +111,7 @@ Public Class DialogosTests
         End Using
         Assert.False(ConfiguracionLocales(0).RecalcularIva)
         Assert.Equal("001,000002", ConfiguracionLocales(0).DepartamentoProyecto)
+        Assert.Equal("43000099", ConfiguracionLocales(0).CuentaGenerica)
     End Sub
 
     <Fact>
@@ -125,6 +126,7 @@ Public Class DialogosTests
         End Using
         Assert.Equal("57200777", ConfiguracionAlmacenes(1).FormasDePago(1).AccountForPurchase)
         Assert.Equal(1, ConfiguracionAlmacenes(1).IndiceEmpresa)
+        Assert.Equal("40000991", ConfiguracionAlmacenes(1).CuentaGenericaProveedores)
     End Sub
 
 End Class

@@ -98,7 +98,8 @@ Public Class frmCuentasAlmacen
     Private Sub rbCuentaGenericaProveedores_CheckedChanged(sender As Object, e As EventArgs) Handles rbCuentaGenericaProveedores.CheckedChanged
         If rbCuentaGenericaProveedores.Checked Then
             mtbCuentaGenericaProveedores.Enabled = True
-            mtbCuentaGenericaProveedores.Mask = StrDup(DigitosPlanContable, "0")
+            ' Bajo Mono asignar Mask borra el texto aunque la máscara no cambie.
+            If mtbCuentaGenericaProveedores.Mask <> StrDup(DigitosPlanContable, "0") Then mtbCuentaGenericaProveedores.Mask = StrDup(DigitosPlanContable, "0")
         End If
     End Sub
 

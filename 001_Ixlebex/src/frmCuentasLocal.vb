@@ -58,7 +58,8 @@ Public Class frmCuentasLocal
 
         If rbCuentaGenericaClientes.Checked Then
             mtbCuentaGenerica.Enabled = True
-            mtbCuentaGenerica.Mask = StrDup(DigitosPlanContable, "0")
+            ' Bajo Mono asignar Mask borra el texto aunque la máscara no cambie.
+            If mtbCuentaGenerica.Mask <> StrDup(DigitosPlanContable, "0") Then mtbCuentaGenerica.Mask = StrDup(DigitosPlanContable, "0")
         End If
     End Sub
 
