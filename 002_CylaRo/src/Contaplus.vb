@@ -33,12 +33,12 @@ Module Contaplus
                 ' columns. Commas are removed as well.
                 Sb += ";" & Subcuentas(i).Title.ToUpper.Replace(",", "").Replace(";", "") '2
                 ' The CIF also loses dashes, spaces and dots, so differently written tax IDs come
-                ' out the same.
-                Sb += ";" & Subcuentas(i).Cif.ToUpper.Replace(",", "").Replace(";", "").Replace("-", "").Replace(" ", "").Replace(".", "") '3
-                Sb += ";" & Subcuentas(i).Street.ToUpper.Replace(",", "").Replace(";", "") '4
-                Sb += ";" & Subcuentas(i).City.ToUpper.Replace(",", "").Replace(";", "") '5
-                Sb += ";" & Subcuentas(i).Region.ToUpper.Replace(",", "").Replace(";", "") '6
-                Sb += ";" & Subcuentas(i).ZipCode.ToUpper.Replace(",", "").Replace(";", "") '7
+                ' out the same. UCase gives "" for the missing CIF and address of a ticket customer.
+                Sb += ";" & UCase(Subcuentas(i).Cif).Replace(",", "").Replace(";", "").Replace("-", "").Replace(" ", "").Replace(".", "") '3
+                Sb += ";" & UCase(Subcuentas(i).Street).Replace(",", "").Replace(";", "") '4
+                Sb += ";" & UCase(Subcuentas(i).City).Replace(",", "").Replace(";", "") '5
+                Sb += ";" & UCase(Subcuentas(i).Region).Replace(",", "").Replace(";", "") '6
+                Sb += ";" & UCase(Subcuentas(i).ZipCode).Replace(",", "").Replace(";", "") '7
                 Sb += ";FALSE" '8
                 Sb += ";" '9
                 Sb += ";FALSE" '10
@@ -160,14 +160,15 @@ Module Contaplus
                     Sb += "FALSE;" '31 Asiento de Corrección
                     Sb += "0;" '32 Moneda
                     ' Both branches add six separators, so every column after this point stays in
-                    ' the same place whatever the operation type.
+                    ' the same place whatever the operation type. A refund writes Serie and the
+                    ' refunded invoice in field 33 and its date in field 38.
                     If ApunteActual.TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaRectificativa Then
-                        Sb += ";" & ApunteActual.Serie
+                        Sb += ApunteActual.Serie
                         Sb += ApunteActual.FacturaRectificada & ";" '33 Factura rectificada
                         Sb += ApunteActual.BaseImponible.ToString("##0.00").Replace(",", ".") & ";" '34 Base imponible rectificada
                         Sb += ApunteActual.BaseImponible.ToString("##0.00").Replace(",", ".") & ";" ' 35 Contrapartida
                         Sb += "TRUE;" '36 Registro de facturas rectificadas
-                        Sb += ";" & ApunteActual.FechaContable '37 Fecha de la operación rectificada
+                        Sb += ";" & ApunteActual.FechaContable & ";" '37 Fecha de la operación rectificada
                     Else
                         Sb += ";" '33 Factura rectificada
                         Sb += "0;" '34 Base imponible rectificada
@@ -326,7 +327,7 @@ Module Contaplus
                     Sb += ";"
                     Sb += ";"
                     Select Case ApunteActual.TipoDeOperacion
-                        Case Apuntes.TiposDeOperacion.OperacionHabitual
+                        Case Apuntes.TiposDeOperacion.OperacionHabitual, Apuntes.TiposDeOperacion.FacturaConVariosIvas
                             Sb += " 1;" '112 Opreration Key
                         Case Apuntes.TiposDeOperacion.ResumenDeTickets
                             Sb += " 4;" '112 Opreration Key

@@ -104,7 +104,7 @@ Partial Public Class XmlGeneral
                 Dim IndiceAlmacen As Integer = 0
                 ' Payment sums per delivery note start from warehouse 0's payment methods, before
                 ' any note's warehouse is known.
-                Array.Copy(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).FormasDePago, PaymentMethods, Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).NumeroDeFormasDePago)
+                Array.Copy(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).FormasDePago, PaymentMethods, Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).FormasDePago.Length)
                 ' By Documents
                 Dim ListaIncomingDeliveryNotes = PurchaseInvoice.SelectNodes("IncomingDeliveryNotes/IncomingDeliveryNote")
                 For Each IncomingDeliveryNotes In ListaIncomingDeliveryNotes
@@ -225,7 +225,7 @@ Partial Public Class XmlGeneral
                 ' The VAT and payment configuration of that warehouse is copied into per-invoice
                 ' arrays, and the invoice-level sums below are added into them.
                 Array.Copy(Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).CuentasDeIva, ConfigAlmacenIva, Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).NumeroDeCuentasDeIva)
-                Array.Copy(Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).FormasDePago, ConfigAlmacenPaymentMethods, Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).NumeroDeFormasDePago)
+                Array.Copy(Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).FormasDePago, ConfigAlmacenPaymentMethods, Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).FormasDePago.Length)
 
                 ' These invoice-level totals feed only Cliente's sums. The posted amounts come
                 ' from the delivery-note sums above.
@@ -461,7 +461,7 @@ Partial Public Class XmlGeneral
 
                 ' Each payment method with a name, a non-zero sum and a purchase account gives one
                 ' credit on its account.
-                For i = 0 To Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).NumeroDeFormasDePago - 1
+                For i = 0 To Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).FormasDePago.Length - 1
                     If ConfigAlmacenPaymentMethods(i).Name <> "" And ConfigAlmacenPaymentMethods(i).SumAmount <> 0 And ConfigAlmacenPaymentMethods(i).AccountForPurchase <> "" Then
                         NumeroLineaPago += 1
                         Apunte = New Apuntes
@@ -510,7 +510,7 @@ Partial Public Class XmlGeneral
                 Next
                 ' Same condition as the loop above, so every payment credit gets a matching
                 ' supplier debit and the payment lines net to zero.
-                For i = 0 To Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).NumeroDeFormasDePago - 1
+                For i = 0 To Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).FormasDePago.Length - 1
                     If ConfigAlmacenPaymentMethods(i).Name <> "" And ConfigAlmacenPaymentMethods(i).SumAmount <> 0 And ConfigAlmacenPaymentMethods(i).AccountForPurchase <> "" Then
                         Apunte = New Apuntes
                         NumeroApunte += 1

@@ -166,9 +166,11 @@ Partial Public Class XmlGeneral
                         End If
                     End If
                 Else
-                    ' Invoices without a Customer element use the site's customers account. Name,
-                    ' CIF and address stay as a new Clientes leaves them.
+                    ' Invoices without a Customer element use the site's customers account, named
+                    ' "Contados" and the site as grouped tickets do. CIF and address stay as a new
+                    ' Clientes leaves them.
                     Cliente.AccountCode = Declaraciones.ConfiguracionLocales(Local).CuentaClientes
+                    Cliente.FiscalName = "Contados " & Declaraciones.ConfiguracionLocales(Local).NombreDelLocal
                 End If
                 Nodo1 = Nodo.SelectSingleNode("Totals")
                 ' Amounts are parsed after turning "." into ",". This assumes the current culture
