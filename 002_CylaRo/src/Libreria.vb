@@ -267,6 +267,15 @@ Module Libreria
 
                     Exit Select
 
+                Case AplicacionContable.SaecData
+
+                    For i As Integer = 0 To NumeroDeEmpresas - 1 Step 1
+                        Mensaje = "Exportando asientos. Empresa - " & ConfiguracionEmpresas(i).IdEmpresa
+                        ExportaAsientosSage50(ConfiguracionEmpresas(i).IdEmpresa, i)
+                        ExportaSubcuentasSage50(ConfiguracionEmpresas(i).IdEmpresa, i)
+                        Subcuentas = New SubCuenta(999) {}
+                    Next
+
                 Case AplicacionContable.Contasol
 
                     If ModeDebug = True Then Debug_log("ContaSol - Numero de empresas" & NumeroDeEmpresas)

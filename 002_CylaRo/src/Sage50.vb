@@ -23,11 +23,11 @@ Module Sage50
             If Subcuentas(C).Id = "" Then Exit For
             Registro = Subcuentas(C).Id
             Registro = Registro & ";" & Subcuentas(C).Title.ToUpper.Replace(",", "").Replace(";", "")
-            Registro = Registro & ";" & Subcuentas(C).Cif.ToUpper.Replace(",", "").Replace(";", "").Replace("-", "").Replace(" ", "").Replace(".", "")
-            Registro = Registro & ";" & Subcuentas(C).Street.ToUpper.Replace(",", "").Replace(";", "")
-            Registro = Registro & ";" & Subcuentas(C).City.ToUpper.Replace(",", "").Replace(";", "")
-            Registro = Registro & ";" & Subcuentas(C).Region.ToUpper.Replace(",", "").Replace(";", "")
-            Registro = Registro & ";" & Subcuentas(C).ZipCode.ToUpper.Replace(",", "").Replace(";", "")
+            Registro = Registro & ";" & UCase(Subcuentas(C).Cif).Replace(",", "").Replace(";", "").Replace("-", "").Replace(" ", "").Replace(".", "")
+            Registro = Registro & ";" & UCase(Subcuentas(C).Street).Replace(",", "").Replace(";", "")
+            Registro = Registro & ";" & UCase(Subcuentas(C).City).Replace(",", "").Replace(";", "")
+            Registro = Registro & ";" & UCase(Subcuentas(C).Region).Replace(",", "").Replace(";", "")
+            Registro = Registro & ";" & UCase(Subcuentas(C).ZipCode).Replace(",", "").Replace(";", "")
 
             Registro = Registro & ";;;;;;;;;;;;"
             Registro = Registro & ";" & Subcuentas(C).Email.ToLower.Replace(",", "").Replace(";", "")
@@ -180,8 +180,8 @@ Module Sage50
                 End If
                 Registro = Registro & "1;"
                 If Apunte.TipoDeApunte = Apuntes.TiposDeApunte.IvaCompras Or Apunte.TipoDeApunte = Apuntes.TiposDeApunte.IvaVentas Then
-                    Registro = Registro & Apunte.Cif.ToUpper.Replace(",", "").Replace(";", "").Replace("-", "").Replace(" ", "").Replace(".", "") & ";"
-                    Registro = Registro & Apunte.FiscalName.ToUpper.Replace(",", "").Replace(";", "") & ";"
+                    Registro = Registro & UCase(Apunte.Cif).Replace(",", "").Replace(";", "").Replace("-", "").Replace(" ", "").Replace(".", "") & ";"
+                    Registro = Registro & UCase(Apunte.FiscalName).Replace(",", "").Replace(";", "") & ";"
                 Else
                     Registro = Registro & ";"
                     Registro = Registro & ";"
@@ -264,9 +264,9 @@ Module Sage50
                 Registro = Registro & ";"
                 Registro = Registro & ";"
                 Select Case Apunte.TipoDeOperacion
-                    Case Apuntes.TiposDeOperacion.OperacionHabitual
+                    Case Apuntes.TiposDeOperacion.OperacionHabitual, Apuntes.TiposDeOperacion.FacturaConVariosIvas
                         Registro = Registro & " 1;"
-                    Case Apuntes.TiposDeOperacion.ResumenDeTickets
+                    Case Apuntes.TiposDeOperacion.ResumenDeTickets, Apuntes.TiposDeOperacion.ResumenDeRectificativas
                         Registro = Registro & " 4;"
                     Case Apuntes.TiposDeOperacion.FacturaRectificativa
                         Registro = Registro & " 7;"
