@@ -693,11 +693,10 @@ Module Contasol
         'Recorremos la lista y Volcamos los datos del Dicionario en el DataTable
         For Each Apunte As Apuntes In Asientos
             If Apunte.EmpresaContable = EmpresaContable Then
-                ' Local must convert to an integer. It indexes the store and local configuration
-                ' that gives the company settings used below.
-                Almacen = CInt(Apunte.Local)
-                ' Only purchase operations go to the input VAT register.
+                ' Only purchase operations go to the input VAT register. Their Local must convert
+                ' to an integer: it is the warehouse index that gives the company settings below.
                 If Apunte.TipoDeOperacion = Apuntes.TiposDeOperacion.Compras Then 'ME QUEDO SOLO LAS FACTURAS
+                    Almacen = CInt(Apunte.Local)
                     ' Rows are grouped by consecutive source entry number, so each purchase entry
                     ' yields one register row. Lines of the same entry must be adjacent in
                     ' Asientos.
@@ -802,8 +801,8 @@ Module Contasol
                     Nuevafila("ClaveDeOperacion") = 0   'C54-ClaveOperacion
                     Nuevafila("IdentificacionFiscal") = "1"   'C55-IdentificacioonFiscal
                     ' The tax treatment comes from the company configuration reached through the
-                    ' local index.
-                    Nuevafila("TipoDeImpuesto") = CInt(ConfiguracionEmpresas(ConfiguracionLocales(Almacen).IndiceEmpresa).TratamientoImpuesto)      'C59-TratamientoDeImpuesto
+                    ' warehouse index.
+                    Nuevafila("TipoDeImpuesto") = CInt(ConfiguracionEmpresas(ConfiguracionAlmacenes(Almacen).IndiceEmpresa).TratamientoImpuesto)      'C59-TratamientoDeImpuesto
                     Nuevafila("IdentificacionDelBien") = ""   'C62-Identificación del Bien
                     Nuevafila("ProrrataDefinitiva") = 0
                     Nuevafila("FechaDeInicioDeLaUtilizacion") = ""
@@ -854,9 +853,9 @@ Module Contasol
         ' Slot +5 of this company's six send slots.
         FicherosEnvio(Empresa * 6 + 5) = CarpetaEmpresa & "\" & NombreDelFichero
         ' The counter is advanced by the number of entries written, so the next run continues from
-        ' the last code used. Almacen holds the Local of the last line of this company seen in the
-        ' loop, purchase or not. If no line matched, it is still 0.
-        ConfiguracionEmpresas(ConfiguracionLocales(Almacen).IndiceEmpresa).UltimoNumeroRegistroIvaSoportado += NumAsiento
+        ' the last code used. Almacen holds the warehouse of the last purchase line of this
+        ' company. If no line matched, it is still 0.
+        ConfiguracionEmpresas(ConfiguracionAlmacenes(Almacen).IndiceEmpresa).UltimoNumeroRegistroIvaSoportado += NumAsiento
 
         LineaLog("Iva Soportado contasol - Proceso concluido")
 
@@ -985,9 +984,9 @@ Module Contasol
         'Recorremos la lista y Volcamos los datos del Dicionario en el DataTable
         For Each Apunte As Apuntes In Asientos
             If Apunte.EmpresaContable = EmpresaContable Then
-                Almacen = CInt(Apunte.Local)
                 ' Sales-side register: every operation type except purchases and 0.
                 If Apunte.TipoDeOperacion <> Apuntes.TiposDeOperacion.Compras And Apunte.TipoDeOperacion <> 0 Then
+                    Almacen = CInt(Apunte.Local)
                     ' Rows are grouped by consecutive source entry number, so each sales entry
                     ' yields one register row. Lines of the same entry must be adjacent in
                     ' Asientos.
@@ -1004,7 +1003,7 @@ Module Contasol
                             ' the first sales entry gets 501.
                             Nuevafila("Codigo") = ConfiguracionEmpresas(ConfiguracionLocales(Almacen).IndiceEmpresa).UltimoNumeroRegistroIvaRepercutido + NumAsiento   'Código
                             Apunte.RegistroIva = Nuevafila("Codigo")
-                            Nuevafila("LibroDeIVA") = ConfiguracionEmpresas(ConfiguracionAlmacenes(Almacen).IndiceEmpresa).LibroDeIva   'LibroDeIVa
+                            Nuevafila("LibroDeIVA") = ConfiguracionEmpresas(ConfiguracionLocales(Almacen).IndiceEmpresa).LibroDeIva   'LibroDeIVa
                             Nuevafila("Fecha") = Apunte.FechaContable.Substring(6, 2) & "/" & Apunte.FechaContable.Substring(4, 2) & "/" & Apunte.FechaContable.Substring(0, 4) 'Fecha
                             Nuevafila("Cuenta") = Apunte.Cuenta   'Cuenta
                             Nuevafila("Factura") = Apunte.Documento   'Factura
@@ -1151,7 +1150,7 @@ Module Contasol
         FicherosEnvio(Empresa * 6 + 3) = CarpetaEmpresa & "\" & NombreDelFichero
 
         ' The output register counter advances by the number of entries exported. Almacen is the
-        ' Local of the last line of this company seen in the loop, and it is 0 if none matched.
+        ' venue of the last sales line of this company, and it is 0 if none matched.
         ConfiguracionEmpresas(ConfiguracionLocales(Almacen).IndiceEmpresa).UltimoNumeroRegistroIvaRepercutido += NumAsiento
 
         LineaLog("Iva Repercutido contasol - Exportados: " & NumAsiento)

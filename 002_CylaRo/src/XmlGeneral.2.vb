@@ -339,6 +339,7 @@ Tpv1:
                 Next
 
                 Dim SumaLineasIva As Decimal = 0
+                LineaIva1 = 0
 
                 For I = 0 To ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
 
@@ -377,7 +378,7 @@ Tpv1:
                         .Concepto = "N/Abo.Nº: " & DocSerie & "/" & NumeroDeFactura
 
                         If MySettings.AplicacionContable = AplicacionContable.Contaplus Or MySettings.AplicacionContable = AplicacionContable.SaecData Then .ImporteDebe = -ImporteBi : .ImporteHaber = 0
-                        If MySettings.AplicacionContable = AplicacionContable.Contasol Then .ImporteDebe = 0 : .ImporteHaber = -ImporteBi
+                        If MySettings.AplicacionContable = AplicacionContable.Contasol Then .ImporteDebe = 0 : .ImporteHaber = ImporteBi
 
                         .BaseImponible = -TiposdeIva(I).sumNetAmount
                         .LineaIva = LineaIva1
@@ -432,7 +433,7 @@ TaxAccount1:
                     .TituloCuenta = "Diferencias por redondeo"
                     .Concepto = "Aj.Red. N/Abo.Nº: " & DocSerie & "/" & NumeroDeFactura
                     If MySettings.AplicacionContable = AplicacionContable.Contaplus Or MySettings.AplicacionContable = AplicacionContable.SaecData Then .ImporteDebe = 0 : .ImporteHaber = DiferenciasPorRedondeo
-                    If MySettings.AplicacionContable = AplicacionContable.Contasol Then .ImporteDebe = DiferenciasPorRedondeo : .ImporteHaber = 0
+                    If MySettings.AplicacionContable = AplicacionContable.Contasol Then .ImporteDebe = 0 : .ImporteHaber = DiferenciasPorRedondeo
                     .BaseImponible = 0
                     .TipoDeIva = ""
                     .CuotaDeIva = 0

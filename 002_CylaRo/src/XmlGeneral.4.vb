@@ -274,7 +274,8 @@ Partial Public Class XmlGeneral
             ' Contaplus and SaecData take refunds as negated amounts. Contasol takes positive
             ' amounts on the opposite side. A gross of 30 becomes Haber -30 for the first two and
             ' Debe 30 for Contasol. Any other package leaves both amounts unset. Each line below
-            ' follows the same split.
+            ' follows the same split, except rounding, which every package posts unchanged on
+            ' Haber.
             If MySettings.AplicacionContable = AplicacionContable.Contaplus Or
                 MySettings.AplicacionContable = AplicacionContable.SaecData Then
                 .ImporteDebe = 0
@@ -492,8 +493,8 @@ Partial Public Class XmlGeneral
                     .ImporteHaber = DiferenciasPorRedondeo
                 End If
                 If MySettings.AplicacionContable = AplicacionContable.Contasol Then
-                    .ImporteDebe = DiferenciasPorRedondeo
-                    .ImporteHaber = 0
+                    .ImporteDebe = 0
+                    .ImporteHaber = DiferenciasPorRedondeo
 
                 End If
                 .BaseImponible = 0

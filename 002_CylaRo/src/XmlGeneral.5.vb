@@ -429,7 +429,7 @@ Partial Public Class XmlGeneral
                     Apunte.Local = IndexEmpresa
                     Apunte.EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(0).IndiceEmpresa).IdEmpresa
                     Apunte.TipoDeApunte = Apuntes.TiposDeApunte.Redondeo
-                    Apunte.TipoDeOperacion = Apuntes.TiposDeOperacion.OperacionHabitual
+                    Apunte.TipoDeOperacion = Apuntes.TiposDeOperacion.Compras
                     Apunte.NumeroDeAsiento = NumeroAsiento
                     Apunte.NumeroDeApunte = NumeroApunte
                     Apunte.FechaContable = FechaAsiento

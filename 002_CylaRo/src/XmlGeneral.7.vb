@@ -260,8 +260,9 @@ Partial Public Class XmlGeneral
                     ' as a sale. Contasol takes the amount unchanged on the opposite side. For
                     ' example, a gross of -121.00 posts as credit 121.00 in the first case and
                     ' debit -121.00 in Contasol. For any other accounting package, neither branch
-                    ' runs and both amounts keep the Apuntes defaults. The sales, VAT, rounding
-                    ' and payment lines below follow the same rule.
+                    ' runs and both amounts keep the Apuntes defaults. The sales, VAT and payment
+                    ' lines below follow the same rule; the rounding line goes unchanged to credit
+                    ' in both.
                     If Declaraciones.MySettings.AplicacionContable = Declaraciones.AplicacionContable.Contaplus Or Declaraciones.MySettings.AplicacionContable = Declaraciones.AplicacionContable.SaecData Then
                         .ImporteDebe = 0
                         .ImporteHaber = ClienteRectificativa.SumGrossAmount * (-1)
@@ -346,6 +347,7 @@ Partial Public Class XmlGeneral
                 Dim SumaIvas As Decimal = 0
                 Dim Base As Decimal
                 Dim redondeo As Decimal
+                Sumaposiciones = 0
                 For K = 0 To Declaraciones.ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
 
                     If Cuentasdeiva(K).Name <> "" And Cuentasdeiva(K).SumGrossAmount <> 0 Then
@@ -365,9 +367,8 @@ Partial Public Class XmlGeneral
                         Else
                             redondeo = Cuentasdeiva(K).SumVatAmount
                         End If
-                        ' Sumaposiciones is declared for the whole function and never reset.
-                        ' LineaIva therefore keeps counting across every invoice in the file, not
-                        ' just within one entry.
+                        ' Sumaposiciones is reset before each refund's VAT lines, so LineaIva
+                        ' numbers them 1, 2, 3 within the entry.
                         sumaposiciones += 1
                         NotasCredito = New Apuntes
                         NumApunte += 1
@@ -388,7 +389,7 @@ Partial Public Class XmlGeneral
                             End If
                             If Declaraciones.MySettings.AplicacionContable = Declaraciones.AplicacionContable.Contasol Then
                                 .ImporteDebe = 0
-                                .ImporteHaber = -redondeo
+                                .ImporteHaber = redondeo
                             End If
                             ' The taxable base comes from the summed XML net amounts, negated. The
                             ' VAT amount is the chosen figure, negated too.
@@ -445,8 +446,8 @@ Partial Public Class XmlGeneral
                             .ImporteHaber = DiferenciaRedondeo
                         End If
                         If Declaraciones.MySettings.AplicacionContable = Declaraciones.AplicacionContable.Contasol Then
-                            .ImporteDebe = DiferenciaRedondeo
-                            .ImporteHaber = 0
+                            .ImporteDebe = 0
+                            .ImporteHaber = DiferenciaRedondeo
                         End If
                         .BaseImponible = Nothing
                         .TipoDeIva = ""
