@@ -119,7 +119,7 @@ Public Class A3Con_RegistrosSinIva
                 signo = "+"
             End If
 
-            Dim campoDouble As Double = Math.Round(CDbl(value), 2) ' Redondeo a dos decimales
+            Dim campoDouble As Double = Math.Abs(Math.Round(CDbl(value), 2)) ' Redondeo a dos decimales
             unaCadenaEnCampoDouble = campoDouble.ToString
             posicionDeLaComa = unaCadenaEnCampoDouble.IndexOf(",")
             If posicionDeLaComa > 0 Then

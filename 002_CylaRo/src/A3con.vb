@@ -7,7 +7,6 @@ Module A3con
     Public Sub ExportaAsientosA3()
 
         Dim Fichero As String
-        Dim Local As Integer
         Fichero = MySettings.CarpetaDeTrabajo & "\" & "suenlace.dat"
         Try
             ' Any earlier file is removed before opening, because Append mode would otherwise add
@@ -28,10 +27,9 @@ Module A3con
         ' A VAT entry can yield two records: its VAT line, then the extension record if it is the
         ' invoice's last VAT line.
         For Each Apunte As Apuntes In Asientos
-            Local = Apunte.Local
             If Apunte.TipoDeApunte = Apuntes.TiposDeApunte.Cliente Or Apunte.TipoDeApunte = Apuntes.TiposDeApunte.Proveedor Then
                 Dim Asiento As New A3Con_RegistrosConIva
-                Asiento.CodigoEmpresa = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
+                Asiento.CodigoEmpresa = Apunte.EmpresaContable
                 Asiento.FechaDelApunte = Apunte.FechaContable
                 Asiento.TipoDeRegistro = Apunte.TipoDeOperacion
                 Asiento.Cuenta = Apunte.Cuenta
@@ -62,7 +60,7 @@ Module A3con
                     Do
                         ' An account is matched on both its id and its accounting company, so the
                         ' same account code used by two companies takes two slots.
-                        If Subcuentas(Indice_Subcuentas).Id = Apunte.Cuenta And Subcuentas(Indice_Subcuentas).EmpresaContable = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa Then
+                        If Subcuentas(Indice_Subcuentas).Id = Apunte.Cuenta And Subcuentas(Indice_Subcuentas).EmpresaContable = Apunte.EmpresaContable Then
                             Exit Do
                         End If
                         ' Slots are taken in order, so reaching an empty id means the account is
@@ -79,7 +77,7 @@ Module A3con
                             Subcuentas(Indice_Subcuentas).Region = Apunte.Region
                             Subcuentas(Indice_Subcuentas).ZipCode = Apunte.ZipCode
                             Subcuentas(Indice_Subcuentas).FechaDeAlta = Apunte.FechaContable
-                            Subcuentas(Indice_Subcuentas).EmpresaContable = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
+                            Subcuentas(Indice_Subcuentas).EmpresaContable = Apunte.EmpresaContable
                             Exit Do
                         End If
                         Indice_Subcuentas = Indice_Subcuentas + 1
@@ -90,7 +88,7 @@ Module A3con
             If Apunte.TipoDeApunte = Apuntes.TiposDeApunte.IvaVentas Or Apunte.TipoDeApunte = Apuntes.TiposDeApunte.IvaCompras Then
                 Dim AsientoDeIva As New A3Con_RegistrosDeIva
                 With AsientoDeIva
-                    .CodigoEmpresa = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
+                    .CodigoEmpresa = Apunte.EmpresaContable
                     .FechaDelApunte = Apunte.FechaContable
                     .Cuenta = Apunte.Cuenta
                     .DescripcionCuenta = Apunte.TituloCuenta
@@ -133,7 +131,7 @@ Module A3con
                 If Apunte.TipoDeApunte = Apuntes.TiposDeApunte.IvaVentas Or Apunte.TipoDeApunte = Apuntes.TiposDeApunte.IvaCompras Then
                     Dim Asiento As New A3con_RegistrosAmpliacionFactura
                     With Asiento
-                        .CodigoEmpresa = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
+                        .CodigoEmpresa = Apunte.EmpresaContable
                         .FechaDelApunte = Apunte.FechaContable
                         ' Ticket and ticket-summary operations are marked "J", and every other
                         ' invoice gets a blank.
@@ -170,7 +168,7 @@ Module A3con
             If Apunte.TipoDeApunte = Apuntes.TiposDeApunte.Cobro Or Apunte.TipoDeApunte = Apuntes.TiposDeApunte.PagoCompras Then
                 Dim AsientoSinIva As New A3Con_RegistrosSinIva
                 With AsientoSinIva
-                    .CodigoEmpresa = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
+                    .CodigoEmpresa = Apunte.EmpresaContable
                     .FechaDelApunte = Apunte.FechaContable
                     .Cuenta = Apunte.Cuenta
                     .DescripcionCuenta = Apunte.TituloCuenta
@@ -200,7 +198,7 @@ Module A3con
 
                 Dim AsientoSinIva As New A3Con_RegistrosSinIva
                 With AsientoSinIva
-                    .CodigoEmpresa = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
+                    .CodigoEmpresa = Apunte.EmpresaContable
                     .FechaDelApunte = Apunte.FechaContable
                     .Cuenta = Apunte.Cuenta
                     .DescripcionCuenta = Apunte.TituloCuenta
@@ -346,8 +344,8 @@ Public Class A3con_RegistrosAmpliacionFactura
     End Property
 
     ''' <summary>
-    ''' Same layout as A3Con_RegistrosConIva.Importe, without taking the absolute value. Example:
-    ''' "250" gives "+0000000250.00".
+    ''' Same layout as A3Con_RegistrosConIva.Importe. Example: "250" gives "+0000000250.00" and
+    ''' "-12,1" gives "-0000000012.10".
     ''' </summary>
     Public WriteOnly Property ImporteEnMetalico() As String
         Set(ByVal value As String)
@@ -360,7 +358,7 @@ Public Class A3con_RegistrosAmpliacionFactura
             Else
                 Signo = "+"
             End If
-            Dim Redondeado As Double = Math.Round(CDbl(value), 2)
+            Dim Redondeado As Double = Math.Abs(Math.Round(CDbl(value), 2))
             Dim Cadena As String = Redondeado.ToString
             PosicionDelPunto = Cadena.IndexOf(",")
             If PosicionDelPunto > 0 Then
@@ -392,7 +390,7 @@ Public Class A3con_RegistrosAmpliacionFactura
     ''' </summary>
     Public Function Registro() As String
         Return _tipoDeFormato.PadRight(1) +
-            _codigoEmpresa.PadRight(5) +
+            _codigoEmpresa.PadLeft(5, "0") +
             _fechaDelApunte.PadRight(8) +
             _tipoDeRegistro.PadRight(1) +
             _reserva1 +
@@ -450,8 +448,7 @@ Public Class A3Con_RegistrosConIva
 
     Public WriteOnly Property CodigoEmpresa() As String
         Set(ByVal value As String)
-            ' Padded on the left with zeros, so "12" becomes "00012". The extension record pads
-            ' this field with spaces instead.
+            ' Padded on the left with zeros, so "12" becomes "00012", as in the extension record.
             _codigoEmpresa = value.PadLeft(5, "0")
         End Set
     End Property

@@ -149,7 +149,7 @@ Partial Public Class XmlA3con
                     Next
                     If IndiceFormaPago = -1 Then
                         Libreria.LineaLog("La tabla de formas de pago no se corresponde con la definida en el enlace para las ventas")
-                        posTpv = 1
+                        IndiceFormaPago = 1
                     End If
                     PaymentMethod(IndiceFormaPago).SumAmount += Importe
                     If PaymentMethod(IndiceFormaPago).Type = "Efectivo" Then
@@ -224,9 +224,9 @@ SaltarIVAs:
 
         'Reserva la longitud de las cuentas del array
         Dim Pos_VO As XmlA3con.Pos()
-        ' This holds one slot per VAT account plus one extra. It collects the per-rate totals
-        ' summed over all POS.
-        ReDim Pos_VO(ConfiguracionLocales(Local).NumeroDeCuentasDeIva)
+        ' This holds one slot per VAT account plus one extra, and at least the six slots the two
+        ' entries below read. It collects the per-rate totals summed over all POS.
+        ReDim Pos_VO(Math.Max(ConfiguracionLocales(Local).NumeroDeCuentasDeIva, 5))
 
         'Calcula el total de cada TPV 
         For TpvId_VO = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
@@ -247,8 +247,13 @@ SaltarIVAs:
         '->Cuenta el numero de cuentas IVA que han sido utilizadas...
         Dim Cuentas_Iva_VO As Integer = 0
         ' The extra slot from the ReDim is never filled, so it stays zero and is never counted.
+        ' The used slots are moved to the front in order, so slots 0 to Cuentas_Iva_VO - 1 hold
+        ' the used rates and the rest are empty.
         For ctaIva_VO = 0 To ConfiguracionLocales(Local).NumeroDeCuentasDeIva
             If Pos_VO(ctaIva_VO).BaseImponible <> 0 Then
+                Dim Usado As XmlA3con.Pos = Pos_VO(ctaIva_VO)
+                Pos_VO(ctaIva_VO) = Nothing
+                Pos_VO(Cuentas_Iva_VO) = Usado
                 Cuentas_Iva_VO += 1
             End If
         Next

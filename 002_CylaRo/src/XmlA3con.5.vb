@@ -111,6 +111,7 @@ Partial Public Class XmlA3con
                 ' Serie is required. GetNamedItem returns Nothing for a missing attribute, and
                 ' reading .Value then throws.
                 Serie = Registro.Attributes.GetNamedItem("Serie").Value
+                SerieAsiento = Serie
 
                 ' When DocumentType is missing, reading .Value throws and the type is looked up
                 ' from the series instead.
@@ -175,7 +176,7 @@ Partial Public Class XmlA3con
 
                     ' At this point IndiceAlmacen still holds the value left by the previous
                     ' invoice, or 0 for the first one.
-                    Array.Copy(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).FormasDePago, FormasDePagoAlmacen, Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).NumeroDeFormasDePago)
+                    Array.Copy(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).FormasDePago, FormasDePagoAlmacen, Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).FormasDePago.Length)
 
                     ListaAlbaranes = Registro.SelectNodes("IncomingDeliveryNotes/IncomingDeliveryNote")
 
@@ -336,7 +337,7 @@ Partial Public Class XmlA3con
                     ' The company-level VAT and payment tables are copied from the accounting
                     ' warehouse. The invoice-level totals below are summed into these copies.
                     Array.Copy(Declaraciones.ConfiguracionAlmacenes(AlmacenContable).CuentasDeIva, IvasEmpresa, Declaraciones.ConfiguracionAlmacenes(AlmacenContable).NumeroDeCuentasDeIva)
-                    Array.Copy(Declaraciones.ConfiguracionAlmacenes(AlmacenContable).FormasDePago, FormasDePagoEmpresa, Declaraciones.ConfiguracionAlmacenes(AlmacenContable).NumeroDeFormasDePago)
+                    Array.Copy(Declaraciones.ConfiguracionAlmacenes(AlmacenContable).FormasDePago, FormasDePagoEmpresa, Declaraciones.ConfiguracionAlmacenes(AlmacenContable).FormasDePago.Length)
 
                     Nodo = Registro.SelectSingleNode("Totals")
                     ImporteBaseFactura = CDec(Math.Round(CDbl(Nodo.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")), 2))
@@ -597,7 +598,7 @@ Partial Public Class XmlA3con
                     ' Each payment method with a name, a non-zero sum and a purchase account
                     ' produces a pair of lines. The payment account is credited and the supplier
                     ' is debited by the same amount, so each pair nets to zero within the entry.
-                    For IndiceForma As Integer = 0 To Declaraciones.ConfiguracionAlmacenes(AlmacenContable).NumeroDeFormasDePago - 1
+                    For IndiceForma As Integer = 0 To FormasDePagoEmpresa.Length - 1
                         If FormasDePagoEmpresa(IndiceForma).Name <> "" And Not (CDbl(FormasDePagoEmpresa(IndiceForma).SumAmount) = 0) And Not IsNothing(FormasDePagoEmpresa(IndiceForma).AccountForPurchase) Then
 
                             LineaPago += 1

@@ -184,7 +184,7 @@ Partial Public Class XmlA3con
                         Next
                         If paymentIndex = -1 Then
                             LineaLog("La tabla de formas de pago no se corresponde con la definida en el enlace para las ventas")
-                            posIndex = 1
+                            paymentIndex = 1
                         End If
 
                         'El importe lo cargamos ahora y luego lo sumamos para cada documento

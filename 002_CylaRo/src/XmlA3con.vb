@@ -238,7 +238,7 @@ Partial Public Class XmlA3con
 
                     If PaymentPosition = -1 Then
                         LineaLog("La tabla de formas de pago no se corresponde con la definida en el enlace para las ventas")
-                        PosSinError = 1
+                        PaymentPosition = 1
 
                     End If
 
