@@ -15,6 +15,9 @@ dotnet stubs/Smtp/bin/Smtp.dll 2525 tests/bin/correo > stubs/Smtp/bin/Smtp.log 2
 SUSTITUTOS="$SUSTITUTOS $!"
 trap 'kill $SUSTITUTOS' EXIT
 for i in $(seq 100); do grep -q Escuchando stubs/SqlServer/bin/SqlServer.log 2>/dev/null && break; sleep 0.2; done
+grep -q Escuchando stubs/SqlServer/bin/SqlServer.log || { cat stubs/SqlServer/bin/SqlServer.log; exit 1; }
 for i in $(seq 100); do (echo > /dev/tcp/127.0.0.1/2525) 2>/dev/null && break; sleep 0.2; done
+(echo > /dev/tcp/127.0.0.1/2525) 2>/dev/null || { cat stubs/Smtp/bin/Smtp.log; exit 1; }
 
-cd tests/bin && xvfb-run -a mono xunit.console.exe Tests.dll -noappdomain
+# Un mensaje (MsgBox) que nadie cierra pararía las pruebas: se cortan a los 20 minutos.
+cd tests/bin && timeout 1200 xvfb-run -a mono xunit.console.exe Tests.dll -noappdomain
