@@ -3,7 +3,7 @@
 Public Class AccesoSqlTests
 
     ' Escribe en una carpeta temporal, que pasa a ser RutaAis, un hibernate.cfg.xml que apunta a esa base del sustituto.
-    Private Shared Sub ApuntaA(baseDeDatos As String)
+    Friend Shared Sub ApuntaA(baseDeDatos As String)
         Dim carpeta As String = Path.Combine(Path.GetTempPath(), "AccesoSqlTests")
         Directory.CreateDirectory(carpeta)
         File.WriteAllText(Path.Combine(carpeta, "hibernate.cfg.xml"),

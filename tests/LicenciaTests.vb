@@ -3,17 +3,6 @@
 <Collection("Global")>
 Public Class LicenciaTests
 
-    ' Escribe en una carpeta temporal, que pasa a ser RutaAis, un hibernate.cfg.xml que apunta a esa base del sustituto.
-    Private Shared Sub ApuntaA(baseDeDatos As String)
-        Dim carpeta As String = Path.Combine(Path.GetTempPath(), "LicenciaTests")
-        Directory.CreateDirectory(carpeta)
-        File.WriteAllText(Path.Combine(carpeta, "hibernate.cfg.xml"),
-            "<hibernate-configuration xmlns=""urn:nhibernate-configuration-2.2""><session-factory>" &
-            "<property name=""connection.connection_string"">Server=127.0.0.1,14330;Database=" & baseDeDatos &
-            ";User Id=sa;Password=x</property></session-factory></hibernate-configuration>")
-        MySettings.RutaAis = carpeta
-    End Sub
-
     <Fact>
     Public Sub GetUniqueID_DaLosMismos32DigitosHexEnDosLlamadas()
         Dim id As String = HuellaDigital.GetUniqueID()
@@ -23,7 +12,7 @@ Public Class LicenciaTests
 
     <Fact>
     Public Sub VerificaLicencia_SinFicheroYPrimerTicketDeHaceMasDe30Dias_NoExisteElFichero()
-        ApuntaA("Agora")
+        AccesoSqlTests.ApuntaA("Agora")
 
         Assert.Equal(ControlLicencia.NoExisteElFichero, VerificaLicencia())
         Assert.Equal(FormateaCadena(HuellaDigital.GetUniqueID()), HuellaCalculada)
@@ -31,7 +20,7 @@ Public Class LicenciaTests
 
     <Fact>
     Public Sub VerificaLicencia_SinFicheroYPrimerTicketDentroDe30Dias_ModoDemo()
-        ApuntaA("LicenciaDemo")
+        AccesoSqlTests.ApuntaA("LicenciaDemo")
         Assert.True(ConectaSqlServer())
         For Each sentencia In {"DELETE FROM Ticket", "INSERT INTO Ticket (BusinessDay) VALUES (@dia)"}
             Dim comando As Data.SqlClient.SqlCommand = myConn.CreateCommand()
