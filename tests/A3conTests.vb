@@ -12,7 +12,7 @@ Public Class A3conTests
                                    Optional ivasExtra As String = "") As String()
         Dim carpeta As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(carpeta)
-        File.WriteAllText(Path.Combine(carpeta, "garnonor.xml"), File.ReadAllText(Path.Combine(Datos, "garnonor.xml")).Replace("</Vats>", ivasExtra & "</Vats>"))
+        File.WriteAllText(Path.Combine(carpeta, "garnonor.xml"), File.ReadAllText(DiaDeEjemplo.MaestroDeEjemplo).Replace("</Vats>", ivasExtra & "</Vats>"))
         Dim texto As String = File.ReadAllText(Path.Combine(Datos, dia))
         File.WriteAllText(Path.Combine(carpeta, "2024-03-05.xml"), If(cambiaDia Is Nothing, texto, cambiaDia(texto)))
 

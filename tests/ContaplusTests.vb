@@ -34,6 +34,9 @@ End Class
 ' Preparación y comprobaciones compartidas por las pruebas de Contaplus y SaecData.
 Friend Module DiaDeEjemplo
 
+    ' El maestro de ejemplo del sustituto del punto de venta (stubs/Agora), el que escribe ais.exe --export-master.
+    Friend ReadOnly MaestroDeEjemplo As String = Path.Combine(Path.GetDirectoryName(GetType(DiaDeEjemplo).Assembly.Location), "..", "..", "stubs", "Agora", "Datos", "Maestro.xml")
+
     ' Copia el maestro y el día 2024-03-05 a una carpeta de trabajo temporal (así no se llama a ais.exe),
     ' carga los datos generales y las cuentas, y fija lo que la licencia permitiría.
     Friend Function Prepara(Aplicacion As AplicacionContable, Optional ModoSociedad As Modo = Modo.SociedadUnica,
@@ -41,7 +44,7 @@ Friend Module DiaDeEjemplo
         Dim datos As String = Path.Combine(Path.GetDirectoryName(GetType(DiaDeEjemplo).Assembly.Location), "..", "Datos", "contaplus")
         Dim carpeta As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(carpeta)
-        File.Copy(Path.Combine(datos, "garnonor.xml"), Path.Combine(carpeta, "garnonor.xml"))
+        File.Copy(MaestroDeEjemplo, Path.Combine(carpeta, "garnonor.xml"))
         File.Copy(Path.Combine(datos, "2024-03-05.xml"), Path.Combine(carpeta, "2024-03-05.xml"))
         MySettings = New Configuracion With {.CarpetaDeTrabajo = carpeta, .AplicacionContable = Aplicacion, .ModoSociedad = ModoSociedad}
         NumeroDeEmpresas = Empresas

@@ -9,7 +9,7 @@ Public Class ContasolTests
     Private Shared Function Procesa(maestro As String, cuentas As String, dia As String, multiples As Boolean) As String
         Dim carpeta As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(carpeta)
-        File.Copy(Path.Combine(Datos, maestro), Path.Combine(carpeta, "garnonor.xml"))
+        File.Copy(maestro, Path.Combine(carpeta, "garnonor.xml"))
         File.Copy(Path.Combine(Datos, dia), Path.Combine(carpeta, "2024-03-05.xml"))
         MySettings = New Configuracion With {.AplicacionContable = AplicacionContable.Contasol, .CarpetaDeTrabajo = carpeta,
             .ModoSociedad = If(multiples, Modo.MultiplesSociedades, Modo.SociedadUnica)}
@@ -51,7 +51,7 @@ Public Class ContasolTests
 
     <Fact>
     Public Sub ProcesaFechas_EscribeLosSeisLibrosYCadaAsientoCuadra()
-        Dim carpeta As String = Procesa("maestro.xml", "cuentas.xml", "dia.xml", False)
+        Dim carpeta As String = Procesa(DiaDeEjemplo.MaestroDeEjemplo, "cuentas.xml", "dia.xml", False)
 
         For Each libro In {"Ivr", "Ivs", "Apu", "Mae", "Cli", "Pro"}
             Assert.NotEmpty(LeeHoja(Path.Combine(carpeta, libro & ".xlsx")))
@@ -68,7 +68,7 @@ Public Class ContasolTests
     Public Sub ProcesaFechas_VariasEmpresas_ExportaLasComprasDelSegundoAlmacenYConRedondeo()
         ' E0: el local y el segundo almacén (libro 1); E1: el primer almacén (libro 2). La compra 2
         ' lleva un IVA del 10 % que no tiene cuenta, así que su importe va a una línea de redondeo.
-        Dim carpeta As String = Procesa("maestro2.xml", "cuentas2.xml", "dia2.xml", True)
+        Dim carpeta As String = Procesa(Path.Combine(Datos, "maestro2.xml"), "cuentas2.xml", "dia2.xml", True)
 
         ' Código, libro y factura de cada registro de IVA.
         Dim Registros = Function(empresa As String, libro As String) LeeHoja(Path.Combine(carpeta, empresa, libro & ".xlsx")).Select(Function(f) f(0) & " " & f(1) & " " & f(4))
