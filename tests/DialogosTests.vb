@@ -56,10 +56,10 @@ Public Class DialogosTests
         Next
     End Sub
 
-    ' Pulsa un control como lo haría el usuario (pasa por su cláusula Handles).
-    Private Shared Sub Pulsa(formulario As System.Windows.Forms.Form, nombre As String)
+    ' Pulsa un control como lo haría el usuario, o le lanza otro evento (pasa por su cláusula Handles).
+    Private Shared Sub Pulsa(formulario As System.Windows.Forms.Form, nombre As String, Optional evento As String = "OnClick")
         Dim control = formulario.Controls.Find(nombre, True)(0)
-        GetType(System.Windows.Forms.Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, {EventArgs.Empty})
+        GetType(System.Windows.Forms.Control).GetMethod(evento, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, {EventArgs.Empty})
     End Sub
 
     <Fact>
@@ -83,13 +83,22 @@ Public Class DialogosTests
     End Sub
 
     <Fact>
-    Public Sub DatosEmpresa_CargaYGuardaConservanElLibroDeIva()
+    Public Sub DatosEmpresa_CargaYGuardaConservanElLibroDeIvaYElCodigoAlEntrarEnSuCasilla()
         Prepara()
         Dim fichero As String = Path.Combine(System.Windows.Forms.Application.StartupPath, "Garnonor.config.xml")
-        Using formulario As New Global.Ixlebex.frmDatosEmpresa With {.Empresa = 0}
-            formulario.Show()
-            Pulsa(formulario, "label_Salir")
-        End Using
+        ' La casilla del código toma su máscara al recibir el foco: "00000" para A3con, "AAAAA" para las demás.
+        For Each aplicacion In {AplicacionContable.A3con, AplicacionContable.Contaplus}
+            MySettings.AplicacionContable = aplicacion
+            ConfiguracionEmpresas(0).IdEmpresa = "00012"
+            Using formulario As New Global.Ixlebex.frmDatosEmpresa With {.Empresa = 0}
+                formulario.Show()
+                Pulsa(formulario, "tbCodigoEmpresa", "OnGotFocus")
+                ' Antes de Salir: sin código, Salir abriría un mensaje que nadie cierra.
+                Assert.Equal("00012", formulario.Controls.Find("tbCodigoEmpresa", True)(0).Text)
+                Pulsa(formulario, "label_Salir")
+            End Using
+            Assert.Equal("00012", ConfiguracionEmpresas(0).IdEmpresa)
+        Next
         Assert.Equal(4, ConfiguracionEmpresas(0).LibroDeIva)
 
         ReDim ConfiguracionEmpresas(999)
@@ -100,7 +109,21 @@ Public Class DialogosTests
     End Sub
 
     <Fact>
-    Public Sub CuentasLocal_CargaYGuardaConservanRecalcularIvaDepartamentoYCuentaGenerica()
+    Public Sub Aplicaciones_ElCodigoDeEmpresaSeConservaAlEntrarEnSuCasilla()
+        Prepara()
+        MySettings.CodigoEmpresaUnico = "00012"
+        For Each aplicacion In {AplicacionContable.A3con, AplicacionContable.Contaplus}
+            MySettings.AplicacionContable = aplicacion
+            Using formulario As New Global.Ixlebex.frmAplicaciones
+                formulario.Show()
+                Pulsa(formulario, "tbCodigoEmpresa", "OnGotFocus")
+                Assert.Equal("00012", formulario.Controls.Find("tbCodigoEmpresa", True)(0).Text)
+            End Using
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub CuentasLocal_CargaYGuardaConservanRecalcularIvaDepartamentoCuentaGenericaYTicketsIndividuales()
         Prepara()
         ConfiguracionLocales(0).RecalcularIva = False
         Using formulario As New Global.Ixlebex.frmCuentasLocal With {.local = 0}
@@ -112,6 +135,18 @@ Public Class DialogosTests
         Assert.False(ConfiguracionLocales(0).RecalcularIva)
         Assert.Equal("001,000002", ConfiguracionLocales(0).DepartamentoProyecto)
         Assert.Equal("43000099", ConfiguracionLocales(0).CuentaGenerica)
+        Assert.False(ConfiguracionLocales(0).TicketsAgrupados)
+    End Sub
+
+    <Fact>
+    Public Sub CuentasLocal_ReiniciarDatosVuelveATicketsAgrupados()
+        Prepara()
+        Using formulario As New Global.Ixlebex.frmCuentasLocal With {.local = 0}
+            formulario.Show()
+            formulario.ReiniciaDatos()
+            Pulsa(formulario, "label_Salir")
+        End Using
+        Assert.True(ConfiguracionLocales(0).TicketsAgrupados)
     End Sub
 
     <Fact>

@@ -81,7 +81,7 @@ Public Class Ixlebex
                     Me.Close()
                     End
                 End If
-                If Not LeeConfiguracionDeCuentas(System.Windows.Forms.Application.StartupPath & "\Garnonor.accounts.xml") Then
+                If Not LeeConfiguracionDeCuentas(fichero) Then
                     frmLocales.ShowDialog()
                 End If
             ElseIf EstadoDeError = Errores.FicheroConfigDañado Then

@@ -225,10 +225,13 @@ Public Class frmAplicaciones
     ''' "AAAAA" needs five letters or digits.
     ''' </summary>
     Private Sub tbCodigoEmpresa_GotFocus(sender As Object, e As EventArgs) Handles tbCodigoEmpresa.GotFocus
+        ' Bajo Mono asignar Mask borra el texto: se repone el código que había.
+        Dim Codigo As String = tbCodigoEmpresa.Text
         If rbA3con.Checked Then
             tbCodigoEmpresa.Mask = "00000"
         Else
             tbCodigoEmpresa.Mask = "AAAAA"
         End If
+        tbCodigoEmpresa.Text = Codigo
     End Sub
 End Class

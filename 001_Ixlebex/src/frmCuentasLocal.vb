@@ -44,8 +44,8 @@ Public Class frmCuentasLocal
             rbCuentaIndividualClientes.Enabled = False
             mtbPrefijoClientes.Enabled = False
         End If
-        ' Loading TicketsAgrupados = False unchecks Agrupados without checking Individual, leaving
-        ' both clear. This line then falls back to Agrupados.
+        ' Loading checks Agrupados or Individual as TicketsAgrupados says. Only when neither is
+        ' checked does this line fall back to Agrupados.
         If rbTicketsAgrupados.Checked = False And rbTicketsIndividual.Checked = False Then rbTicketsAgrupados.Checked = True
         ' In Agencia mode the company cannot be changed here.
         If MySettings.ModoSociedad = Modo.SociedadUnica Then
@@ -205,7 +205,7 @@ Public Class frmCuentasLocal
             End If
         Next
         ' A reset also switches tickets back to grouped, and TraspasarVentas was forced on above.
-        rbTicketsAgrupados.Checked = True
+        ConfiguracionLocales(local).TicketsAgrupados = True
     End Sub
 
 
@@ -253,6 +253,7 @@ Public Class frmCuentasLocal
         tbDepartamento.Text = ConfiguracionLocales(local).DepartamentoProyecto & ""
         cbVentas.Checked = ConfiguracionLocales(local).TraspasarVentas
         rbTicketsAgrupados.Checked = ConfiguracionLocales(local).TicketsAgrupados
+        rbTicketsIndividual.Checked = Not ConfiguracionLocales(local).TicketsAgrupados
         ' Formas de pago
         Dim fila, filaIva, filatpv As Integer
 

@@ -370,15 +370,19 @@ Public Class frmDatosEmpresa
     ''' masked until the user clicks into it.
     ''' </summary>
     Private Sub tbCodigoEmpresa_GotFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tbCodigoEmpresa.GotFocus
+        ' Bajo Mono asignar Mask borra el texto: se repone el código que había.
+        Dim Codigo As String = tbCodigoEmpresa.Text
 
         ' For A3con the code is exactly five digits, for example 00012. For the other applications
         ' it is five letters or digits.
         If MySettings.AplicacionContable = AplicacionContable.A3con Then
             tbCodigoEmpresa.Mask = "00000"
+            tbCodigoEmpresa.Text = Codigo
             Return
         End If
 
         tbCodigoEmpresa.Mask = "AAAAA"
+        tbCodigoEmpresa.Text = Codigo
 
     End Sub
 
