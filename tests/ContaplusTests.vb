@@ -29,6 +29,37 @@ Public Class ContaplusTests
         Directory.Delete(carpeta, True)
     End Sub
 
+    <Fact>
+    Public Sub ProcesaFechas_LocalConDepartamentoYProyecto_LasComprasNoLosHeredan()
+        Dim carpeta As String = DiaDeEjemplo.Prepara(AplicacionContable.Contaplus)
+        ConfiguracionLocales(0).DepartamentoProyecto = "10,OBRA"
+
+        ProcesaFechas(#2024-03-05#, #2024-03-05#)
+
+        ' Departamento y proyecto (campos 13 y 14): los del local en sus ventas, vacíos en la compra (P, campo 58).
+        Dim diario = DiaDeEjemplo.CompruebaFicheros(Path.Combine(carpeta, "Diario.csv"), Path.Combine(carpeta, "Subcuentas.csv"))
+        Assert.Contains(diario, Function(f) f(12) = "10" And f(13) = "OBRA")
+        Assert.All(diario.Where(Function(f) f(57) = "P"), Sub(f) Assert.Equal({"", ""}, {f(12), f(13)}))
+        Assert.Contains(diario, Function(f) f(57) = "P")
+        Directory.Delete(carpeta, True)
+    End Sub
+
+    <Fact>
+    Public Sub ProcesaFechas_IvaConDecimales_SubcuentaConElTipoConPunto()
+        Dim carpeta As String = DiaDeEjemplo.Prepara(AplicacionContable.Contaplus)
+        ' El tipo reducido pasa a ser del 10,5 %.
+        ConfiguracionLocales(0).CuentasDeIva(1).Type = "10,5"
+        Dim dia As String = Path.Combine(carpeta, "2024-03-05.xml")
+        File.WriteAllText(dia, File.ReadAllText(dia).Replace("VatRate=""0.10""", "VatRate=""0.105"""))
+
+        ProcesaFechas(#2024-03-05#, #2024-03-05#)
+
+        ' El tipo de IVA de la subcuenta (campo 18) lleva el punto decimal, como el del diario (campo 10).
+        Dim subcuentas = File.ReadAllLines(Path.Combine(carpeta, "Subcuentas.csv")).Select(Function(l) l.Split(";"c))
+        Assert.Equal("10.5", subcuentas.Single(Function(f) f(0) = "47700010")(17))
+        Directory.Delete(carpeta, True)
+    End Sub
+
 End Class
 
 ' Preparación y comprobaciones compartidas por las pruebas de Contaplus y SaecData.

@@ -27,4 +27,19 @@ Public Class SaecDataTests
         Directory.Delete(carpeta, True)
     End Sub
 
+    <Fact>
+    Public Sub ProcesaFechas_LocalConDepartamentoYProyecto_LasComprasNoLosHeredan()
+        Dim carpeta As String = DiaDeEjemplo.Prepara(AplicacionContable.SaecData)
+        ConfiguracionLocales(0).DepartamentoProyecto = "10,OBRA"
+
+        ProcesaFechas(#2024-03-05#, #2024-03-05#)
+
+        ' Departamento y proyecto (campos 13 y 14): los del local en sus ventas, vacíos en la compra (P, campo 57).
+        Dim diario = DiaDeEjemplo.CompruebaFicheros(Path.Combine(carpeta, "Diario.csv"), Path.Combine(carpeta, "Subcuentas.csv"))
+        Assert.Contains(diario, Function(f) f(12) = "10" And f(13) = "OBRA")
+        Assert.All(diario.Where(Function(f) f(56) = "P"), Sub(f) Assert.Equal({"", ""}, {f(12), f(13)}))
+        Assert.Contains(diario, Function(f) f(56) = "P")
+        Directory.Delete(carpeta, True)
+    End Sub
+
 End Class

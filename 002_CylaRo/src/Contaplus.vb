@@ -49,7 +49,7 @@ Module Contaplus
                 Sb += ";" '15
                 Sb += ";FALSE" '16
                 Sb += ";" '17
-                Sb += ";" & Subcuentas(i).TipoDeIva.Replace(",", "") '18
+                Sb += ";" & Subcuentas(i).TipoDeIva.Replace(",", ".") '18
                 Sb += ";0.00" '19
                 Sb += ";" '20
                 Sb += ";" & Subcuentas(i).Email.ToLower.Replace(",", "").Replace(";", "") '21
@@ -97,8 +97,8 @@ Module Contaplus
                 ' Asientos holds the entries of every company. Only those of this company are
                 ' written.
                 If ApunteActual.EmpresaContable = EmpresaContable Then
-                    ' When DepartamentoProyecto is Nothing, Departamento and Proyecto keep the
-                    ' values from the previous entry. A comma at position 0, or no comma at all,
+                    ' Sin DepartamentoProyecto, Departamento y Proyecto van vacíos.
+                    ' A comma at position 0, or no comma at all,
                     ' gives two empty fields. For example, "10,OBRA" splits into "10" and "OBRA".
                     ' Any later commas stay in Proyecto.
                     If Not IsNothing(ApunteActual.DepartamentoProyecto) Then
@@ -110,6 +110,9 @@ Module Contaplus
                             Departamento = ""
                             Proyecto = ""
                         End If
+                    Else
+                        Departamento = ""
+                        Proyecto = ""
                     End If
                     Sb = ApunteActual.NumeroDeAsiento & ";" '1 Asiento
                     Sb += ApunteActual.FechaContable & ";" '2 Fecha contable
@@ -415,7 +418,7 @@ Module Contaplus
             Catch ex As Exception
                 ' An exception ends the handling of this entry. A line already printed stays in
                 ' the file. The account is not recorded, and the counters do not move.
-                Stop
+                Errores_Log(ex.ToString)
             End Try
         Next
         FileClose(1)

@@ -80,6 +80,9 @@ Module Sage50
                         Departamento = ""
                         Proyecto = ""
                     End If
+                Else
+                    Departamento = ""
+                    Proyecto = ""
                 End If
 
                 Registro = Apunte.NumeroDeAsiento & ";"

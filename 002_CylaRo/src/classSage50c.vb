@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Builds one fixed-width import line. Each setter pads its value to the field width, text
 ''' left-aligned with PadRight and amounts right-aligned with PadLeft. Padding never shortens, so a
-''' value longer than its width pushes every later field out of position.
+''' value longer than its width pushes every later field out of position. Concepto sí se corta a
+''' sus 25 caracteres.
 ''' </summary>
 Public Class classSage50c
     'Registro para Ventas, compras, gastos e ingresos
@@ -85,7 +86,7 @@ Public Class classSage50c
     End Property
     Public WriteOnly Property Concepto() As String
         Set(ByVal value As String)
-            _concepto = value.PadRight(25)
+            _concepto = value.PadRight(25).Substring(0, 25)
         End Set
     End Property
     Public WriteOnly Property PtaHaber() As String
