@@ -80,4 +80,44 @@ Public Class ContasolTests
         Directory.Delete(carpeta, True)
     End Sub
 
+    <Fact>
+    Public Sub ProcesaFechas_Devoluciones_FechaDeLaFacturaRectificadaComoLasDemas()
+        Dim carpeta As String = Procesa(DiaDeEjemplo.MaestroDeEjemplo, "cuentas.xml", "dia.xml", False)
+
+        ' En Ivr.xlsx la fecha de la factura rectificada (Z) se escribe como la fecha (C): dd/MM/yyyy.
+        Dim rectificativas = LeeHoja(Path.Combine(carpeta, "Ivr.xlsx")).Where(Function(f) f(24) <> "").ToList()
+        Assert.NotEmpty(rectificativas)
+        Assert.All(rectificativas, Sub(f) Assert.Equal(f(2), f(25)))
+        Directory.Delete(carpeta, True)
+    End Sub
+
+    <Fact>
+    Public Sub ProcesaFechas_OchentaClientesYProveedoresMas_TodasLasCuentasEnMaeCliYPro()
+        ' El día de ejemplo con 80 facturas y 80 compras más, cada una de un cliente o proveedor
+        ' distinto (Id 101 a 180).
+        Dim dia As New XmlDocument
+        dia.Load(Path.Combine(Datos, "dia.xml"))
+        For Each documento In {"//Invoice[@DocumentType='StandardInvoice']/Customer", "//PurchaseInvoice/Supplier"}
+            Dim tercero = CType(dia.SelectSingleNode(documento), XmlElement)
+            For n = 2 To 81
+                Dim copia = CType(tercero.ParentNode.CloneNode(True), XmlElement)
+                copia.SetAttribute("Number", n)
+                CType(copia.SelectSingleNode(tercero.Name), XmlElement).SetAttribute("Id", 99 + n)
+                tercero.ParentNode.ParentNode.AppendChild(copia)
+            Next
+        Next
+        Dim fichero As String = Path.GetTempFileName()
+        dia.Save(fichero)
+        Dim carpeta As String = Procesa(DiaDeEjemplo.MaestroDeEjemplo, "cuentas.xml", fichero, False)
+
+        ' Cada cuenta de Apu.xlsx (E) está en Mae.xlsx (A); en Cli.xlsx, Contados, el cliente 25 y
+        ' los 80 nuevos; en Pro.xlsx, el proveedor 7 y los 80 nuevos.
+        Dim cuentas = LeeHoja(Path.Combine(carpeta, "Mae.xlsx")).Select(Function(f) f(0))
+        Assert.Empty(LeeHoja(Path.Combine(carpeta, "Apu.xlsx")).Select(Function(f) f(4)).Distinct().Except(cuentas))
+        Assert.Equal(82, LeeHoja(Path.Combine(carpeta, "Cli.xlsx")).Count)
+        Assert.Equal(81, LeeHoja(Path.Combine(carpeta, "Pro.xlsx")).Count)
+        File.Delete(fichero)
+        Directory.Delete(carpeta, True)
+    End Sub
+
 End Class

@@ -175,8 +175,8 @@ Module Contasol
 
         Dim i As Integer = 0
         Do
-            ' Stops at the first empty Id or after 70 entries, the same range ExportaAsientos
-            ' fills.
+            ' Se para en el primer Id vacío o tras las 1000 entradas, las mismas que llena
+            ' ExportaAsientos.
             If Subcuentas(i).Id = "" Then Exit Do
             ' Customers only: type 0 with a fiscal name. Accounts without a fiscal name are left
             ' out of the customer file.
@@ -235,7 +235,7 @@ Module Contasol
 
             'Siguiente subcuenta
             i += 1
-        Loop Until i > 69
+        Loop Until i > 999
 
         'Volcamos los datos en la hoja
         HojaExcel.ImportDataTable("A1", TblClientes, False)
@@ -381,7 +381,7 @@ Module Contasol
 
             'Siguiente subcuenta
             i += 1
-        Loop Until i > 69
+        Loop Until i > 999
 
         'Volcamos los datos en la hoja
         HojaExcel.ImportDataTable("A1", tblProveedores, False)
@@ -515,8 +515,8 @@ Module Contasol
                 Do
                     ' Records each account used by the entries in Subcuentas, which the ledger,
                     ' customer and supplier exports read. It reuses the slot whose Id matches, or
-                    ' takes the first empty one. Only the first 70 slots are searched, so accounts
-                    ' beyond that are not recorded. Lines are only ever added here, never removed.
+                    ' takes the first empty one. Busca en las 1000 entradas de Subcuentas.
+                    ' Lines are only ever added here, never removed.
                     If Subcuentas(j).Id = Apunte.Cuenta Then Exit Do
                     If Subcuentas(j).Id = "" Then
                         Subcuentas(j).Id = Apunte.Cuenta
@@ -547,7 +547,7 @@ Module Contasol
                         Exit Do
                     End If
                     j += 1
-                Loop Until j > 69
+                Loop Until j > 999
 
                 ' Counts only the lines of this company that were written.
                 Contador += 1
@@ -1074,7 +1074,7 @@ Module Contasol
                     ' its total.
                     If Apunte.TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaRectificativa Or Apunte.TipoDeOperacion = Apuntes.TiposDeOperacion.ResumenDeRectificativas Then
                         Nuevafila("FacturaRectificada") = Apunte.Documento
-                        Nuevafila("FechaFacturaRectificativa") = Apunte.FechaContable.Substring(6, 2) & " / " & Apunte.FechaContable.Substring(4, 2) & " / " & Apunte.FechaContable.Substring(0, 4)
+                        Nuevafila("FechaFacturaRectificativa") = Apunte.FechaContable.Substring(6, 2) & "/" & Apunte.FechaContable.Substring(4, 2) & "/" & Apunte.FechaContable.Substring(0, 4)
                         Nuevafila("TotalFacturaRectificativa") = Apunte.ImporteHaber
                     End If
                     Nuevafila("PorcentajeDeRetencion") = 0    'PorcentajeDeRetencion
