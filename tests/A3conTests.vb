@@ -94,4 +94,28 @@ Public Class A3conTests
         Assert.Equal(Genera(agrupar), Genera(agrupar, cambiaDia:=desconocida))
     End Sub
 
+    ' El registro de ampliación (tipo 4) marca el cobro en efectivo (columna 273) y lleva el importe
+    ' en efectivo de su documento, o de todo el resumen si los tickets van agrupados. Un documento
+    ' sin cobros no es efectivo aunque el anterior lo fuera; la compra C1/7 tiene dos albaranes.
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub CobrosEnEfectivo_MarcaEImporteEnLaAmpliacion(agrupar As Boolean)
+        Dim ventas As String() = If(agrupar, {"S+0000000033.00", "S-0000000024.20"},
+            {"S+0000000011.00", "S+0000000022.00", "N+0000000000.00", "S-0000000012.10", "S-0000000012.10", "N+0000000000.00"})
+        Dim resto As String() = {"S+0000000121.00", "N+0000000000.00", "S-0000000121.00", "N+0000000000.00", "S+0000000060.50", "N+0000000000.00"}
+
+        Assert.Equal(ventas.Concat(resto), Genera(agrupar, "efectivo.xml").Where(Function(r) r(14) = "4"c).Select(Function(r) r.Substring(273, 15)))
+    End Sub
+
+    ' Una forma de pago de compras que no está en el almacén se anota en la posición 1 (la
+    ' tarjeta), como en las ventas, en lugar de parar la generación.
+    <Fact>
+    Public Sub FormaDePagoDesconocidaEnCompras_SeAnotaEnLaPosicion1()
+        Dim desconocida As Func(Of String, String) =
+            Function(t) t.Substring(0, t.IndexOf("<PurchaseInvoices>")) & t.Substring(t.IndexOf("<PurchaseInvoices>")).Replace("MethodId=""2""", "MethodId=""9""")
+
+        Assert.Equal(Genera(False), Genera(False, cambiaDia:=desconocida))
+    End Sub
+
 End Class

@@ -199,10 +199,10 @@ Partial Public Class XmlA3con
                     End If
 
                     If cliente.AccountCode <> "" Then
-                        ' A supplied code is kept only if Val gives a nonzero number and the text
-                        ' contains "43" anywhere. Otherwise the account is built from the store
-                        ' prefix, the plan's digit count and the customer Id.
-                        If Val(cliente.AccountCode) = 0 Or Not cliente.AccountCode.Contains("43") Then
+                        ' El código recibido se conserva sólo si Val da un número distinto de cero
+                        ' y empieza por "43". Si no, la cuenta se hace con el prefijo del local, los
+                        ' dígitos del plan y el Id del cliente.
+                        If Val(cliente.AccountCode) = 0 Or Not cliente.AccountCode.StartsWith("43") Then
 
 
                             Importe2 = Val(ConfiguracionLocales(Local).PrefijoCuentaClientes)
@@ -255,6 +255,8 @@ Partial Public Class XmlA3con
 
 
             ImporteEnMEtalico = 0
+            EnMetalico = False
+            IndicePuesto = 0
             NumLineasFormasDePagoNoCero = 0
             NumLineasFormasDePago = 0
 
@@ -321,12 +323,12 @@ Partial Public Class XmlA3con
             Next
 
 
-            ' Any non-cash payment clears the cash flag. It is set only when there are at least
-            ' two cash lines and no other kind.
+            ' Un cobro que no es en efectivo quita la marca; sólo cobros en efectivo la ponen.
+            ' Sin cobros queda en False.
             If NumLineasFormasDePago > 0 Then
                 EnMetalico = False
             Else
-                If NumLineasFormasDePagoNoCero > 1 Then
+                If NumLineasFormasDePagoNoCero > 0 Then
                     EnMetalico = True
 
                 End If
@@ -407,10 +409,10 @@ Partial Public Class XmlA3con
 
             'Conatdor de MedioDePagos
             NumeroLineasPagoCaja = 0
-            ' This counts every method with a nonzero sum, including methods skipped below for an
-            ' empty name or account. It becomes the total in each payment line's "n of total".
+            ' Cuenta las formas de pago con nombre, cuenta e importe, las que llevan líneas de
+            ' cobro abajo. Es el total de "n de total" en cada línea de cobro.
             For j = 0 To ConfiguracionLocales(Local).CountPaymentMethod
-                If Not Tpv(j).SumAmount = 0 Then
+                If Tpv(j).Name <> "" And Not Tpv(j).SumAmount = 0 And Tpv(j).Account <> "" Then
                     NumeroLineasPagoCaja += 1
                 End If
             Next

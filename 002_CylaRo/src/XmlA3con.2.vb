@@ -144,12 +144,11 @@ Partial Public Class XmlA3con
                             End If
 
                             If Cliente.AccountCode <> "" Then
-                                ' A customer's own code is kept only if it is numeric and
-                                ' non-zero and contains "43". For example, "430000012" is
-                                ' kept, while "ABC" or "5720001" is replaced by a code built
-                                ' from the customer prefix, the chart digit count and the
-                                ' customer Id.
-                                If (Val(Cliente.AccountCode) = 0 Or Not Cliente.AccountCode.Contains("43")) Then
+                                ' El código del cliente se conserva sólo si es numérico,
+                                ' distinto de cero y empieza por "43": "430000012" se conserva;
+                                ' "ABC" o "5720043" se cambian por una cuenta hecha con el
+                                ' prefijo de clientes, los dígitos del plan y el Id del cliente.
+                                If (Val(Cliente.AccountCode) = 0 Or Not Cliente.AccountCode.StartsWith("43")) Then
                                     NumeroDeCuenta = Val(ConfiguracionLocales(Local).PrefijoCuentaClientes)
                                     Dim AccountLength As Integer = NumeroDeCuenta.ToString().Length
                                     CuentaBase = GeneraCuentaContable(ConfiguracionLocales(Local).IdLocal, ConfiguracionLocales(Local).PrefijoCuentaClientes, ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, Cliente.Id)
@@ -185,6 +184,8 @@ Partial Public Class XmlA3con
                     'Carga de los totales de Pagos
 
                     ImporteEnMEtalico = 0
+                    EnMetalico = False
+                    NumeroDePos = 0
 
                     ContadorEfectivo = 0
                     ContadorOtrosPagos = 0
@@ -235,12 +236,11 @@ Partial Public Class XmlA3con
                     Next
 
 NoHayPagos:
-                    ' Any non-cash payment clears the flag, and more than one cash payment
-                    ' sets it. With exactly one cash payment, or none at all, the class-level
-                    ' flag keeps the value it had from an earlier invoice or call.
+                    ' Un cobro que no es en efectivo lo quita; sólo cobros en efectivo lo
+                    ' ponen. Sin cobros queda en False.
                     If ContadorOtrosPagos > 0 Then
                         EnMetalico = False
-                    ElseIf ContadorEfectivo > 1 Then
+                    ElseIf ContadorEfectivo > 0 Then
                         EnMetalico = True
                     End If
                     'Carga lineas 
@@ -273,9 +273,8 @@ NoHayPagos:
                                 LineaLog("La tabla de Ivas no se corresponde con la definida en el enlace")
                                 NumeroDeIva = 1
                             End If
-                            ' Every tax line of the refund goes to the till of the last
-                            ' payment read in the loop above. If the refund has no payments,
-                            ' NumeroDePos keeps its value from the previous invoice.
+                            ' Todos los impuestos del abono van al TPV del último cobro leído
+                            ' arriba. Sin cobros, NumeroDePos se queda en 0.
                             ElPos(NumeroDePos, NumeroDeIva).BaseImponible += Base
                             ElPos(NumeroDePos, NumeroDeIva).TotalImporte += ImporteLinea
                             ElPos(NumeroDePos, NumeroDeIva).CuotaDeIva += Cuota
@@ -308,10 +307,10 @@ NoHayPagos:
                         Next
                     Next
                     ContadorFormasDePago = 0
-                    ' This counts methods with a non-zero sum and becomes NumeroLineasPago on
-                    ' every payment line.
+                    ' Cuenta las formas de pago con nombre, cuenta e importe, como las líneas
+                    ' de cobro de abajo; es el NumeroLineasPago de cada línea de cobro.
                     For k = 0 To ConfiguracionLocales(Local).CountPaymentMethod
-                        If MedioPago(k).SumAmount <> 0 Then ContadorFormasDePago = ContadorFormasDePago + 1
+                        If MedioPago(k).Name <> "" And MedioPago(k).SumAmount <> 0 And MedioPago(k).Account <> "" Then ContadorFormasDePago = ContadorFormasDePago + 1
                     Next
                     LineaAsiento = New Apuntes
 

@@ -86,6 +86,11 @@ Partial Public Class XmlA3con
 
         ' Entry numbering starts at the caller's value and is advanced once per entry written.
         NumeroDeFacturaTotales = NumeroAsientoInicial
+        ' El efectivo y su marca son de todas las facturas del resumen.
+        ImporteEnMEtalico = 0.0
+        EnMetalico = False
+        Dim ContadorCobrosEnMetalico As Integer = 0
+        Dim ContadorCobrosNOMetalico As Integer = 0
 
         For Each FacturaNode In FacturaNodeList
             SerieFacturaTotales = FacturaNode.Attributes.GetNamedItem("Serie").Value
@@ -127,11 +132,7 @@ Partial Public Class XmlA3con
                 BaseAmount = FacturaTotales.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")
                 VatAMount = FacturaTotales.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
                 PaymentsNodeList = FacturaNode.SelectNodes("Payments/Payment")
-                ' This is reset per invoice, so the cash amount stamped on the entries is that of
-                ' the last matching invoice only.
-                ImporteEnMEtalico = 0.0
-                Dim ContadorCobrosEnMetalico As Integer = 0
-                Dim ContadorCobrosNOMetalico As Integer = 0
+                posTpv = 0
                 For Each PaymentNode In PaymentsNodeList
                     If PaymentNode Is Nothing Then
                         GoTo SaltarPagos
@@ -174,11 +175,11 @@ Partial Public Class XmlA3con
                     End If
                 Next
 SaltarPagos:
-                ' Any non-cash payment clears the flag. Two or more cash payments set it. A single
-                ' cash payment, or none, leaves the previous value in place.
+                ' Un cobro que no es en efectivo en el resumen lo quita; sólo cobros en efectivo
+                ' lo ponen.
                 If ContadorCobrosNOMetalico > 0 Then
                     EnMetalico = False
-                ElseIf ContadorCobrosEnMetalico > 1 Then
+                ElseIf ContadorCobrosEnMetalico > 0 Then
                     EnMetalico = True
                 End If
                 TaxesNodeList = FacturaNode.SelectNodes("Totals/Taxes/Tax")

@@ -105,6 +105,11 @@ Partial Public Class XmlA3con
         NumeroDeApunte = 1
 
         AsientoInicial = NumeroAsientoInicial
+        ' El efectivo y su marca son de todos los abonos del resumen.
+        ImporteEnMEtalico = 0
+        EnMetalico = False
+        Dim ContadorDeFormasEnMeTalico As Integer = 0
+        Dim ContadorDeFormasNOMetalico As Integer = 0
 
         For Each n As XmlNode In Nodes
 
@@ -143,11 +148,7 @@ Partial Public Class XmlA3con
                 SumaBase = Totales.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")
                 SumaIva = Totales.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
                 PaymentMethodNodes = n.SelectNodes("Payments/Payment")
-                ' Reset for each matched invoice, so after the loop it holds the cash amount of
-                ' the last matched refund only. That is the value copied onto the entry lines.
-                ImporteEnMEtalico = 0
-                Dim ContadorDeFormasEnMeTalico As Integer = 0
-                Dim ContadorDeFormasNOMetalico As Integer = 0
+                IndiceFormaPago = 0
                 For Each PaymentMethodNode In PaymentMethodNodes
                     If PaymentMethodNode Is Nothing Then Exit For
                     Dim idFormaPago As Integer = PaymentMethodNode.Attributes.GetNamedItem("MethodId").Value
@@ -173,10 +174,9 @@ Partial Public Class XmlA3con
                     Else
                         ContadorDeFormasNOMetalico += 1
                     End If
-                    ' Each payment's PosId picks the till row. After the loop IndiceFormaPago
-                    ' holds the till of the invoice's last payment, and all of the invoice's VAT
-                    ' amounts are added to that row. An invoice with no payments reuses the row
-                    ' left by the previous invoice.
+                    ' El PosId de cada cobro elige la fila del TPV. Tras el bucle IndiceFormaPago
+                    ' es el TPV del último cobro y todo el IVA del abono va a esa fila; sin
+                    ' cobros, a la fila 0.
                     Dim PosId As Integer = PaymentMethodNode.Attributes.GetNamedItem("PosId").Value
                     IndiceFormaPago = -1
                     For i As Integer = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
@@ -192,12 +192,11 @@ Partial Public Class XmlA3con
                     End If
 
                 Next
-                ' Any non-cash payment clears the flag, and two or more cash payments set it.
-                ' Exactly one cash payment and nothing else leaves the value from the previous
-                ' invoice or the previous call.
+                ' Un cobro que no es en efectivo en el resumen lo quita; sólo cobros en efectivo
+                ' lo ponen.
                 If ContadorDeFormasNOMetalico > 0 Then
                     EnMetalico = False
-                ElseIf ContadorDeFormasEnMeTalico > 1 Then
+                ElseIf ContadorDeFormasEnMeTalico > 0 Then
                     EnMetalico = True
                 End If
                 VatNodes = n.SelectNodes("Totals/Taxes/Tax")

@@ -159,6 +159,11 @@ Partial Public Class XmlA3con
                     NumeroLineasIva = 0
                     NumeroLineasPago = 0
                     ImporteProveedor = 0
+                    ' El efectivo y su marca son de todos los albaranes de la factura.
+                    ImporteEnMEtalico = 0
+                    PagosEnEfectivo = 0
+                    OtrosPagos = 0
+                    EnMetalico = False
 
                     ' Loads each warehouse's VAT accounts into IvasAlmacen with zeroed sums. The
                     ' per-warehouse purchase and VAT lines are built from these sums.
@@ -281,12 +286,6 @@ Partial Public Class XmlA3con
 
                         ListaFormasDePago = Albaran.SelectNodes("Payments/Payment")
 
-                        ' The cash amount and counters are reset for each delivery note, so after
-                        ' the loop they describe the last note only.
-                        ImporteEnMEtalico = 0
-                        PagosEnEfectivo = 0
-                        OtrosPagos = 0
-
                         For Each FormadePago In ListaFormasDePago
                             If FormadePago Is Nothing Then Exit For
 
@@ -294,15 +293,18 @@ Partial Public Class XmlA3con
                             ImporteFormaPago = CDbl(FormadePago.Attributes.GetNamedItem("Amount").Value.Replace(".", ","))
 
                             IndiceFormaDePago = -1
-                            ' Every MethodId must exist in the warehouse's payment table. Without
-                            ' a match, the search either runs past the array bound or leaves the
-                            ' index at -1, and both throw.
-                            For IndiceForma As Integer = 0 To 999
+                            ' Una forma de pago que no está en la tabla del almacén se anota en la
+                            ' posición 1, como en las ventas.
+                            For IndiceForma As Integer = 0 To FormasDePagoAlmacen.Length - 1
                                 If FormasDePagoAlmacen(IndiceForma).Id = CodigoFormaDePago Then
                                     IndiceFormaDePago = IndiceForma
                                     Exit For
                                 End If
                             Next
+                            If IndiceFormaDePago = -1 Then
+                                Libreria.LineaLog("La tabla de formas de pago no se corresponde con la definida en el enlace para las compras")
+                                IndiceFormaDePago = 1
+                            End If
 
                             FormasDePagoAlmacen(IndiceFormaDePago).SumAmount += ImporteFormaPago
 
@@ -316,8 +318,8 @@ Partial Public Class XmlA3con
                             PagosPorAlmacen(IndiceAlmacen) += 1
                         Next
 
-                        ' A single non-cash payment marks the note as non-cash. A note with no
-                        ' payments at all leaves EnMetalico at its earlier value.
+                        ' Un cobro que no es en efectivo en los albaranes lo quita; sólo cobros en
+                        ' efectivo lo ponen. Sin cobros queda en False.
                         If OtrosPagos > 0 Then
                             EnMetalico = False
                         ElseIf PagosEnEfectivo > 0 Then
@@ -390,12 +392,16 @@ Partial Public Class XmlA3con
                         ImporteFormaPago = CDbl(FormadePago.Attributes.GetNamedItem("Amount").Value.Replace(".", ","))
 
                         IndiceFormaDePago = -1
-                        For IndiceForma As Integer = 0 To 999
+                        For IndiceForma As Integer = 0 To FormasDePagoEmpresa.Length - 1
                             If FormasDePagoEmpresa(IndiceForma).Id = CodigoFormaDePago Then
                                 IndiceFormaDePago = IndiceForma
                                 Exit For
                             End If
                         Next
+                        If IndiceFormaDePago = -1 Then
+                            Libreria.LineaLog("La tabla de formas de pago no se corresponde con la definida en el enlace para las compras")
+                            IndiceFormaDePago = 1
+                        End If
 
                         FormasDePagoEmpresa(IndiceFormaDePago).SumAmount += ImporteFormaPago
 
@@ -447,13 +453,12 @@ Partial Public Class XmlA3con
                     TotalIvas = 0
                     LineaIva = 0
 
-                    ' The VAT-type loop uses warehouse 0's account count for every warehouse.
-                    ' PporIva is reused here as a Double loop counter, so each index goes through
-                    ' CInt.
+                    ' Cada almacén recorre sus propias cuentas de IVA. PporIva se reutiliza aquí
+                    ' como contador Double, por eso cada índice pasa por CInt.
                     For IndiceLocal As Integer = 0 To Declaraciones.NumeroDeAlmacenes - 1
                         If Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(AlmacenContable).IndiceEmpresa).IdEmpresa <> "" Then
 
-                            For PporIva = 0 To Declaraciones.ConfiguracionAlmacenes(0).NumeroDeCuentasDeIva - 1
+                            For PporIva = 0 To Declaraciones.ConfiguracionAlmacenes(IndiceLocal).NumeroDeCuentasDeIva - 1
 
                                 ' One purchase line per warehouse and rate with a non-zero net
                                 ' sum. It debits the net amount to that warehouse's purchase
@@ -559,9 +564,7 @@ Partial Public Class XmlA3con
                         IncrementoAsiento += 1
                         With Apunte
                             .Local = CStr(AlmacenContable)
-                            ' The company here always comes from warehouse 0's configuration,
-                            ' whatever AlmacenContable is.
-                            .EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(0).IndiceEmpresa).IdEmpresa
+                            .EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(AlmacenContable).IndiceEmpresa).IdEmpresa
                             .TipoDeApunte = Apuntes.TiposDeApunte.Redondeo
                             .TipoDeOperacion = Apuntes.TiposDeOperacion.OperacionHabitual
                             .NumeroDeAsiento = NumeroDeLinea

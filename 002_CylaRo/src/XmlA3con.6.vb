@@ -134,10 +134,9 @@ Partial Public Class XmlA3con
 
 
                     If cliente.AccountCode <> "" Then
-                        ' A code is replaced by a generated one when Val reads it as 0 or it has
-                        ' no "43" anywhere in it. For example, "ABC" and "5700001" are
-                        ' regenerated, but "7043" is kept.
-                        If Val(cliente.AccountCode) = 0 Or (Not cliente.AccountCode.Contains("43")) Then
+                        ' Se cambia por una cuenta generada si Val lo lee como 0 o no empieza por
+                        ' "43": "ABC", "5700001" y "7043" se regeneran; "4300012" se conserva.
+                        If Val(cliente.AccountCode) = 0 Or (Not cliente.AccountCode.StartsWith("43")) Then
                             Dim Lon As Double = Val(ConfiguracionLocales(Local).PrefijoCuentaClientes)
                             Dim LonDespuesaDeCalculo As Integer = Lon.ToString.Length
                             LiquidacionHead = GeneraCuentaContable(CInt(ConfiguracionLocales(Local).IdLocal), ConfiguracionLocales(Local).PrefijoCuentaClientes, ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, cliente.Id)
@@ -167,6 +166,8 @@ Partial Public Class XmlA3con
                 ' This is a class field, so it must be reset here or cash would carry over from
                 ' the previous invoice.
                 ImporteEnMEtalico = 0
+                EnMetalico = False
+                posIndex = 0
                 Dim ContadorPaymentMethod As Integer = 0
                 Dim ContadorPaymentMethodTarjeta As Integer = 0
                 xnLista = xn2.SelectNodes("Payments/Payment")
@@ -219,9 +220,8 @@ Partial Public Class XmlA3con
                         Exit For
                     End If
                 Next
-                ' Any card payment marks the invoice as not cash, and only cash payments mark it
-                ' as cash. With no payments, EnMetalico keeps the value left by the previous
-                ' invoice, because it is a class field.
+                ' Un cobro con tarjeta la marca como no efectivo y sólo cobros en efectivo la
+                ' marcan como efectivo. Sin cobros queda en False.
                 If ContadorPaymentMethodTarjeta > 0 Then
                     EnMetalico = False
                 ElseIf ContadorPaymentMethod > 0 Then
@@ -264,8 +264,8 @@ Partial Public Class XmlA3con
                             taxIndex = 1
                         End If
 
-                        ' The VAT amounts go to the terminal of the last payment read. With no
-                        ' payments, posIndex keeps its value from the previous invoice.
+                        ' El IVA va al TPV del último cobro leído. Sin cobros, posIndex se queda
+                        ' en 0.
                         PosPorLocal(posIndex, taxIndex).BaseImponible += BaseIva
                         PosPorLocal(posIndex, taxIndex).TotalImporte += ImporteBruto
                         PosPorLocal(posIndex, taxIndex).CuotaDeIva += CuotaIva
@@ -298,7 +298,7 @@ Partial Public Class XmlA3con
 
 
                 For k As Integer = 0 To ConfiguracionLocales(Local).CountPaymentMethod
-                    If paymentMethodsA3(k).SumAmount <> 0 Then
+                    If paymentMethodsA3(k).Name <> "" And paymentMethodsA3(k).SumAmount <> 0 And paymentMethodsA3(k).Account <> "" Then
                         lineaspago += 1
                     End If
                 Next

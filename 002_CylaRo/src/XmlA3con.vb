@@ -167,10 +167,10 @@ Partial Public Class XmlA3con
                         If Clientes.AccountCode <> "" Then
 
 
-                            ' An existing code is kept only if Val gives a non-zero number and the
-                            ' text contains "43" anywhere. For example "4300012" is kept, while
-                            ' "5720001" or "ABC" gets a generated account.
-                            If Val(Clientes.AccountCode) = 0 Or Not Clientes.AccountCode.Contains("43") Then
+                            ' Un código se conserva sólo si Val da un número distinto de cero y
+                            ' empieza por "43": "4300012" se conserva; "5720043" o "ABC" reciben
+                            ' una cuenta generada.
+                            If Val(Clientes.AccountCode) = 0 Or Not Clientes.AccountCode.StartsWith("43") Then
 
                                 'Datos de cliente nuevo. Generar la cuenta contable
                                 Dim Prefix As Double = Val(ConfiguracionLocales(Local).PrefijoCuentaClientes)
@@ -210,6 +210,8 @@ Partial Public Class XmlA3con
 
 
                 ImporteEnMEtalico = 0
+                EnMetalico = False
+                PosSinError = 0
 
                 Dim NumeroDePagosEnTarjeta As Integer = 0
                 Dim NumeroDePagosEnMetalico As Integer = 0
@@ -254,9 +256,8 @@ Partial Public Class XmlA3con
 
 
                     PuntoDeVentaId = Payment.Attributes.GetNamedItem("PosId").Value
-                    ' PosSinError ends up as the till of the last payment, and all tax totals of
-                    ' the invoice are added to that till's row. With no payments it keeps the
-                    ' value from the previous invoice, or 0 for the first one.
+                    ' PosSinError queda en el TPV del último cobro y todos los impuestos de la
+                    ' factura van a esa fila. Sin cobros se queda en 0.
                     PosSinError = -1
 
                     For CountPayment = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
@@ -279,7 +280,7 @@ Partial Public Class XmlA3con
                 If NumeroDePagosEnTarjeta > 0 Then
                     EnMetalico = False
                 Else
-                    If NumeroDePagosEnMetalico > 1 Then
+                    If NumeroDePagosEnMetalico > 0 Then
                         EnMetalico = True
 
                     End If
@@ -357,11 +358,10 @@ Partial Public Class XmlA3con
                 ' Cuenta las formas de Pago que no están a 0
 
                 Dim CountPeriodos As Integer = 0
-                ' This counts every method with a non-zero sum. The payment lines below also
-                ' require a name and an account, so NumeroLineasPago can be larger than the number
-                ' of pairs that are actually posted.
+                ' Cuenta las formas de pago con nombre, cuenta e importe, las mismas que
+                ' llevan líneas de cobro abajo.
                 For CountPayment = 0 To ConfiguracionLocales(Local).CountPaymentMethod
-                    If FilePeriodos(CountPayment).SumAmount <> 0 Then
+                    If FilePeriodos(CountPayment).Name <> "" And FilePeriodos(CountPayment).SumAmount <> 0 And FilePeriodos(CountPayment).Account <> "" Then
                         CountPeriodos += 1
                     End If
                 Next
