@@ -81,4 +81,77 @@ Public Class ServicioTests
         Directory.Delete(carpeta, True)
     End Sub
 
+    ' Un tick del servicio (OnTimedEvent) en modo depuración con `hoy` como fecha. La base "Servicio" del
+    ' sustituto SQL tiene el primer ticket de hace 10 días (modo demo) y el último cierre en `cierre`; el
+    ' día de cierre ya está exportado en la carpeta de trabajo (con las ventas del 2024-03-04 si es ese día).
+    ' Devuelve lo que el tick añade al registro.
+    Private Shared Function Tick(hoy As Date, periodicidad As Byte, ultimaFecha As Date, cierre As Date, servidor As String) As String
+        Dim carpeta As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(carpeta)
+        File.Copy(Path.Combine(Datos, "garnonor.xml"), Path.Combine(carpeta, "garnonor.xml"))
+        Dim dia As String = Path.Combine(carpeta, cierre.ToString("yyyy-MM-dd") & ".xml")
+        If cierre.Date = #2024-03-04# Then File.Copy(Path.Combine(Datos, "2024-03-04.xml"), dia) Else File.WriteAllText(dia, "<Export><Invoices/></Export>")
+        MySettings = New Configuracion With {.CarpetaDeTrabajo = carpeta, .VersionAgora = 1, .AplicacionContable = AplicacionContable.Contaplus,
+            .ModoSociedad = Modo.SociedadUnica, .Periodicidad = periodicidad, .Servidor = servidor, .Puerto = "2525",
+            .Usuario = "usuario", .Contraseña = "secreta", .Correo = "gestor@example.com", .CuentaEnvio = "enlace@example.com"}
+        AccesoSqlTests.ApuntaA("Servicio")
+        MySettings.UltimaFechaTraspasada = ultimaFecha
+        Assert.True(ConectaSqlServer())
+        For Each sentencia In {"DELETE FROM Ticket", "INSERT INTO Ticket (BusinessDay) VALUES (@primero)",
+                               "DELETE FROM SystemCloseOut", "INSERT INTO SystemCloseOut (BusinessDay, CloseDate) VALUES (@cierre, @cierre)"}
+            Dim comando As Data.SqlClient.SqlCommand = myConn.CreateCommand()
+            comando.CommandText = sentencia
+            comando.Parameters.AddWithValue("@primero", Today.AddDays(-10).ToString("yyyy-MM-dd HH:mm:ss"))
+            comando.Parameters.AddWithValue("@cierre", cierre.ToString("yyyy-MM-dd HH:mm:ss"))
+            comando.ExecuteNonQuery()
+        Next
+        DesconectaSqlServer()
+        NumeroDeEmpresas = 1
+        ConfiguracionEmpresas(0) = New ConfiguracionEmpresa With {.IdEmpresa = "EMP", .DigitosPlanContable = 8, .TraspasarVentas = True}
+        ModoDebug = True
+        FechaDebug = hoy
+
+        ' El tick vuelve a leer las cuentas y guarda la configuración junto al ejecutable.
+        Dim config As String = Path.Combine(CarpetaBin, "Garnonor.config.xml"), cuentas As String = Path.Combine(CarpetaBin, "Garnonor.accounts.xml")
+        Dim anteriores = {config, cuentas}.Select(Function(f) If(File.Exists(f), File.ReadAllText(f), Nothing)).ToArray()
+        File.Copy(Path.Combine(Datos, "Garnonor.accounts.xml"), cuentas, True)
+        Dim watcher As FileSystemWatcher = Compartido("Watcher")
+        watcher.Path = carpeta
+        GetType(Garnonor).GetProperty("Temporizador", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, New Timers.Timer)
+        Dim inicio As Integer = Registro().Length
+        Try
+            GetType(Garnonor).GetMethod("OnTimedEvent", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, {Nothing, Nothing})
+            Return Registro().Substring(inicio)
+        Finally
+            watcher.EnableRaisingEvents = False
+            CType(Compartido("Temporizador"), Timers.Timer).Close()
+            For Each f In {config, cuentas}.Zip(anteriores, Function(n, a) Tuple.Create(n, a))
+                If f.Item2 Is Nothing Then File.Delete(f.Item1) Else File.WriteAllText(f.Item1, f.Item2)
+            Next
+            ModoDebug = False
+            Directory.Delete(carpeta, True)
+        End Try
+    End Function
+
+    ' Trimestral: el primer día del trimestre se traspasa el trimestre anterior entero; a mitad de
+    ' trimestre se espera a su final.
+    <Theory>
+    <InlineData("2024-04-01", "2023-12-31", "01/01/2024 - 31/03/2024")>
+    <InlineData("2024-05-15", "2024-03-31", "01/04/2024 - 30/06/2024")>
+    Public Sub Tick_Trimestral_TomaElTrimestreEntero(hoy As String, ultimaFecha As String, periodo As String)
+        Dim registro As String = Tick(CDate(hoy), 4, CDate(ultimaFecha), CDate(ultimaFecha).AddDays(1).AddHours(23), "127.0.0.1")
+
+        Assert.Contains("Verificación - 4 / " & periodo, registro)
+    End Sub
+
+    ' Si el correo no sale, la última fecha traspasada no avanza y el periodo se vuelve a enviar.
+    <Fact>
+    Public Sub Tick_CorreoQueNoSale_NoAvanzaLaUltimaFechaTraspasada()
+        Dim registro As String = Tick(#2024-03-05#, 1, #2024-03-03#, #2024-03-04 23:30#, "")
+
+        Assert.Contains("Error al enviar el correo.", registro)
+        Assert.Equal(#2024-03-03#, MySettings.UltimaFechaTraspasada)
+        Assert.Equal(#2024-03-05#, MySettings.UltimaEjecucion)
+    End Sub
+
 End Class

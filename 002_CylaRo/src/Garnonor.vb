@@ -270,10 +270,10 @@ Public Class Garnonor
                                 hastaFecha = desdeFecha.Year & "/12/31"
                             End If
                         End If
-                        ' When more than 7 days separate the two dates, the end is pulled back to
-                        ' the last day of desdeFecha's month.
+                        ' Con más de 7 días de diferencia, el final es el último día del trimestre
+                        ' de desdeFecha.
                         If DateDiff(DateInterval.Day, desdeFecha, hastaFecha, FirstDayOfWeek.Monday) > 7 Then
-                            hastaFecha = DateAdd(DateInterval.Day, DateTime.DaysInMonth(desdeFecha.Year, desdeFecha.Month) - desdeFecha.Day, desdeFecha)
+                            hastaFecha = DateSerial(desdeFecha.Year, ((desdeFecha.Month + 2) \ 3) * 3 + 1, 0)
                         End If
                         If modoDepuracion Then
                             Debug_log("Trimestral: ")
@@ -316,16 +316,18 @@ Public Class Garnonor
                             LineaLog("Correo enviado a " & MySettings.Correo)
                             System.Threading.Thread.Sleep(60000)
                             LineaLog("Reanudando")
+                            ' Sólo con el correo enviado avanza la última fecha traspasada; la
+                            ' siguiente ejecución empieza el día después.
+                            MySettings.UltimaFechaTraspasada = hastaFecha
                         Else
                             If modoDepuracion Then
                                 Debug_log("Error al enviar el correo.")
                             End If
                             LineaLog("Error al enviar el correo.")
+                            ' Sin correo, el periodo se vuelve a traspasar en la siguiente ejecución.
+                            MySettings.UltimaFechaTraspasada = DateAdd(DateInterval.Day, -1, desdeFecha)
                         End If
 
-                        ' This advances whenever entries were produced, whether or not the mail
-                        ' went out. The next run starts the day after.
-                        MySettings.UltimaFechaTraspasada = hastaFecha
                         LineaLog("Fin del proceso - " & hastaFecha)
 
                     Else
