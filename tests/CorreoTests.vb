@@ -44,6 +44,10 @@ Public Class CorreoTests
             Assert.Equal({"Diario.csv", "Subcuentas.csv"}, adjuntos.Select(Function(a) a.FileName))
             Assert.Equal({"diario E" & i, "subcuentas E" & i}, adjuntos.Select(Function(a) New StreamReader(a.Content.Open()).ReadToEnd()))
         Next
+        ' Tras el envío los adjuntos quedan cerrados: cada fichero se abre en exclusiva.
+        For Each fichero In FicherosEnvio.Take(4)
+            File.Open(fichero, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Dispose()
+        Next
         Directory.Delete(carpeta, True)
     End Sub
 

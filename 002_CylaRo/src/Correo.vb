@@ -105,15 +105,17 @@ Module Correo
                 client.Authenticate(UserName, Password)
                 client.Send(message)
                 client.Disconnect(True)
-                XX = True
+                ' Un envío fallido de una empresa anterior no se da por bueno.
+                If i = 0 Then XX = True
             Catch ex As Exception
                 MsgBox("Error al enviar el correo" & vbCrLf & ex.ToString)
                 Errores_Log(ex.ToString)
                 XX = False
             End Try
+            ' Cierra los ficheros adjuntos de esta empresa.
+            message.Body.Dispose()
         Next
-        ' Only the outcome of the last send is returned. Earlier failures appear only in the
-        ' log.
+        ' Devuelve False si falló el envío de cualquier empresa.
         Return XX
 
     End Function
