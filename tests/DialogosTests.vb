@@ -164,4 +164,27 @@ Public Class DialogosTests
         Assert.Equal("40000991", ConfiguracionAlmacenes(1).CuentaGenericaProveedores)
     End Sub
 
+    ' Un local y un almacén guardados sin formas de pago toman la lista general: el fichero se vuelve
+    ' a guardar con todas y el almacén las muestra todas.
+    <Fact>
+    Public Sub GuardaCuentas_LocalYAlmacenSinFormasDePago_SeGuardanYSeMuestranTodas()
+        Prepara()
+        Dim fichero As String = Path.GetTempFileName()
+        File.WriteAllText(fichero, "<Cuentas><Locales><Local Id=""1"" Name=""Local Uno""/></Locales><Almacenes>" &
+            "<Almacen Id=""1"" Name=""Almacen 1""><PurchaseInvoice Account=""60000000""/></Almacen></Almacenes></Cuentas>")
+
+        Assert.True(LeeConfiguracionDeCuentas(fichero))
+        Assert.True(GuardaConfiguracionDeCuentas(fichero))
+        Dim guardado As New XmlDocument
+        guardado.Load(fichero)
+        Assert.Equal({"1", "2"}, guardado.SelectNodes("//Local/PaymentMethods/PaymentMethod").Cast(Of XmlNode).Select(Function(p) p.Attributes("Id").Value))
+        Using formulario As New Global.Ixlebex.frmCuentasAlmacen With {.Almacen = 0}
+            formulario.Show()
+            Dim rejilla = CType(formulario.Controls.Find("dgvModosDePagoCompras", True)(0), System.Windows.Forms.DataGridView)
+            Assert.Equal({"Efectivo", "Tarjeta"}, rejilla.Rows.Cast(Of System.Windows.Forms.DataGridViewRow).Select(Function(f) CStr(f.Cells("NombreFormaPagoCompra").Value)))
+            Pulsa(formulario, "label_Salir")
+        End Using
+        File.Delete(fichero)
+    End Sub
+
 End Class

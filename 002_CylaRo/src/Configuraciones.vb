@@ -560,7 +560,8 @@ Module Configuraciones
                                 Next
                             Else
                                 ConfiguracionLocales(Ind).PaymentMethod = ConfiguracionFormasDePago
-                                ConfiguracionLocales(Ind).CountPaymentMethod = ConfiguracionFormasDePago.Length
+                                ' Último índice, como en XmlDatosGenerales: los bucles llegan hasta él.
+                                ConfiguracionLocales(Ind).CountPaymentMethod = ConfiguracionFormasDePago.Length - 1
                             End If
                             ' pos
                             NodoAlmacen = Local.SelectNodes("Poss/Pos")
@@ -684,7 +685,7 @@ Module Configuraciones
                                 Next
                             Else
                                 ConfiguracionAlmacenes(Ind).CuentasDeIva = ConfiguracionIvas
-                                ConfiguracionAlmacenes(Ind).NumeroDeCuentasDeIva = ConfiguracionIvas.Length
+                                ConfiguracionAlmacenes(Ind).NumeroDeCuentasDeIva = ConfiguracionIvas.Length - 1
                             End If
 
                             ' *************************formas de pago
@@ -700,7 +701,7 @@ Module Configuraciones
                                 Next
                             Else
                                 ConfiguracionAlmacenes(Ind).FormasDePago = ConfiguracionFormasDePago
-                                ConfiguracionAlmacenes(Ind).NumeroDeFormasDePago = ConfiguracionFormasDePago.Length
+                                ConfiguracionAlmacenes(Ind).NumeroDeFormasDePago = ConfiguracionFormasDePago.Length - 1
                             End If
 
                         End If
