@@ -58,7 +58,7 @@ Public Class A3Con_RegistrosCuentas
     Public WriteOnly Property CodigoEmpresa As String
         Set(value As String)
             If IsNothing(value) Then
-                _codigoEmpresa = "".PadRight(8)
+                _codigoEmpresa = "".PadRight(5)
             Else
                 ' Right-aligned with zeros to five places, so "12" gives "00012". Longer codes are
                 ' kept whole.

@@ -315,6 +315,8 @@ Public Class A3con_RegistrosAmpliacionFactura
 
     Public WriteOnly Property Nif() As String
         Set(ByVal value As String)
+            ' Nothing queda en blanco, como en A3Con_RegistrosConIva.
+            If IsNothing(value) Then value = ""
             _nif = value
         End Set
     End Property
@@ -638,6 +640,8 @@ Public Class A3Con_RegistrosConIva
     ''' </summary>
     Public WriteOnly Property NumeroAmpliado() As String
         Set(ByVal value As String)
+            ' Sin documento queda en blanco, como NumeroFactura.
+            If IsNothing(value) Then value = ""
             If value.Length <= 9 Then
                 _numeroAmpliado = value.PadRight(60)
             Else
