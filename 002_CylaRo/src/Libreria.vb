@@ -68,6 +68,7 @@ Module Libreria
             Dim process As Process = Process.Start(ProcessInfo)
             process.WaitForExit()
             resultado = process.ExitCode
+            process.Dispose()
 
         End If
 
