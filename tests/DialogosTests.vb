@@ -164,4 +164,110 @@ Public Class DialogosTests
         Assert.Equal("40000991", ConfiguracionAlmacenes(1).CuentaGenericaProveedores)
     End Sub
 
+    ' Contesta con "respuesta" cada mensaje modal que se abra mientras corre "accion" y devuelve sus textos.
+    Private Shared Function Contesta(respuesta As System.Windows.Forms.DialogResult, accion As Action) As List(Of String)
+        Dim textos As New List(Of String), vistos As New HashSet(Of System.Windows.Forms.Form)
+        Using reloj As New System.Windows.Forms.Timer With {.Interval = 50}
+            AddHandler reloj.Tick,
+                Sub()
+                    For Each f In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
+                        If f.Modal AndAlso vistos.Add(f) Then
+                            Dim texto = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                            textos.Add(If(texto Is Nothing, f.Text, CStr(texto.GetValue(f))))
+                            f.DialogResult = respuesta
+                        End If
+                    Next
+                End Sub
+            reloj.Start()
+            accion()
+        End Using
+        Return textos
+    End Function
+
+    ' Los dos formularios de cuentas con su empresa: la del local 0 y la del almacén 1.
+    Private Shared Function FormulariosDeCuentas() As System.Windows.Forms.Form()
+        Return {New Global.Ixlebex.frmCuentasLocal With {.local = 0}, New Global.Ixlebex.frmCuentasAlmacen With {.Almacen = 1}}
+    End Function
+
+    <Fact>
+    Public Sub CuentasLocalYAlmacen_EmpresaGuardadaFueraDelCombo_UsaLaPrimeraSinReiniciarNiFallar()
+        Prepara()
+        ConfiguracionEmpresas(1).DigitosPlanContable = 10
+        ConfiguracionLocales(0).IndiceEmpresa = 5
+        ConfiguracionAlmacenes(1).IndiceEmpresa = 5
+        For Each formulario In FormulariosDeCuentas()
+            Using formulario
+                ' Sí a todo: al mostrar la empresa 0 no debe ofrecerse reiniciar las cuentas.
+                Assert.Equal({"Empresa seleccionada por defecto. EMP"}, Contesta(System.Windows.Forms.DialogResult.Yes, AddressOf formulario.Show))
+                ' Otra empresa con distintos dígitos y No: se vuelve a la empresa 0.
+                Dim combo = CType(formulario.Controls.Find("cboxEmpresa", True)(0), System.Windows.Forms.ComboBox)
+                Assert.Single(Contesta(System.Windows.Forms.DialogResult.No, Sub() combo.SelectedIndex = 1))
+                Assert.Equal(0, combo.SelectedIndex)
+                Pulsa(formulario, "label_Salir")
+            End Using
+        Next
+        Assert.Equal(0, ConfiguracionLocales(0).IndiceEmpresa)
+        Assert.Equal("43001999", ConfiguracionLocales(0).CuentaClientes)
+        Assert.Equal(0, ConfiguracionAlmacenes(1).IndiceEmpresa)
+        Assert.Equal("60000991", ConfiguracionAlmacenes(1).CuentaCompras)
+    End Sub
+
+    <Fact>
+    Public Sub CuentasLocalYAlmacen_EmpresaSinCodigoAntesDeLaSuya_MuestranYGuardanLaSuya()
+        Prepara()
+        ConfiguracionEmpresas(1) = New ConfiguracionEmpresa
+        ConfiguracionEmpresas(2) = New ConfiguracionEmpresa With {.IdEmpresa = "EMP3", .NombreDeLaEmpresa = "Tercera SL", .DigitosPlanContable = 8}
+        NumeroDeEmpresas = 3
+        ConfiguracionLocales(0).IndiceEmpresa = 2
+        ConfiguracionAlmacenes(1).IndiceEmpresa = 2
+        For Each formulario In FormulariosDeCuentas()
+            Using formulario
+                Assert.Empty(Contesta(System.Windows.Forms.DialogResult.No, AddressOf formulario.Show))
+                Assert.Equal("Tercera SL", formulario.Controls.Find("lblNombreEmpresa", True)(0).Text)
+                Pulsa(formulario, "label_Salir")
+            End Using
+        Next
+        Assert.Equal(2, ConfiguracionLocales(0).IndiceEmpresa)
+        Assert.Equal(2, ConfiguracionAlmacenes(1).IndiceEmpresa)
+    End Sub
+
+    <Fact>
+    Public Sub DatosEmpresa_CambioDeDigitosRechazadoYRegistrosVacios_GuardaLosDigitosDeAntesYCeros()
+        Prepara()
+        MySettings.AplicacionContable = AplicacionContable.Contasol
+        Dim fichero As String = Path.Combine(System.Windows.Forms.Application.StartupPath, "Garnonor.config.xml")
+        Using formulario As New Global.Ixlebex.frmDatosEmpresa With {.Empresa = 0}
+            formulario.Show()
+            Dim boton = Function(n As Integer) CType(formulario.Controls.Find("rb" & n & "digitos", True)(0), System.Windows.Forms.RadioButton)
+            Assert.Single(Contesta(System.Windows.Forms.DialogResult.No, Sub() boton(10).Checked = True))
+            Assert.True(boton(8).Checked)
+            ' Las máscaras dejan vaciar el libro de IVA y los últimos números de registro.
+            For Each casilla In {"mtbLibroDeIva", "mtbUltimoRepercutido", "mtbUltimoSoportado"}
+                formulario.Controls.Find(casilla, True)(0).Text = ""
+            Next
+            Pulsa(formulario, "label_Salir")
+        End Using
+        ReDim ConfiguracionEmpresas(999)
+        Assert.True(LeeConfiguracion(fichero))
+        Assert.Equal(8, ConfiguracionEmpresas(0).DigitosPlanContable)
+        Assert.Equal({0, 0, 0}, {ConfiguracionEmpresas(0).LibroDeIva, ConfiguracionEmpresas(0).UltimoNumeroRegistroIvaRepercutido, ConfiguracionEmpresas(0).UltimoNumeroRegistroIvaSoportado})
+        File.Delete(fichero)
+    End Sub
+
+    <Fact>
+    Public Sub Aplicaciones_CarpetaDeTrabajoQueNoSePuedeCrear_AvisaSinFallar()
+        Prepara()
+        ' La carpeta iría dentro de un fichero.
+        Dim fichero As String = Path.GetTempFileName()
+        Dim carpeta As String = Path.Combine(fichero, "Enlace")
+        Using formulario As New Global.Ixlebex.frmAplicaciones
+            formulario.Show()
+            formulario.Controls.Find("tbCarpetaDeTrabajo", True)(0).Text = carpeta
+            Dim textos = Contesta(System.Windows.Forms.DialogResult.OK, Sub() Pulsa(formulario, "tbCarpetaDeTrabajo", "OnLostFocus"))
+            Assert.Equal(2, textos.Count)
+            Assert.StartsWith("No se pudo crear la carpeta " & carpeta, textos(1))
+        End Using
+        File.Delete(fichero)
+    End Sub
+
 End Class

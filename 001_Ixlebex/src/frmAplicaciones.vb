@@ -139,7 +139,12 @@ Public Class frmAplicaciones
             ' Answering OK creates the folder at once. Cancel leaves it missing, so saving on exit
             ' is refused until it exists.
             If MsgBox("La carpeta " & tbCarpetaDeTrabajo.Text & "No existe. ¿Desea crearla?", MsgBoxStyle.OkCancel) = MsgBoxResult.Ok Then
-                My.Computer.FileSystem.CreateDirectory(tbCarpetaDeTrabajo.Text)
+                Try
+                    My.Computer.FileSystem.CreateDirectory(tbCarpetaDeTrabajo.Text)
+                Catch ex As Exception
+                    MsgBox("No se pudo crear la carpeta " & tbCarpetaDeTrabajo.Text & ". " & ex.Message, MsgBoxStyle.Critical)
+                    tbCarpetaDeTrabajo.Select()
+                End Try
             Else
                 tbCarpetaDeTrabajo.Select()
             End If
@@ -192,7 +197,8 @@ Public Class frmAplicaciones
     End Sub
     ''' <summary>
     ''' The path is only tested for being an install. The type and version shown come from
-    ''' MySettings. The label is replaced only when the path is an install.
+    ''' MySettings. The label is replaced, and given its version prefix, only when the path is an
+    ''' install; otherwise it is left as it was.
     ''' </summary>
     Private Sub LeeDatosInstalacion()
         'ruta AIS
@@ -208,6 +214,8 @@ Public Class frmAplicaciones
                 rdMultiplesSociedades.Enabled = True
                 lblTipoInstalacion.Text = " Centralizada"
             End If
+        Else
+            Return
         End If
         If MySettings.VersionAgora = 2 Then
             lblTipoInstalacion.Text = "Agora Retail" + lblTipoInstalacion.Text

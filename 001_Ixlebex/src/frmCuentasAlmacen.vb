@@ -24,6 +24,11 @@ Public Class frmCuentasAlmacen
         Empresa = ConfiguracionAlmacenes(Almacen).IndiceEmpresa
         If Empresa > (cboxEmpresa.Items.Count - 1) Then
             MsgBox("Empresa seleccionada por defecto. " & ConfiguracionEmpresas(0).IdEmpresa, MsgBoxStyle.Critical)
+            Empresa = 0
+            ' Con su índice y sus dígitos ya puestos, el combo no ofrece reiniciar y un "No" en él
+            ' vuelve a una empresa que existe.
+            ConfiguracionAlmacenes(Almacen).IndiceEmpresa = 0
+            DigitosPlanContable = ConfiguracionEmpresas(0).DigitosPlanContable
             cboxEmpresa.SelectedIndex = 0
         End If
         DigitosPlanContable = ConfiguracionEmpresas(Empresa).DigitosPlanContable
@@ -348,11 +353,11 @@ Public Class frmCuentasAlmacen
 
     Private Sub CargaEmpresasEnCombo()
 
-        ' ConfiguracionEmpresas is indexed by combo position in the change handler, which only
-        ' lines up while no entry before the last shown one is skipped.
+        ' ConfiguracionEmpresas is indexed by combo position in the change handler, so each of the
+        ' first NumeroDeEmpresas entries takes its place even without IdEmpresa.
         For i As Integer = 0 To ConfiguracionEmpresas.Length - 1
-            If Not IsNothing(ConfiguracionEmpresas(i).IdEmpresa) Then
-                cboxEmpresa.Items.Add(ConfiguracionEmpresas(i).IdEmpresa)
+            If Not IsNothing(ConfiguracionEmpresas(i).IdEmpresa) Or i < NumeroDeEmpresas Then
+                cboxEmpresa.Items.Add(ConfiguracionEmpresas(i).IdEmpresa & "")
             End If
         Next
 

@@ -19,6 +19,10 @@ Public Class frmCuentasLocal
             ' used, and exit stores it as IndiceEmpresa.
             MsgBox("Empresa seleccionada por defecto. " & ConfiguracionEmpresas(0).IdEmpresa, MsgBoxStyle.Critical)
             Empresa = 0
+            ' Con su índice y sus dígitos ya puestos, el combo no ofrece reiniciar y un "No" en él
+            ' vuelve a una empresa que existe.
+            ConfiguracionLocales(local).IndiceEmpresa = 0
+            DigitosPlanContable = ConfiguracionEmpresas(0).DigitosPlanContable
             cboxEmpresa.SelectedIndex = 0
         End If
         ' The digit count is loaded before the combo is set below. The SelectedIndexChanged raised
@@ -360,13 +364,13 @@ Public Class frmCuentasLocal
     End Sub
 
     ''' <summary>
-    ''' Companies with no IdEmpresa are skipped, yet the combo position is used as an index into
-    ''' ConfiguracionEmpresas. The two only line up while no earlier entry is skipped.
+    ''' The combo position is used as an index into ConfiguracionEmpresas, so each of the first
+    ''' NumeroDeEmpresas entries takes its place even without IdEmpresa; later ones only with it.
     ''' </summary>
     Private Sub CargaEmpresasEnCombo()
         For i = 0 To ConfiguracionEmpresas.Length - 1
-            If Not IsNothing(ConfiguracionEmpresas(i).IdEmpresa) Then
-                cboxEmpresa.Items.Add(ConfiguracionEmpresas(i).IdEmpresa)
+            If Not IsNothing(ConfiguracionEmpresas(i).IdEmpresa) Or i < NumeroDeEmpresas Then
+                cboxEmpresa.Items.Add(ConfiguracionEmpresas(i).IdEmpresa & "")
             End If
         Next
     End Sub

@@ -188,9 +188,10 @@ Public Class frmDatosEmpresa
     ''' <summary>
     ''' The first call comes from CargaConfiguracionEmpresa when it ticks the stored digit button,
     ''' because no digit button starts checked. That call only clears Entrada, so no warning appears
-    ''' on load. Every later change asks the question.
+    ''' on load. Every later change asks the question, and No ticks the previous button again.
     ''' </summary>
     Private Sub CambioEnDigitosPlanContable()
+        Dim Anterior As Integer = ConfiguracionEmpresas(Empresa).DigitosPlanContable
         ' Para que no se produzca el cambio al entrar en el formulario
         If rb6digitos.Checked Then
             ConfiguracionEmpresas(Empresa).DigitosPlanContable = 6
@@ -213,6 +214,10 @@ Public Class frmDatosEmpresa
             If vbYes = MsgBox("Si cambia el número de dígitos del plan contable tendrá que redefinir todas las cuentas. ¿Seguimos adelante?", MsgBoxStyle.YesNo, "¡Advertencia!") Then
                 ReiniciarDatos = True
 
+            Else
+                ' Vuelve al número anterior; esa vuelta no pregunta.
+                Entrada = True
+                CType(gbDigitosPlan.Controls("rb" & Anterior & "digitos"), RadioButton).Checked = True
             End If
         Else
             Entrada = False ' No necesito controlar más la selección de radiobuttons
@@ -347,15 +352,16 @@ Public Class frmDatosEmpresa
         ConfiguracionEmpresas(Empresa).DepartamentoProyecto = tbDepartamento.Text
 
         ConfiguracionEmpresas(Empresa).idEmpresa = tbCodigoEmpresa.Text
-        ' Both register boxes accept 0 to 99999 digits and return digits only. CInt needs at least
-        ' one digit, so an empty box raises InvalidCastException here.
-        ConfiguracionEmpresas(Empresa).UltimoNumeroRegistroIvaRepercutido = CInt(mtbUltimoRepercutido.Text)
-        ConfiguracionEmpresas(Empresa).UltimoNumeroRegistroIvaSoportado = CInt(mtbUltimoSoportado.Text)
+        ' Both register boxes accept 0 to 99999 digits and return digits only. An empty box
+        ' counts as 0.
+        ConfiguracionEmpresas(Empresa).UltimoNumeroRegistroIvaRepercutido = CInt(Val(mtbUltimoRepercutido.Text))
+        ConfiguracionEmpresas(Empresa).UltimoNumeroRegistroIvaSoportado = CInt(Val(mtbUltimoSoportado.Text))
 
         ConfiguracionEmpresas(Empresa).NombreDeLaEmpresa = tbNombreEmpresa.Text
 
-        ' The mask "9" allows a single optional digit, so the book number ranges from 0 to 9.
-        ConfiguracionEmpresas(Empresa).LibroDeIva = CInt(mtbLibroDeIva.Text)
+        ' The mask "9" allows a single optional digit, so the book number ranges from 0 to 9 and
+        ' an empty box counts as 0.
+        ConfiguracionEmpresas(Empresa).LibroDeIva = CInt(Val(mtbLibroDeIva.Text))
 
     End Sub
 
