@@ -29,6 +29,104 @@ Public Class ContaplusTests
         Directory.Delete(carpeta, True)
     End Sub
 
+    ' Procesa el día de ejemplo con el maestro y el día cambiados por cambia y devuelve el diario comprobado.
+    Private Shared Function DiarioCambiado(agrupar As Boolean, cambia As Func(Of String, String), Optional ajusta As Action = Nothing) As List(Of String())
+        Dim carpeta As String = DiaDeEjemplo.Prepara(AplicacionContable.Contaplus)
+        For Each fichero In {"garnonor.xml", "2024-03-05.xml"}
+            File.WriteAllText(Path.Combine(carpeta, fichero), cambia(File.ReadAllText(Path.Combine(carpeta, fichero))))
+        Next
+        Assert.True(XmlDatosGenerales(Path.Combine(carpeta, "garnonor.xml")))
+        Assert.True(LeeConfiguracionDeCuentas(Path.Combine(Path.GetDirectoryName(GetType(ContaplusTests).Assembly.Location), "..", "Datos", "contaplus", "Garnonor.accounts.xml")))
+        ConfiguracionLocales(0).TicketsAgrupados = agrupar
+        If ajusta IsNot Nothing Then ajusta()
+        ProcesaFechas(#2024-03-05#, #2024-03-05#)
+        Dim diario = DiaDeEjemplo.CompruebaFicheros(Path.Combine(carpeta, "Diario.csv"), Path.Combine(carpeta, "Subcuentas.csv"))
+        Directory.Delete(carpeta, True)
+        Return diario
+    End Function
+
+    ' Con el IVA general al 7 %, cada documento lleva su línea de IVA del 7 % en la cuenta de ese IVA.
+    <Theory>
+    <InlineData(True)>
+    <InlineData(False)>
+    Public Sub IvaDelSiete_CadaDocumentoEnSuCuenta(agrupar As Boolean)
+        Dim diario = DiarioCambiado(agrupar, Function(t) t.Replace("VatRate=""0.21""", "VatRate=""0.07"""))
+
+        Dim siete = diario.Where(Function(f) f(9) = "7").Select(Function(f) f(2)).ToList()
+        Assert.Equal(If(agrupar, 5, 6), siete.Count)
+        Assert.All(siete, Sub(c) Assert.EndsWith("00021", c))
+    End Sub
+
+    ' Un cobro con una forma de pago que no está en el enlace se anota en la posición 1 (la tarjeta).
+    <Theory>
+    <InlineData(True)>
+    <InlineData(False)>
+    Public Sub FormaDePagoDesconocida_SeAnotaEnLaPosicion1(agrupar As Boolean)
+        Dim ventas = Function(t As String, cambia As Func(Of String, String)) cambia(t.Substring(0, t.IndexOf("<PurchaseInvoices>"))) & t.Substring(t.IndexOf("<PurchaseInvoices>"))
+        Dim tarjeta = DiarioCambiado(agrupar, Function(t) If(t.Contains("<PurchaseInvoices>"), ventas(t, Function(v) v.Replace("MethodId=""1""", "MethodId=""2""")), t))
+        Dim desconocida = DiarioCambiado(agrupar, Function(t) If(t.Contains("<PurchaseInvoices>"), ventas(t, Function(v) v.Replace("MethodId=""1""", "MethodId=""9""").Replace("MethodId=""2""", "MethodId=""9""")), t))
+
+        Assert.Equal(tarjeta, desconocida)
+    End Sub
+
+    ' Con dos TPV, los cobros en un punto de venta desconocido van al segundo (posición 1) y cada
+    ' documento sin pagos al primero, no al del documento anterior.
+    <Theory>
+    <InlineData(True)>
+    <InlineData(False)>
+    Public Sub DocumentosSinPagosYPuntoDeVentaDesconocido_VentasAlTpvQueToca(agrupar As Boolean)
+        Dim cambia = Function(t As String) As String
+                         If Not t.Contains("<Invoices>") Then Return t.Replace("<PointOfSale Id=""1"" Name=""TPV 1""/>", "<PointOfSale Id=""1"" Name=""TPV 1""/><PointOfSale Id=""2"" Name=""TPV 2""/>")
+                         Dim dia As New XmlDocument
+                         dia.LoadXml(t.Replace("PosId=""1""", "PosId=""5"""))
+                         Dim facturas = dia.SelectSingleNode("//Invoices")
+                         For Each factura As XmlNode In facturas.SelectNodes("Invoice").Cast(Of XmlNode).ToList()
+                             Dim copia = factura.CloneNode(True)
+                             copia.RemoveChild(copia.SelectSingleNode("Payments"))
+                             facturas.AppendChild(copia)
+                         Next
+                         Return dia.OuterXml
+                     End Function
+        Dim diario = DiarioCambiado(agrupar, cambia)
+
+        ' Ventas de los documentos sin pagos (TPV 1, sufijo 01): tickets y devoluciones agrupados o uno por documento.
+        Assert.Equal(If(agrupar, 4, 5), diario.Where(Function(f) f(2).StartsWith("70") And f(2).EndsWith("01")).Count())
+        Assert.Equal(If(agrupar, 4, 5), diario.Where(Function(f) f(2).StartsWith("70") And f(2).EndsWith("02")).Count())
+    End Sub
+
+    ' La devolución agrupada lleva como factura rectificada el número de su RelatedInvoice, o nada sin ella.
+    <Theory>
+    <InlineData(True, "01010101")>
+    <InlineData(False, "")>
+    Public Sub DevolucionesAgrupadas_FacturaRectificadaDeLaRelatedInvoice(relacionada As Boolean, esperada As String)
+        DiarioCambiado(True, Function(t) If(relacionada, t, t.Replace("<RelatedInvoice Serie=""T1"" Number=""101""/>", "")))
+
+        Assert.Equal(esperada, Asientos.Single(Function(a) a.TipoDeOperacion = Apuntes.TiposDeOperacion.ResumenDeRectificativas And a.TipoDeApunte = Apuntes.TiposDeApunte.Cliente).FacturaRectificada)
+    End Sub
+
+    ' Dos compras del proveedor con un código de cuenta de un carácter: cuenta generada (o la genérica
+    ' del almacén) en todas sus líneas y base 0 en cada línea del proveedor.
+    <Theory>
+    <InlineData(False, "40001007")>
+    <InlineData(True, "40000099")>
+    Public Sub DosCompras_CuentaDelProveedorYBaseDeSuLinea(generica As Boolean, cuenta As String)
+        Dim cambia = Function(t As String) As String
+                         Dim i = t.IndexOf("<PurchaseInvoice ")
+                         If i < 0 Then Return t
+                         Dim compra = t.Substring(i, t.IndexOf("</PurchaseInvoices>") - i).Replace("<Supplier Id=""7""", "<Supplier AccountCode=""4"" Id=""7""")
+                         Return t.Substring(0, i) & compra & compra.Replace("P77", "P78") & t.Substring(t.IndexOf("</PurchaseInvoices>"))
+                     End Function
+        Dim diario = DiarioCambiado(True, cambia, Sub()
+                                                      ConfiguracionAlmacenes(0).ModoCuentaGenericaProveedores = generica
+                                                      ConfiguracionAlmacenes(0).CuentaGenericaProveedores = "40000099"
+                                                  End Sub)
+
+        Dim proveedor = diario.Where(Function(f) f(5).StartsWith("S/Fac.")).ToList()
+        Assert.Equal(2, proveedor.Count)
+        Assert.All(proveedor, Sub(f) Assert.Equal(cuenta & " 0.00", f(2) & " " & f(29)))
+        Assert.Equal(2, diario.Where(Function(f) f(5).StartsWith("Pago S/Fac.") And f(2) = cuenta).Count())
+    End Sub
+
 End Class
 
 ' Preparación y comprobaciones compartidas por las pruebas de Contaplus y SaecData.

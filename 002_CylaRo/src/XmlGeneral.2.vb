@@ -177,6 +177,8 @@ Partial Public Class XmlGeneral
                 Next
 
                 XmlNodoPayments = XmlNodoInvoice.SelectNodes("Payments/Payment")
+                ' Sin pagos, el abono va al primer terminal.
+                IndiceOrderTicket = 0
 
                 ' A failure in any payment is shown and logged with the series and number, and the
                 ' rest of this invoice is still posted.
@@ -191,9 +193,9 @@ Partial Public Class XmlGeneral
                             For I = 0 To ConfiguracionLocales(Local).CountPaymentMethod
                                 If FormasdePago(I).Id = IdFormapago Then IndicePaymentMethod = I : Exit For
                             Next
-                            ' A MethodId missing from the configuration leaves the index at -1, so
-                            ' this line throws and control passes to the Catch below. Payments
-                            ' already summed for this invoice are kept.
+                            ' Una forma de pago que no está en el enlace se registra y se anota en
+                            ' la posición 1.
+                            If IndicePaymentMethod = -1 Then LineaLog("La tabla de formas de pago no se corresponde con la definida en el enlace para las ventas") : IndicePaymentMethod = 1
                             FormasdePago(IndicePaymentMethod).SumAmount += ImportePago
                             IndiceTpv2 = CInt(XmlNodoPayment.Attributes.GetNamedItem("PosId").Value)
                             IndiceOrderTicket = -1

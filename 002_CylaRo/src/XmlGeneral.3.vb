@@ -196,8 +196,8 @@ Partial Public Class XmlGeneral
                         Dim VatAmount_aux As Decimal = nodeTax.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
 
 
-                        '' Comprobamos el tipo de iva
-                        Dim tipoIvaActual As Double = VatRate * 100
+                        '' Comprobamos el tipo de iva (redondeado: 0.07 * 100 no da 7 exacto)
+                        Dim tipoIvaActual As Double = Math.Round(VatRate * 100, 2)
 
                         Dim IndiceIva As Integer = -1
                         For i = 0 To Declaraciones.ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
@@ -224,6 +224,8 @@ Partial Public Class XmlGeneral
 
                 ' Recorremos formas de pago se registra en la matriz FormasDePago() correspondiente
                 nodeListPayments = nodeInvoice.SelectNodes("Payments/Payment")
+                ' Sin pagos, la factura va al primer terminal.
+                IndiceDatafono = 0
                 Try
                     For Each nodePayments In nodeListPayments
 
@@ -247,6 +249,12 @@ Partial Public Class XmlGeneral
                                 Exit For
                             End If
                         Next
+                        ' Una forma de pago que no está en el enlace se registra y se anota en la
+                        ' posición 1.
+                        If IndiceFormapago = -1 Then
+                            Libreria.LineaLog("La tabla de formas de pago no se corresponde con la definida en el enlace para las ventas")
+                            IndiceFormapago = 1
+                        End If
                         FormasDePago(IndiceFormapago).SumAmount += TotalPago
                         FormasDePago(IndiceFormapago).SumTipAmount += ImportePagadoEfectivo
 
@@ -275,9 +283,7 @@ Partial Public Class XmlGeneral
 
                 decSumTotales += NetAmount
 
-                ' The whole invoice's net amount goes to the terminal of its last payment. With no
-                ' payments, IndiceDatafono keeps the previous invoice's value, or 0 for the first
-                ' invoice.
+                ' The whole invoice's net amount goes to the terminal of its last payment.
                 Datafonos(IndiceDatafono).SumAmmount = Datafonos(IndiceDatafono).SumAmmount + NetAmount
 
 

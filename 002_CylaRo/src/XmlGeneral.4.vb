@@ -136,11 +136,13 @@ Partial Public Class XmlGeneral
                 TaxAmount = Documento.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
 
                 ' Refunds carrying a RelatedInvoice element widen a second number range, which is
-                ' written out as FacturaRectificada on the customer line.
+                ' written out as FacturaRectificada on the customer line. El rango es el de los
+                ' números de las facturas rectificadas.
                 If Not IsNothing(Refund.SelectSingleNode("RelatedInvoice")) Then
                     SerieFactura = Refund.Attributes.GetNamedItem("Serie").Value
-                    If NumeroFactura < DesdeNumeroRectificada Then DesdeNumeroRectificada = Refund.Attributes.GetNamedItem("Number").Value
-                    If NumeroFactura > HastaNumeroRectificada Then HastaNumeroRectificada = Refund.Attributes.GetNamedItem("Number").Value
+                    Dim NumeroRectificada As Integer = Refund.SelectSingleNode("RelatedInvoice").Attributes.GetNamedItem("Number").Value
+                    If NumeroRectificada < DesdeNumeroRectificada Then DesdeNumeroRectificada = NumeroRectificada
+                    If NumeroRectificada > HastaNumeroRectificada Then HastaNumeroRectificada = NumeroRectificada
 
 
                 End If
@@ -155,7 +157,8 @@ Partial Public Class XmlGeneral
 
                         TbA = documentoI.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")
                         ToA = documentoI.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
-                        TvA = TvA * 100
+                        ' Redondeado: 0.07 * 100 en coma flotante no da 7 exacto.
+                        TvA = Math.Round(TvA * 100, 2)
                         NumeroDelIva = -1
                         For ii = 0 To ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
                             If Ivas(ii).Type = TvA Then
@@ -176,6 +179,8 @@ Partial Public Class XmlGeneral
                 Next
 
                 PaymentsRefund = Refund.SelectNodes("Payments/Payment")
+                ' Sin pagos, el abono va al primer terminal.
+                numero1 = 0
 
                 ' Any error while reading payments is shown and logged with the series and number.
                 ' The refund's totals are still accumulated after the catch.
@@ -193,6 +198,12 @@ Partial Public Class XmlGeneral
                                 Exit For
                             End If
                         Next
+                        ' Una forma de pago que no está en el enlace se registra y se anota en la
+                        ' posición 1.
+                        If PaymentMethodCode = -1 Then
+                            LineaLog("La tabla de formas de pago no se corresponde con la definida en el enlace para las ventas")
+                            PaymentMethodCode = 1
+                        End If
                         Formadepago(PaymentMethodCode).SumAmount += amount
 
                         numerotpv = documentop.Attributes.GetNamedItem("PosId").Value
@@ -208,6 +219,12 @@ Partial Public Class XmlGeneral
                                 Exit For
                             End If
                         Next
+                        ' Un punto de venta desconocido se registra y usa la posición 1, como en
+                        ' los demás documentos.
+                        If numero1 = -1 Then
+                            LineaLog("La tabla de Puntos de venta no se corresponde con la definida en el enlace")
+                            numero1 = 1
+                        End If
                     Next
                 Catch ex As Exception
                     MsgBox(ex.ToString, MsgBoxStyle.OkOnly, "Error al Contabilizar el documento")
@@ -307,6 +324,8 @@ Partial Public Class XmlGeneral
             If MySettings.AplicacionContable = AplicacionContable.Contasol Then
                 .FacturaRectificada = Microsoft.VisualBasic.Right(DesdeNumeroRectificada, 5).PadLeft(5, "0") & "-" & Microsoft.VisualBasic.Right(HastaNumeroRectificada, 5).PadLeft(5, "0")
             End If
+            ' Sin ninguna RelatedInvoice no hay factura rectificada.
+            If DesdeNumeroRectificada = "9999999" Then .FacturaRectificada = ""
             .DesdeNumero = DesdeNumero
             .HastaNumero = HastaNumero
             .Proyecto = Declaraciones.ConfiguracionLocales(Local).DepartamentoProyecto

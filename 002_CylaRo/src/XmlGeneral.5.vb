@@ -120,7 +120,7 @@ Partial Public Class XmlGeneral
                     Dim IdAlmacen As Integer = Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IdAlmacen
                     Dim AccountCode As String = ""
                     If Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).ModoCuentaGenericaProveedores = True Then
-                        Cliente.AccountCode = Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).CuentaGenericaProveedores
+                        AccountCode = Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).CuentaGenericaProveedores
                     Else
                         Cliente.AccountCode = ""
                         If Not IsNothing(Supplier.Attributes.GetNamedItem("AccountCode")) Then
@@ -129,9 +129,8 @@ Partial Public Class XmlGeneral
                         If AccountCode <> "" Then
                             ' A supplier code is kept only if it is numeric and starts with 40 or
                             ' 41; otherwise one is generated from the warehouse prefix and the
-                            ' supplier Id. Or does not short-circuit, so a one-character code
-                            ' throws in Substring even when Val is 0.
-                            If Val(AccountCode) = 0 Or (AccountCode.Substring(0, 2) <> "40" And AccountCode.Substring(0, 2) <> "41") Then
+                            ' supplier Id. Left admite códigos de un carácter.
+                            If Val(AccountCode) = 0 Or (Left(AccountCode, 2) <> "40" And Left(AccountCode, 2) <> "41") Then
                                 Dim PrefixLengths As Double
                                 PrefixLengths = Val(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).PrefijoCuentaProveedores)
                                 Dim PrefixLongitud As Integer = PrefixLengths.ToString().Length
@@ -160,9 +159,9 @@ Partial Public Class XmlGeneral
                             NetAmount = (Math.Round(CDec(Tax.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")), 2))
                             VatAmount = (Math.Round(CDec(Tax.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")), 2))
                             ' VatRate is a fraction and configured Type is a percentage, so 0.21
-                            ' is looked up as Type 21. The match below is an exact equality on
-                            ' that product.
-                            PvpVatAmount = PorcentajeIva * 100
+                            ' is looked up as Type 21. The product is rounded to two decimals
+                            ' (0.07 * 100 en coma flotante no da 7 exacto).
+                            PvpVatAmount = Math.Round(PorcentajeIva * 100, 2)
                             IndexTaxSelect = -1
                             For IndexTax = 0 To Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).NumeroDeCuentasDeIva - 1
                                 If (Vat(IndiceAlmacen, IndexTax).Type) = PvpVatAmount Then
@@ -241,7 +240,7 @@ Partial Public Class XmlGeneral
                         PorcentajeIva = Tax.Attributes.GetNamedItem("VatRate").Value.Replace(".", ",")
                         NetAmount = (Math.Round(CDec(Tax.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")), 2))
                         VatAmount = (Math.Round(CDec(Tax.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")), 2))
-                        PvpVatAmount = PorcentajeIva * 100
+                        PvpVatAmount = Math.Round(PorcentajeIva * 100, 2)
                         IndexTaxSelect = -1
                         For IndexTax = 0 To Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).NumeroDeCuentasDeIva - 1
                             If (ConfigAlmacenIva(IndexTax).Type) = PvpVatAmount Then
@@ -292,6 +291,11 @@ Partial Public Class XmlGeneral
                 Cliente.SumNetAmount = TaxNetAmount
                 Cliente.SumVatAmount = TaxNetVatAmount
 
+                ' A cero antes de la línea del proveedor, que lleva base y cuota 0 como la de la
+                ' primera factura, y el bucle de abajo acumula sólo lo de esta factura.
+                SumBaseImponible = 0
+                SumIvaAmount = 0
+
                 Apunte = New Apuntes
                 NumeroApunte = 1
                 Apunte.Local = IndexEmpresa
@@ -324,17 +328,12 @@ Partial Public Class XmlGeneral
                 Apunte.ZipCode = Cliente.ZipCode
                 Declaraciones.Asientos.Add(Apunte)
 
-                ' Reset after the supplier line so the loop below accumulates only the bases and
-                ' VAT posted for this invoice.
-                SumBaseImponible = 0
-                SumIvaAmount = 0
-
                 Dim NumeroLinea As Integer = 0
                 For i = 0 To Declaraciones.NumeroDeAlmacenes - 1
                     If Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).IndiceEmpresa).IdEmpresa <> "" Then
 
-                        ' Every warehouse is scanned over warehouse 0's count of VAT accounts.
-                        Dim NumeroLineasIvaCeros As Integer = Declaraciones.ConfiguracionAlmacenes(0).NumeroDeCuentasDeIva - 1
+                        ' Every warehouse is scanned over its own count of VAT accounts.
+                        Dim NumeroLineasIvaCeros As Integer = Declaraciones.ConfiguracionAlmacenes(i).NumeroDeCuentasDeIva - 1
                         PvpVatAmount = 0
                         ' PvpVatAmount is reused as the slot index here; its Double value is
                         ' converted to Integer when used as an array index.
@@ -427,7 +426,7 @@ Partial Public Class XmlGeneral
                     Apunte = New Apuntes
                     NumeroApunte += 1
                     Apunte.Local = IndexEmpresa
-                    Apunte.EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(0).IndiceEmpresa).IdEmpresa
+                    Apunte.EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).IndiceEmpresa).IdEmpresa
                     Apunte.TipoDeApunte = Apuntes.TiposDeApunte.Redondeo
                     Apunte.TipoDeOperacion = Apuntes.TiposDeOperacion.Compras
                     Apunte.NumeroDeAsiento = NumeroAsiento

@@ -176,8 +176,8 @@ Partial Public Class XmlGeneral
                             PorcentajeIva = CDbl(Pago.Attributes.GetNamedItem("VatRate").Value.Replace(".", ","))
                             BaseIva = Pago.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")
                             CuotaIva = Pago.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
-                            'Averiguamos el número de la cuenta de iva
-                            PorcentajeIva = PorcentajeIva * 100
+                            'Averiguamos el número de la cuenta de iva (redondeado: 0.07 * 100 no da 7 exacto)
+                            PorcentajeIva = Math.Round(PorcentajeIva * 100, 2)
                             PosicionDeTablaIva = -1
 
                             For iv = 0 To ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
@@ -200,6 +200,8 @@ Partial Public Class XmlGeneral
                     ' Payments are added per payment method by MethodId. Each payment also
                     ' resolves the till from its own PosId.
                     impuestos = Linea.SelectNodes("Payments/Payment")
+                    ' Sin pagos, la factura va al primer terminal.
+                    PosicionDeTablaPuntoVenta = 0
                     Try
                         For Each impuesto In impuestos
 
@@ -213,6 +215,12 @@ Partial Public Class XmlGeneral
                                     Exit For
                                 End If
                             Next
+                            ' Una forma de pago que no está en el enlace se registra y se anota en
+                            ' la posición 1.
+                            If PosicionDeTablaFormaPago = -1 Then
+                                LineaLog("La tabla de formas de pago no se corresponde con la definida en el enlace para las ventas")
+                                PosicionDeTablaFormaPago = 1
+                            End If
                             FormasDePago(PosicionDeTablaFormaPago).SumAmount += Importe
                             PuntoDeVenta = impuesto.Attributes.GetNamedItem("PosId").Value
                             PosicionDeTablaPuntoVenta = -1

@@ -161,8 +161,9 @@ Partial Public Class XmlGeneral
                         Dim sVatAmount As Decimal = Total.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
 
                         ' The XML gives the rate as a fraction and the configured Type is a
-                        ' percentage, so 0.21 becomes 21 before the comparison.
-                        Rate = sVatRate * 100
+                        ' percentage, so 0.21 becomes 21 before the comparison. Se redondea
+                        ' porque 0.07 * 100 en coma flotante no da 7 exacto.
+                        Rate = Math.Round(sVatRate * 100, 2)
                         Id = -1
                         For j = 0 To Declaraciones.ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
                             If Cuentasdeiva(j).Type = Rate Then
@@ -183,6 +184,8 @@ Partial Public Class XmlGeneral
                     End If
                 Next
                 Pagos = Invoice.SelectNodes("Payments/Payment")
+                ' Sin pagos, el abono va al primer punto de venta.
+                NumCta = 0
                 Try
                     For Each Pay As XmlNode In Pagos
                         If Pay Is Nothing Then Exit For
@@ -195,12 +198,16 @@ Partial Public Class XmlGeneral
                                 Exit For
                             End If
                         Next
+                        ' Una forma de pago que no está en el enlace se registra y se anota en la
+                        ' posición 1.
+                        If IndicePago = -1 Then
+                            Libreria.LineaLog("La tabla de formas de pago no se corresponde con la definida en el enlace para las ventas")
+                            IndicePago = 1
+                        End If
                         PaymentMethod(IndicePago).SumAmount += Amount
                         ' Tienda is reused here to hold the payment's PosId. NumCta ends up as the
                         ' POS of the last payment, and the whole invoice net is booked to that POS
-                        ' below. An unknown POS is logged and falls back to index 1. With no
-                        ' payments at all, NumCta keeps its value from the previous invoice, or 0
-                        ' on the first.
+                        ' below. An unknown POS is logged and falls back to index 1.
                         Tienda = Pay.Attributes.GetNamedItem("PosId").Value
                         NumCta = -1
                         For j As Integer = 0 To Declaraciones.ConfiguracionLocales(Local).NumeroDeTpvs - 1

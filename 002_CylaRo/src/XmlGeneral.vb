@@ -197,9 +197,10 @@ Partial Public Class XmlGeneral
                         '
                         ' Acumulamos los importes por Iva
                         '
-                        Importe = IvaRepercutido * 100
-                        ' The VAT rate is scaled by 100 and must equal a configured Type exactly.
-                        ' Type is a percentage, so a rate of 0.21 matches Type 21.
+                        Importe = Math.Round(IvaRepercutido * 100, 2)
+                        ' The VAT rate is scaled by 100 and must equal a configured Type. Type is
+                        ' a percentage, so a rate of 0.21 matches Type 21. Se redondea porque
+                        ' 0.07 * 100 en coma flotante no da 7 exacto.
                         Iva = -1
                         For contador = 0 To Declaraciones.ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
                             If TablaIvas(contador).Type = Importe Then
@@ -226,6 +227,8 @@ Partial Public Class XmlGeneral
                 ' Acumulamos los importes por Forma de pago
                 '
                 NodosPago = Nodo.SelectNodes("Payments/Payment")
+                ' Sin pagos, las ventas van al primer terminal.
+                posicion = 0
 
                 ' Any error while reading payments is logged with series and number. The remaining
                 ' payments of this invoice are then skipped, but its entries are still written
@@ -240,24 +243,25 @@ Partial Public Class XmlGeneral
                         '
                         Iva = -1
                         ' The bound is inclusive, unlike the VAT and terminal loops. It relies on
-                        ' the ReDim above, which leaves CountPaymentMethod + 1 slots. An unknown
-                        ' MethodId leaves Iva at -1, so the next indexing throws and lands in the
-                        ' handler below.
+                        ' the ReDim above, which leaves CountPaymentMethod + 1 slots. Una forma de
+                        ' pago que no está en el enlace se registra y se anota en la posición 1.
                         For contador = 0 To Declaraciones.ConfiguracionLocales(Local).CountPaymentMethod
                             If CuentasDeIvas(contador).Id = FormaDePago Then
                                 Iva = contador
                                 Exit For
                             End If
                         Next
+                        If Iva = -1 Then
+                            Libreria.LineaLog("La tabla de formas de pago no se corresponde con la definida en el enlace para las ventas")
+                            Iva = 1
+                        End If
                         '
                         ' Acumulamos el importe de la forma de pago
                         '
                         CuentasDeIvas(Iva).SumAmount = CuentasDeIvas(Iva).SumAmount + Importe
 
                         ' posicion is set per payment, so the last payment's PosId decides which
-                        ' terminal is credited with the invoice's net sales. With no payments,
-                        ' posicion keeps the value from the previous invoice, or 0 on the first
-                        ' one.
+                        ' terminal is credited with the invoice's net sales.
                         PoseId = NodoPayment.Attributes.GetNamedItem("PosId").Value
                         posicion = -1
                         For contador = 0 To Declaraciones.ConfiguracionLocales(Local).NumeroDeTpvs - 1
