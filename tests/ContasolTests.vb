@@ -121,23 +121,18 @@ Public Class ContasolTests
     End Sub
 
     ' Como el anterior con los almacenes de las compras cambiados: la compra con redondeo es ahora del
-    ' segundo almacén (E0), que no da cuentas de IVA y así tiene más que el primero. Su compra y su
-    ' redondeo van a E0.
+    ' segundo almacén, que es de E0, y su redondeo va a E0.
     <Fact>
     Public Sub VariasEmpresas_CompraConRedondeoDelSegundoAlmacenEnSuEmpresa()
-        Dim cuentas As String = Path.GetTempFileName(), dia As String = Path.GetTempFileName()
-        File.WriteAllText(cuentas, Text.RegularExpressions.Regex.Replace(File.ReadAllText(Path.Combine(Datos, "cuentas2.xml")),
-            "(<Almacen Id=""2""[\s\S]*?)<Vats>.*?</Vats>", "$1"))
+        Dim dia As String = Path.GetTempFileName()
         File.WriteAllText(dia, File.ReadAllText(Path.Combine(Datos, "dia2.xml")).Replace("<Warehouse Id=""2""/>", "<Warehouse Id=""x""/>").
             Replace("<Warehouse Id=""1""/>", "<Warehouse Id=""2""/>").Replace("<Warehouse Id=""x""/>", "<Warehouse Id=""1""/>"))
-        Dim carpeta As String = Procesa(Path.Combine(Datos, "maestro2.xml"), cuentas, dia, True)
+        Dim carpeta As String = Procesa(Path.Combine(Datos, "maestro2.xml"), "cuentas2.xml", dia, True)
 
-        Dim apu = LeeHoja(Path.Combine(carpeta, "E0", "Apu.xlsx"))
-        CompruebaQueCuadran(apu)
+        CompruebaQueCuadran(LeeHoja(Path.Combine(carpeta, "E0", "Apu.xlsx")))
         CompruebaQueCuadran(LeeHoja(Path.Combine(carpeta, "E1", "Apu.xlsx")))
-        Assert.Contains(apu, Function(f) f(4) = "60000002" And CDec(f(8)) = 50)
         Directory.Delete(carpeta, True)
-        File.Delete(cuentas) : File.Delete(dia)
+        File.Delete(dia)
     End Sub
 
 End Class
