@@ -51,13 +51,20 @@ Public Class CorreoTests
         Directory.Delete(carpeta, True)
     End Sub
 
-    <Fact>
-    Public Sub EnviarCorreo_SinServidor_DevuelveFalseYNoEnvia()
+    ' Sin servidor, o con un servidor que no contesta: devuelve False y no envía nada. El error no se
+    ' muestra en un mensaje, porque sin la consola (en el servicio) nadie lo cerraría.
+    <Theory>
+    <InlineData("", "2525")>
+    <InlineData("127.0.0.1", "1")>
+    Public Sub EnviarCorreo_SinServidorOQueNoContesta_DevuelveFalseYNoEnvia(servidor As String, puerto As String)
         Dim carpeta As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
-        AjustesDeCorreo("", carpeta)
+        AjustesDeCorreo(servidor, carpeta)
+        MySettings.Puerto = puerto
         Dim antes = Recibidos()
 
-        Assert.False(Enviar_Correo("Enlace contable", "texto", True))
+        Dim envio = Threading.Tasks.Task.Run(Function() Enviar_Correo("Enlace contable", "texto", True))
+        Assert.True(envio.Wait(30000))
+        Assert.False(envio.Result)
 
         Assert.Equal(antes, Recibidos())
         Directory.Delete(carpeta, True)

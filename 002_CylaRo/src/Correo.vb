@@ -108,7 +108,8 @@ Module Correo
                 ' Un envío fallido de una empresa anterior no se da por bueno.
                 If i = 0 Then XX = True
             Catch ex As Exception
-                MsgBox("Error al enviar el correo" & vbCrLf & ex.ToString)
+                ' Sólo con la consola abierta: el servicio no tiene pantalla y el mensaje lo pararía.
+                If System.Windows.Forms.Application.OpenForms.Count > 0 Then MsgBox("Error al enviar el correo" & vbCrLf & ex.ToString)
                 Errores_Log(ex.ToString)
                 XX = False
             End Try
