@@ -88,7 +88,8 @@ Public Class ContaplusTests
         Assert.All(siete, Sub(c) Assert.EndsWith("00021", c))
     End Sub
 
-    ' Un cobro con una forma de pago que no está en el enlace se anota en la posición 1 (la tarjeta).
+    ' Un cobro o un pago con una forma de pago que no está en el enlace se anota en la posición 1 (la
+    ' tarjeta). La compra C1/P77 ya se pagó con tarjeta.
     <Theory>
     <InlineData(True)>
     <InlineData(False)>
@@ -96,8 +97,10 @@ Public Class ContaplusTests
         Dim ventas = Function(t As String, cambia As Func(Of String, String)) cambia(t.Substring(0, t.IndexOf("<PurchaseInvoices>"))) & t.Substring(t.IndexOf("<PurchaseInvoices>"))
         Dim tarjeta = DiarioCambiado(agrupar, Function(t) If(t.Contains("<PurchaseInvoices>"), ventas(t, Function(v) v.Replace("MethodId=""1""", "MethodId=""2""")), t))
         Dim desconocida = DiarioCambiado(agrupar, Function(t) If(t.Contains("<PurchaseInvoices>"), ventas(t, Function(v) v.Replace("MethodId=""1""", "MethodId=""9""").Replace("MethodId=""2""", "MethodId=""9""")), t))
+        Dim compras = Function(t As String) t.Substring(0, t.IndexOf("<PurchaseInvoices>")) & t.Substring(t.IndexOf("<PurchaseInvoices>")).Replace("MethodId=""2""", "MethodId=""9""")
 
         Assert.Equal(tarjeta, desconocida)
+        Assert.Equal(DiarioCambiado(agrupar, Function(t) t), DiarioCambiado(agrupar, Function(t) If(t.Contains("<PurchaseInvoices>"), compras(t), t)))
     End Sub
 
     ' Con dos TPV, los cobros en un punto de venta desconocido van al segundo (posición 1) y cada

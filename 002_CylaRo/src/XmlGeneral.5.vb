@@ -194,15 +194,18 @@ Partial Public Class XmlGeneral
                             Dim IdMedioPago As Integer = Payment.Attributes.GetNamedItem("MethodId").Value
                             Dim ImportePago As Double = Payment.Attributes.GetNamedItem("Amount").Value.Replace(".", ",")
                             IndexPaymentMethods = -1
-                            ' An unknown MethodId either runs the scan past the array end or
-                            ' leaves the index at -1. Both throw, and the Catch below logs it and
-                            ' drops this note's remaining payments.
-                            For IndexAux = 0 To 999
+                            ' Una forma de pago que no está en la tabla del almacén se registra y
+                            ' se anota en la posición 1, como en las ventas.
+                            For IndexAux = 0 To PaymentMethods.Length - 1
                                 If PaymentMethods(IndexAux).Id = IdMedioPago Then
                                     IndexPaymentMethods = IndexAux
                                     Exit For
                                 End If
                             Next
+                            If IndexPaymentMethods = -1 Then
+                                Libreria.LineaLog("La tabla de formas de pago no se corresponde con la definida en el enlace para las compras")
+                                IndexPaymentMethods = 1
+                            End If
                             PaymentMethods(IndexPaymentMethods).SumAmount += ImportePago
                             NumeroLineasMedioPago(IndiceAlmacen) += 1
                         Next
@@ -271,14 +274,17 @@ Partial Public Class XmlGeneral
                         Dim IdMedioPago As Integer = Payment.Attributes.GetNamedItem("MethodId").Value
                         Dim ImportePago As Double = Payment.Attributes.GetNamedItem("Amount").Value.Replace(".", ",")
                         IndexPaymentMethods = -1
-                        ' This uses the same lookup as for delivery notes. Here a failure only
-                        ' logs and skips the remaining payments of the invoice.
-                        For IndexAux = 0 To 999
+                        ' La misma búsqueda que en los albaranes.
+                        For IndexAux = 0 To ConfigAlmacenPaymentMethods.Length - 1
                             If ConfigAlmacenPaymentMethods(IndexAux).Id = IdMedioPago Then
                                 IndexPaymentMethods = IndexAux
                                 Exit For
                             End If
                         Next
+                        If IndexPaymentMethods = -1 Then
+                            Libreria.LineaLog("La tabla de formas de pago no se corresponde con la definida en el enlace para las compras")
+                            IndexPaymentMethods = 1
+                        End If
                         ConfigAlmacenPaymentMethods(IndexPaymentMethods).SumAmount += ImportePago
 
                         NumeroLineasPago += 1
