@@ -97,9 +97,9 @@ Module Contaplus
                 ' Asientos holds the entries of every company. Only those of this company are
                 ' written.
                 If ApunteActual.EmpresaContable = EmpresaContable Then
-                    ' Sin DepartamentoProyecto, Departamento y Proyecto van vacíos.
-                    ' A comma at position 0, or no comma at all,
-                    ' gives two empty fields. For example, "10,OBRA" splits into "10" and "OBRA".
+                    ' Sin DepartamentoProyecto, Departamento y Proyecto van vacíos. A comma at
+                    ' position 0, or no comma at all, gives two empty fields. For example,
+                    ' "10,OBRA" splits into "10" and "OBRA".
                     ' Any later commas stay in Proyecto.
                     If Not IsNothing(ApunteActual.DepartamentoProyecto) Then
                         i = ApunteActual.DepartamentoProyecto.IndexOf(",")
