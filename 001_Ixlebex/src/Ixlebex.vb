@@ -254,7 +254,7 @@ Public Class Ixlebex
         ' there are none.
         If NumeroDeEmpresas = 0 Then
             MsgBox("Debe configurar la empresa antes que las cuentas")
-            If MySettings.TipoInstalacion = 0 Then
+            If MySettings.TipoInstalacion = InstalacionTipo.Hub Then
                 Dim Form As New frmEmpresas
                 Form.ShowDialog()
                 Form.Dispose()
@@ -553,7 +553,7 @@ Public Class Ixlebex
 
         If NumeroDeEmpresas = 0 Then
             MsgBox("Debe configurar la empresa antes que las cuentas")
-            If MySettings.TipoInstalacion = 0 Then
+            If MySettings.TipoInstalacion = InstalacionTipo.Hub Then
                 Dim Form As New frmEmpresas
                 Form.ShowDialog()
                 Form.Dispose()
@@ -566,7 +566,7 @@ Public Class Ixlebex
             End If
         End If
 
-        If MySettings.TipoInstalacion = 0 Then
+        If MySettings.TipoInstalacion = InstalacionTipo.Hub Then
                 Dim Form As New frmAlmacenes
                 Form.ShowDialog()
                 Form.Dispose()
