@@ -34,7 +34,7 @@ Public Class Ixlebex
         Dim fichero As String
 
         fichero = System.Windows.Forms.Application.StartupPath & "\Garnonor.config.xml"
-        Dim NoExisteFichero As Errores
+        Dim ErrorFicheroCuentas As Errores
         ' The Garnonor service is stopped while the console is open and started again in
         ' label_Salir_Click. A failure here is only logged.
         Try
@@ -129,11 +129,11 @@ Public Class Ixlebex
             ElseIf EstadoDeError = Errores.FicheroCuentasNoexiste Then
                 ' Remembers the accounts-file error so it can be reported after the form is drawn.
                 ' EstadoDeError is cleared so the loop ends.
-                NoExisteFichero = EstadoDeError
+                ErrorFicheroCuentas = EstadoDeError
                 EstadoDeError = 0
                 ReiniciarDatos = True
             ElseIf EstadoDeError = Errores.FicheroCuentasDañado Then
-                NoExisteFichero = EstadoDeError
+                ErrorFicheroCuentas = EstadoDeError
                 EstadoDeError = 0
                 ReiniciarDatos = True
             End If
@@ -199,9 +199,9 @@ Public Class Ixlebex
         Me.BackColor = Color.White
         If MySettings.TipoInstalacion = InstalacionTipo.Hub Then label_EnlaceContable.Text = "enlace contable acms" Else label_EnlaceContable.Text = "enlace contable"
         Me.Refresh()
-        If NoExisteFichero = Errores.FicheroCuentasNoexiste Then
+        If ErrorFicheroCuentas = Errores.FicheroCuentasNoexiste Then
             MsgBox("No existe el fichero de configuración de cuentas. Debe realizar la configuración de cuentas")
-        ElseIf NoExisteFichero = Errores.FicheroCuentasDañado Then
+        ElseIf ErrorFicheroCuentas = Errores.FicheroCuentasDañado Then
             MsgBox("El fichero de configuración está dañado. Debe realizar la configuración de cuentas")
         End If
         ' While the accounts file is missing or damaged, generation stays disabled and only the
