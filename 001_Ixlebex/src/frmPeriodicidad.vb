@@ -5,37 +5,37 @@ Public Class frmPeriodicidad
     ''' </summary>
     Private Sub rbDiaria_CheckedChanged(sender As Object, e As EventArgs) Handles rbDiaria.CheckedChanged
         If rbDiaria.Checked = True Then
-            Declaraciones.MySettings.Periodicidad = 1
+            Declaraciones.MySettings.Periodicidad = Periodicidad.Diaria
         End If
     End Sub
 
     Private Sub rbSemanal_CheckedChanged(sender As Object, e As EventArgs) Handles rbSemanal.CheckedChanged
         If rbSemanal.Checked = True Then
-            Declaraciones.MySettings.Periodicidad = 2
+            Declaraciones.MySettings.Periodicidad = Periodicidad.Semanal
         End If
     End Sub
 
     Private Sub rbMensual_CheckedChanged(sender As Object, e As EventArgs) Handles rbMensual.CheckedChanged
         If rbMensual.Checked = True Then
-            Declaraciones.MySettings.Periodicidad = 3
+            Declaraciones.MySettings.Periodicidad = Periodicidad.Mensual
         End If
     End Sub
 
     Private Sub rbTrimestral_CheckedChanged(sender As Object, e As EventArgs) Handles rbTrimestral.CheckedChanged
         If rbTrimestral.Checked = True Then
-            Declaraciones.MySettings.Periodicidad = 4
+            Declaraciones.MySettings.Periodicidad = Periodicidad.Trimestral
         End If
     End Sub
 
     Private Sub frmPeriodicidad_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         Select Case Declaraciones.MySettings.Periodicidad
-            Case 1
+            Case Periodicidad.Diaria
                 rbDiaria.Checked = True
-            Case 2
+            Case Periodicidad.Semanal
                 rbSemanal.Checked = True
-            Case 3
+            Case Periodicidad.Mensual
                 rbMensual.Checked = True
-            Case 4
+            Case Periodicidad.Trimestral
                 rbTrimestral.Checked = True
             ' Unknown codes fall back to daily, and checking rbDiaria fires its handler, which
             ' stores 1.
@@ -51,13 +51,13 @@ Public Class frmPeriodicidad
 
     Private Sub label_Salir_Click(sender As Object, e As EventArgs) Handles label_Salir.Click
         If rbDiaria.Checked = True Then
-            Declaraciones.MySettings.Periodicidad = 1
+            Declaraciones.MySettings.Periodicidad = Periodicidad.Diaria
         ElseIf rbSemanal.Checked = True Then
-            Declaraciones.MySettings.Periodicidad = 2
+            Declaraciones.MySettings.Periodicidad = Periodicidad.Semanal
         ElseIf rbMensual.Checked = True Then
-            Declaraciones.MySettings.Periodicidad = 3
+            Declaraciones.MySettings.Periodicidad = Periodicidad.Mensual
         Else
-            Declaraciones.MySettings.Periodicidad = 4
+            Declaraciones.MySettings.Periodicidad = Periodicidad.Trimestral
         End If
         ' The time comes from the label, not the picker, so a picker change not confirmed with
         ' label_aceptar is lost.
