@@ -217,9 +217,9 @@ Public Class frmAplicaciones
         Else
             Return
         End If
-        If MySettings.VersionAgora = 2 Then
+        If MySettings.VersionAgora = VersionAgora.Retail Then
             lblTipoInstalacion.Text = "Agora Retail" + lblTipoInstalacion.Text
-        ElseIf MySettings.VersionAgora = 1 Then
+        ElseIf MySettings.VersionAgora = VersionAgora.Restauracion Then
             lblTipoInstalacion.Text = "Agora Restaurant" + lblTipoInstalacion.Text
         End If
     End Sub
