@@ -20,8 +20,7 @@ Public Class frmAlmacenes
 
     Private Sub frmAlmacenes_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim i, Fila As Integer
-        Dim Dat As Integer = NumeroDeAlmacenes - 1
-        For i = 0 To Dat
+        For i = 0 To NumeroDeAlmacenes - 1
             If ConfiguracionAlmacenes(i).IdAlmacen <> "" Then
                 dgvAlmacenes.Rows.Add()
                 dgvAlmacenes.Rows(Fila).Cells("dgvIdAlmacen").Value = ConfiguracionAlmacenes(i).IdAlmacen
