@@ -102,8 +102,8 @@ Public Class frmAplicaciones
     ''' check show a message; missing folders only turn their label red.
     ''' </summary>
     Private Function VerificaDatosAplicaciones() As Boolean
-        Dim codigoEmpresaEstablecido As Boolean
-        codigoEmpresaEstablecido = True
+        Dim datosCorrectos As Boolean
+        datosCorrectos = True
         If ControlLicencias.LeeTipoDeInstalacion(tbRutaAis.Text) = InstalacionTipo.ninguna Then
             MsgBox("La ruta indicada no se corresponde con una instalación de Ágora", MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "¡Atención!")
             lblRutaAis.ForeColor = Color.Crimson
@@ -115,17 +115,17 @@ Public Class frmAplicaciones
             Return False
         ElseIf Not IO.Directory.Exists(tbCarpetaDeTrabajo.Text) Then
             lblCarpetaDeTrabajo.ForeColor = Color.Crimson
-            codigoEmpresaEstablecido = False
+            datosCorrectos = False
             tbCarpetaDeTrabajo.Select()
             Return False
         ElseIf rbSociedadUnica.Checked And (tbCodigoEmpresa.Text = "") Then
             MsgBox("Debe indicar el código de la empresa contable")
-            codigoEmpresaEstablecido = False
+            datosCorrectos = False
             lblEmpresaContable.ForeColor = Color.Crimson
             tbCodigoEmpresa.Select()
             Return False
         Else
-            Return codigoEmpresaEstablecido
+            Return datosCorrectos
         End If
     End Function
     Private Sub tbCarpetaDeTrabajo_LostFocus(sender As Object, e As EventArgs) Handles tbCarpetaDeTrabajo.LostFocus
