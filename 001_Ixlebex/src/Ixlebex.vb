@@ -68,11 +68,11 @@ Public Class Ixlebex
                 Else
                     ' In single-company mode slot 0 is always used, and it is given the single
                     ' company code before the dialog opens.
-                    Dim Empresa As New frmDatosEmpresa With {
+                    Dim FormEmpresa As New frmDatosEmpresa With {
                         .Empresa = 0
                     }
-                    ConfiguracionEmpresas(Empresa.Empresa).IdEmpresa = MySettings.CodigoEmpresaUnico
-                    Empresa.ShowDialog()
+                    ConfiguracionEmpresas(FormEmpresa.Empresa).IdEmpresa = MySettings.CodigoEmpresaUnico
+                    FormEmpresa.ShowDialog()
                 End If
                 ' Without a saved configuration the console cannot continue, so End stops the
                 ' process.
@@ -92,11 +92,11 @@ Public Class Ixlebex
                 If MySettings.ModoSociedad = Modo.MultiplesSociedades Then
                     frmEmpresas.ShowDialog()
                 Else
-                    Dim Empresa As New frmDatosEmpresa With {
+                    Dim FormEmpresa As New frmDatosEmpresa With {
                         .Empresa = 0
                     }
-                    ConfiguracionEmpresas(Empresa.Empresa).IdEmpresa = MySettings.CodigoEmpresaUnico
-                    Empresa.ShowDialog()
+                    ConfiguracionEmpresas(FormEmpresa.Empresa).IdEmpresa = MySettings.CodigoEmpresaUnico
+                    FormEmpresa.ShowDialog()
                 End If
                 If Not GuardaConfiguracion(fichero) Then
                     MsgBox("No se pudo guardar la configuración. Verifique que tiene permisos de escritura en la carpeta de instalación")
