@@ -34,7 +34,7 @@ Public Class Ixlebex
         Dim fichero As String
 
         fichero = System.Windows.Forms.Application.StartupPath & "\Garnonor.config.xml"
-        Dim NoExisteFichero As Errores
+        Dim ErrorFicheroCuentas As Errores
         ' The Garnonor service is stopped while the console is open and started again in
         ' label_Salir_Click. A failure here is only logged.
         Try
@@ -68,11 +68,11 @@ Public Class Ixlebex
                 Else
                     ' In single-company mode slot 0 is always used, and it is given the single
                     ' company code before the dialog opens.
-                    Dim Empresa As New frmDatosEmpresa With {
+                    Dim FormEmpresa As New frmDatosEmpresa With {
                         .Empresa = 0
                     }
-                    ConfiguracionEmpresas(Empresa.Empresa).IdEmpresa = MySettings.CodigoEmpresaUnico
-                    Empresa.ShowDialog()
+                    ConfiguracionEmpresas(FormEmpresa.Empresa).IdEmpresa = MySettings.CodigoEmpresaUnico
+                    FormEmpresa.ShowDialog()
                 End If
                 ' Without a saved configuration the console cannot continue, so End stops the
                 ' process.
@@ -92,11 +92,11 @@ Public Class Ixlebex
                 If MySettings.ModoSociedad = Modo.MultiplesSociedades Then
                     frmEmpresas.ShowDialog()
                 Else
-                    Dim Empresa As New frmDatosEmpresa With {
+                    Dim FormEmpresa As New frmDatosEmpresa With {
                         .Empresa = 0
                     }
-                    ConfiguracionEmpresas(Empresa.Empresa).IdEmpresa = MySettings.CodigoEmpresaUnico
-                    Empresa.ShowDialog()
+                    ConfiguracionEmpresas(FormEmpresa.Empresa).IdEmpresa = MySettings.CodigoEmpresaUnico
+                    FormEmpresa.ShowDialog()
                 End If
                 If Not GuardaConfiguracion(fichero) Then
                     MsgBox("No se pudo guardar la configuración. Verifique que tiene permisos de escritura en la carpeta de instalación")
@@ -129,11 +129,11 @@ Public Class Ixlebex
             ElseIf EstadoDeError = Errores.FicheroCuentasNoexiste Then
                 ' Remembers the accounts-file error so it can be reported after the form is drawn.
                 ' EstadoDeError is cleared so the loop ends.
-                NoExisteFichero = EstadoDeError
+                ErrorFicheroCuentas = EstadoDeError
                 EstadoDeError = 0
                 ReiniciarDatos = True
             ElseIf EstadoDeError = Errores.FicheroCuentasDañado Then
-                NoExisteFichero = EstadoDeError
+                ErrorFicheroCuentas = EstadoDeError
                 EstadoDeError = 0
                 ReiniciarDatos = True
             End If
@@ -199,9 +199,9 @@ Public Class Ixlebex
         Me.BackColor = Color.White
         If MySettings.TipoInstalacion = InstalacionTipo.Hub Then label_EnlaceContable.Text = "enlace contable acms" Else label_EnlaceContable.Text = "enlace contable"
         Me.Refresh()
-        If NoExisteFichero = Errores.FicheroCuentasNoexiste Then
+        If ErrorFicheroCuentas = Errores.FicheroCuentasNoexiste Then
             MsgBox("No existe el fichero de configuración de cuentas. Debe realizar la configuración de cuentas")
-        ElseIf NoExisteFichero = Errores.FicheroCuentasDañado Then
+        ElseIf ErrorFicheroCuentas = Errores.FicheroCuentasDañado Then
             MsgBox("El fichero de configuración está dañado. Debe realizar la configuración de cuentas")
         End If
         ' While the accounts file is missing or damaged, generation stays disabled and only the
@@ -254,7 +254,7 @@ Public Class Ixlebex
         ' there are none.
         If NumeroDeEmpresas = 0 Then
             MsgBox("Debe configurar la empresa antes que las cuentas")
-            If MySettings.TipoInstalacion = 0 Then
+            If MySettings.TipoInstalacion = InstalacionTipo.Hub Then
                 Dim Form As New frmEmpresas
                 Form.ShowDialog()
                 Form.Dispose()
@@ -553,7 +553,7 @@ Public Class Ixlebex
 
         If NumeroDeEmpresas = 0 Then
             MsgBox("Debe configurar la empresa antes que las cuentas")
-            If MySettings.TipoInstalacion = 0 Then
+            If MySettings.TipoInstalacion = InstalacionTipo.Hub Then
                 Dim Form As New frmEmpresas
                 Form.ShowDialog()
                 Form.Dispose()
@@ -566,7 +566,7 @@ Public Class Ixlebex
             End If
         End If
 
-        If MySettings.TipoInstalacion = 0 Then
+        If MySettings.TipoInstalacion = InstalacionTipo.Hub Then
                 Dim Form As New frmAlmacenes
                 Form.ShowDialog()
                 Form.Dispose()

@@ -102,8 +102,8 @@ Public Class frmAplicaciones
     ''' check show a message; missing folders only turn their label red.
     ''' </summary>
     Private Function VerificaDatosAplicaciones() As Boolean
-        Dim codigoEmpresaEstablecido As Boolean
-        codigoEmpresaEstablecido = True
+        Dim datosCorrectos As Boolean
+        datosCorrectos = True
         If ControlLicencias.LeeTipoDeInstalacion(tbRutaAis.Text) = InstalacionTipo.ninguna Then
             MsgBox("La ruta indicada no se corresponde con una instalación de Ágora", MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "¡Atención!")
             lblRutaAis.ForeColor = Color.Crimson
@@ -115,17 +115,17 @@ Public Class frmAplicaciones
             Return False
         ElseIf Not IO.Directory.Exists(tbCarpetaDeTrabajo.Text) Then
             lblCarpetaDeTrabajo.ForeColor = Color.Crimson
-            codigoEmpresaEstablecido = False
+            datosCorrectos = False
             tbCarpetaDeTrabajo.Select()
             Return False
         ElseIf rbSociedadUnica.Checked And (tbCodigoEmpresa.Text = "") Then
             MsgBox("Debe indicar el código de la empresa contable")
-            codigoEmpresaEstablecido = False
+            datosCorrectos = False
             lblEmpresaContable.ForeColor = Color.Crimson
             tbCodigoEmpresa.Select()
             Return False
         Else
-            Return codigoEmpresaEstablecido
+            Return datosCorrectos
         End If
     End Function
     Private Sub tbCarpetaDeTrabajo_LostFocus(sender As Object, e As EventArgs) Handles tbCarpetaDeTrabajo.LostFocus
@@ -217,9 +217,9 @@ Public Class frmAplicaciones
         Else
             Return
         End If
-        If MySettings.VersionAgora = 2 Then
+        If MySettings.VersionAgora = VersionAgora.Retail Then
             lblTipoInstalacion.Text = "Agora Retail" + lblTipoInstalacion.Text
-        ElseIf MySettings.VersionAgora = 1 Then
+        ElseIf MySettings.VersionAgora = VersionAgora.Restauracion Then
             lblTipoInstalacion.Text = "Agora Restaurant" + lblTipoInstalacion.Text
         End If
     End Sub
