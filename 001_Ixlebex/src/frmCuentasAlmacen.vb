@@ -72,7 +72,7 @@ Public Class frmCuentasAlmacen
 
         ' And binds tighter than Or, so this reads (version 1 and build below 471) or (version 2
         ' and build below 271). Those builds get purchase export switched off before saving.
-        If MySettings.VersionAgora = 1 And CompilacionAgora < 471 Or MySettings.VersionAgora = 2 And CompilacionAgora < 271 Then
+        If MySettings.VersionAgora = VersionAgora.Restauracion And CompilacionAgora < 471 Or MySettings.VersionAgora = VersionAgora.Retail And CompilacionAgora < 271 Then
             cbCompras.Checked = False
             ConfiguracionAlmacenes(Almacen).TraspasarCompras = cbCompras.Checked
         End If

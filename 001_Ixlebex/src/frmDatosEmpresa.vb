@@ -31,8 +31,8 @@ Public Class frmDatosEmpresa
         ' A partir de esta versión dejamos de usar el modo depuración en Agora[-Ip] para poder hacer sustituciones masivas y descomentamos el código en el enlace
         ' ---------------------------------------------------------------------------------------------------------------------------------------------------------------
         ' ---------------------------------------------------------------------------------------------------------------------------------------------------------------
-        If (MySettings.VersionAgora = 1 And CompilacionAgora < 471) _
-           Or (MySettings.VersionAgora = 2 And CompilacionAgora < 271) Then
+        If (MySettings.VersionAgora = VersionAgora.Restauracion And CompilacionAgora < 471) _
+           Or (MySettings.VersionAgora = VersionAgora.Retail And CompilacionAgora < 271) Then
 
             cbCompras.Checked = False
             ConfiguracionEmpresas(Empresa).TraspasarCompras = False
@@ -55,8 +55,8 @@ Public Class frmDatosEmpresa
         ' ---------------------------------------------------------------------------------------------------------------------------------------------------------------
         ' ---------------------------------------------------------------------------------------------------------------------------------
         ' comprueba que estamos pidiendo una versión igual o menor que el código en que se deja de usar actualmente el modo depuración
-        If (MySettings.VersionAgora = 1 And CompilacionAgora < 471) _
-           Or (MySettings.VersionAgora = 2 And CompilacionAgora < 271) Then
+        If (MySettings.VersionAgora = VersionAgora.Restauracion And CompilacionAgora < 471) _
+           Or (MySettings.VersionAgora = VersionAgora.Retail And CompilacionAgora < 271) Then
 
             cbCompras.Checked = False
             ConfiguracionEmpresas(Empresa).TraspasarCompras = cbCompras.Checked
