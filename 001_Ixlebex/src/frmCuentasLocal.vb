@@ -406,7 +406,7 @@ Public Class frmCuentasLocal
     Private Sub FormatoCampos()
 
         Dim dataGridViewTextBoxCell As DataGridViewTextBoxCell
-        Dim Catalog As String = "000000000000"
+        Dim Mascara As String = "000000000000"
         ' Indican el número de dígitos que quedan disponibles para diferenciar la empresa y el TPV
         Dim DigitosParaEmpresa, DigitosParaTPV As Integer
         If DigitosPlanContable = 0 Then MsgBox("Existe un error en la definición de la empresa. Debe corregirlo", MsgBoxStyle.Critical, "¡Advertencia!")
@@ -428,20 +428,20 @@ Public Class frmCuentasLocal
                 DigitosParaTPV = DigitosPlanContable - 6
         End Select
 
-        ' Catalog holds 12 zeros, so a DigitosPlanContable above 12 makes Substring throw.
-        mtbCuentaClientes.Mask = Catalog.Substring(0, DigitosPlanContable)
-        mtbCuentaGenerica.Mask = Catalog.Substring(0, DigitosPlanContable)
-        mtbDiferenciasRedondeo.Mask = Catalog.Substring(0, DigitosPlanContable)
-        mtbInvitaciones.Mask = Catalog.Substring(0, DigitosPlanContable)
-        mtbPropinas.Mask = Catalog.Substring(0, DigitosPlanContable)
-        mtbPrefijoClientes.Mask = Catalog.Substring(0, 3)
+        ' Mascara holds 12 zeros, so a DigitosPlanContable above 12 makes Substring throw.
+        mtbCuentaClientes.Mask = Mascara.Substring(0, DigitosPlanContable)
+        mtbCuentaGenerica.Mask = Mascara.Substring(0, DigitosPlanContable)
+        mtbDiferenciasRedondeo.Mask = Mascara.Substring(0, DigitosPlanContable)
+        mtbInvitaciones.Mask = Mascara.Substring(0, DigitosPlanContable)
+        mtbPropinas.Mask = Mascara.Substring(0, DigitosPlanContable)
+        mtbPrefijoClientes.Mask = Mascara.Substring(0, 3)
         ' Prefixes are the 3-digit group plus the local field. With 8 digits the masks are 5 long,
         ' matching "700" & CuentaBase.
-        mtbPrefijoTickets.Mask = Catalog.Substring(0, DigitosParaEmpresa + 3)
-        mtbPrefijoFacturas.Mask = Catalog.Substring(0, DigitosParaEmpresa + 3)
-        mtbPrefijoAbonoTickets.Mask = Catalog.Substring(0, DigitosParaEmpresa + 3)
-        mtbPrefijoFacturas.Mask = Catalog.Substring(0, DigitosParaEmpresa + 3)
-        mtbPrefijoAbonos.Mask = Catalog.Substring(0, DigitosParaEmpresa + 3)
+        mtbPrefijoTickets.Mask = Mascara.Substring(0, DigitosParaEmpresa + 3)
+        mtbPrefijoFacturas.Mask = Mascara.Substring(0, DigitosParaEmpresa + 3)
+        mtbPrefijoAbonoTickets.Mask = Mascara.Substring(0, DigitosParaEmpresa + 3)
+        mtbPrefijoFacturas.Mask = Mascara.Substring(0, DigitosParaEmpresa + 3)
+        mtbPrefijoAbonos.Mask = Mascara.Substring(0, DigitosParaEmpresa + 3)
         ' Esta parte es más complicada debido a que debemos crear los objetos manualmente
         ' Ya que VS no los crea en el editor de columnas
         dataGridViewTextBoxCell = DirectCast(dgvTiposDeIvaVentas.Columns.Item("CuentaIva").CellTemplate, DataGridViewTextBoxCell)
@@ -456,7 +456,7 @@ Public Class frmCuentasLocal
         dataGridViewTextBoxCell = DirectCast(dgvVentas.Columns.Item(2).CellTemplate, DataGridViewTextBoxCell)
         dataGridViewTextBoxCell.MaxInputLength = DigitosParaTPV
         dgvVentas.Columns.Item(2).CellTemplate = dataGridViewTextBoxCell
-        mtbCuentaGenerica.Mask = Catalog.Substring(0, DigitosPlanContable)
+        mtbCuentaGenerica.Mask = Mascara.Substring(0, DigitosPlanContable)
 
     End Sub
 
