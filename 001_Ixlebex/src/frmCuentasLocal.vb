@@ -118,12 +118,12 @@ Public Class frmCuentasLocal
 
     ''' <summary>
     ''' Builds default accounts from a 3-digit group, the local Id and an Id field. The case table
-    ''' keeps 3 + UltimosDigitosPlan + DigitosParaTPV equal to DigitosPlanContable. With 8 digits
+    ''' keeps 3 + DigitosParaLocal + DigitosParaTPV equal to DigitosPlanContable. With 8 digits
     ''' and IdLocal "5", CuentaBase is "05", the client account is "43005000" and the ticket prefix
     ''' is "70005".
     ''' </summary>
     Sub ValoresPorDefectoVentas()
-        Dim UltimosDigitosPlan, DigitosParaTPV As Integer
+        Dim DigitosParaLocal, DigitosParaTPV As Integer
         Dim CuentaBase As String
 
         ' Indican el número de dígitos que quedan disponibles para diferenciar la empresa y el TPV
@@ -133,26 +133,26 @@ Public Class frmCuentasLocal
         ' down reject that with ArgumentOutOfRangeException.
         Select Case DigitosPlanContable
             Case 6
-                UltimosDigitosPlan = 1
+                DigitosParaLocal = 1
                 DigitosParaTPV = 2
             Case 7
-                UltimosDigitosPlan = 1
+                DigitosParaLocal = 1
                 DigitosParaTPV = 3
             Case 8
-                UltimosDigitosPlan = 2
+                DigitosParaLocal = 2
                 DigitosParaTPV = 3
             Case 9
-                UltimosDigitosPlan = 2
+                DigitosParaLocal = 2
                 DigitosParaTPV = 4
             Case Else
-                UltimosDigitosPlan = 3
+                DigitosParaLocal = 3
                 DigitosParaTPV = DigitosPlanContable - 6
         End Select
         ' Cargamos los valores por defecto
         ' Depende de los dígitos del plan contable que tenga la empresa
-        CuentaBase = ConfiguracionLocales(local).IdLocal.PadLeft(UltimosDigitosPlan, "0")
+        CuentaBase = ConfiguracionLocales(local).IdLocal.PadLeft(DigitosParaLocal, "0")
         ' CuentaBase comes from PadLeft, which only pads. An IdLocal longer than
-        ' UltimosDigitosPlan is kept whole, and the accounts below then grow past
+        ' DigitosParaLocal is kept whole, and the accounts below then grow past
         ' DigitosPlanContable.
         ConfiguracionLocales(local).TraspasarVentas = True
         ' PadRight fills the remaining positions with zeros: with 8 digits, "769" & "05" becomes
@@ -408,23 +408,23 @@ Public Class frmCuentasLocal
         Dim dataGridViewTextBoxCell As DataGridViewTextBoxCell
         Dim Mascara As String = "000000000000"
         ' Indican el número de dígitos que quedan disponibles para diferenciar la empresa y el TPV
-        Dim DigitosParaEmpresa, DigitosParaTPV As Integer
+        Dim DigitosParaLocal, DigitosParaTPV As Integer
         If DigitosPlanContable = 0 Then MsgBox("Existe un error en la definición de la empresa. Debe corregirlo", MsgBoxStyle.Critical, "¡Advertencia!")
         Select Case DigitosPlanContable
             Case 6
-                DigitosParaEmpresa = 1
+                DigitosParaLocal = 1
                 DigitosParaTPV = 2
             Case 7
-                DigitosParaEmpresa = 1
+                DigitosParaLocal = 1
                 DigitosParaTPV = 3
             Case 8
-                DigitosParaEmpresa = 2
+                DigitosParaLocal = 2
                 DigitosParaTPV = 3
             Case 9
-                DigitosParaEmpresa = 2
+                DigitosParaLocal = 2
                 DigitosParaTPV = 4
             Case Else
-                DigitosParaEmpresa = 3
+                DigitosParaLocal = 3
                 DigitosParaTPV = DigitosPlanContable - 6
         End Select
 
@@ -437,11 +437,11 @@ Public Class frmCuentasLocal
         mtbPrefijoClientes.Mask = Mascara.Substring(0, 3)
         ' Prefixes are the 3-digit group plus the local field. With 8 digits the masks are 5 long,
         ' matching "700" & CuentaBase.
-        mtbPrefijoTickets.Mask = Mascara.Substring(0, DigitosParaEmpresa + 3)
-        mtbPrefijoFacturas.Mask = Mascara.Substring(0, DigitosParaEmpresa + 3)
-        mtbPrefijoAbonoTickets.Mask = Mascara.Substring(0, DigitosParaEmpresa + 3)
-        mtbPrefijoFacturas.Mask = Mascara.Substring(0, DigitosParaEmpresa + 3)
-        mtbPrefijoAbonos.Mask = Mascara.Substring(0, DigitosParaEmpresa + 3)
+        mtbPrefijoTickets.Mask = Mascara.Substring(0, DigitosParaLocal + 3)
+        mtbPrefijoFacturas.Mask = Mascara.Substring(0, DigitosParaLocal + 3)
+        mtbPrefijoAbonoTickets.Mask = Mascara.Substring(0, DigitosParaLocal + 3)
+        mtbPrefijoFacturas.Mask = Mascara.Substring(0, DigitosParaLocal + 3)
+        mtbPrefijoAbonos.Mask = Mascara.Substring(0, DigitosParaLocal + 3)
         ' Esta parte es más complicada debido a que debemos crear los objetos manualmente
         ' Ya que VS no los crea en el editor de columnas
         dataGridViewTextBoxCell = DirectCast(dgvTiposDeIvaVentas.Columns.Item("CuentaIva").CellTemplate, DataGridViewTextBoxCell)
