@@ -14,8 +14,8 @@ Module Configuraciones
     Function XmlDatosGenerales(Fichero As String) As Boolean
 
         Dim Xml As XmlDocument
-        Dim NodoSociedad As Xml.XmlNodeList
-        Dim Sociedad As Xml.XmlNode
+        Dim NodoFormasDePago As Xml.XmlNodeList
+        Dim FormaDePago As Xml.XmlNode
         Dim i As Integer
         Dim NodoIva, NodoLocal As Xml.XmlNodeList
         Dim TipoIva, Local As Xml.XmlNode
@@ -28,8 +28,8 @@ Module Configuraciones
             Xml = New XmlDocument
             Xml.Load(Fichero)
             LineaLog("Obtengo Métodos de pago")
-            NodoSociedad = Xml.SelectNodes("//PaymentMethods/PaymentMethod")
-            NumeroDeFormasDePago = NodoSociedad.Count
+            NodoFormasDePago = Xml.SelectNodes("//PaymentMethods/PaymentMethod")
+            NumeroDeFormasDePago = NodoFormasDePago.Count
             ' ReDim N gives N + 1 slots: slot 0 holds the built-in cash method and the file's
             ' methods fill slots 1 to N. Methods with a DeletionDate are skipped, so their slots
             ' stay at default values at the end of the array. NumeroDeFormasDePago keeps the raw
@@ -42,17 +42,17 @@ Module Configuraciones
             ConfiguracionFormasDePago(0).IsValidForSale = "True"
             ConfiguracionFormasDePago(0).IsValidForPurchase = "True"
             i = 1
-            For Each Sociedad In NodoSociedad
-                If IsNothing(Sociedad.Attributes.GetNamedItem("DeletionDate")) Then
-                    ConfiguracionFormasDePago(i).Id = Sociedad.Attributes.GetNamedItem("Id").Value
-                    ConfiguracionFormasDePago(i).Name = Sociedad.Attributes.GetNamedItem("Name").Value
-                    If CBool(Sociedad.Attributes.GetNamedItem("IncludeInBalance").Value) Then
+            For Each FormaDePago In NodoFormasDePago
+                If IsNothing(FormaDePago.Attributes.GetNamedItem("DeletionDate")) Then
+                    ConfiguracionFormasDePago(i).Id = FormaDePago.Attributes.GetNamedItem("Id").Value
+                    ConfiguracionFormasDePago(i).Name = FormaDePago.Attributes.GetNamedItem("Name").Value
+                    If CBool(FormaDePago.Attributes.GetNamedItem("IncludeInBalance").Value) Then
                         ConfiguracionFormasDePago(i).Type = "Efectivo"
                     Else
                         ConfiguracionFormasDePago(i).Type = "No efectivo"
                     End If
-                    ConfiguracionFormasDePago(i).IsValidForSale = CBool(Sociedad.Attributes.GetNamedItem("IsValidForSale").Value)
-                    ConfiguracionFormasDePago(i).IsValidForPurchase = CBool(Sociedad.Attributes.GetNamedItem("IsValidForPurchase").Value)
+                    ConfiguracionFormasDePago(i).IsValidForSale = CBool(FormaDePago.Attributes.GetNamedItem("IsValidForSale").Value)
+                    ConfiguracionFormasDePago(i).IsValidForPurchase = CBool(FormaDePago.Attributes.GetNamedItem("IsValidForPurchase").Value)
                     i = i + 1
                 End If
             Next
@@ -87,35 +87,35 @@ Module Configuraciones
                 ConfiguracionLocales(i).IdLocal = Local.Attributes.GetNamedItem("Id").Value
                 ConfiguracionLocales(i).NombreDelLocal = Local.Attributes.GetNamedItem("Name").Value
                 ''''''Tpvs
-                Dim NodoTpv As XmlNodeList = Local.SelectNodes("PosGroups/PosGroup")
-                Dim sucursales As Integer = 0
-                For Each xmlNode As XmlNode In NodoTpv
-                    Dim tpvs As XmlNodeList = xmlNode.SelectNodes("PointsOfSale/PointOfSale")
-                    For Each xmlNode1 As XmlNode In tpvs
-                        If IsNothing(xmlNode1.Attributes.GetNamedItem("DeletionDate")) Then
+                Dim NodoGruposTpv As XmlNodeList = Local.SelectNodes("PosGroups/PosGroup")
+                Dim ContTpvs As Integer = 0
+                For Each GrupoTpv As XmlNode In NodoGruposTpv
+                    Dim tpvs As XmlNodeList = GrupoTpv.SelectNodes("PointsOfSale/PointOfSale")
+                    For Each Tpv As XmlNode In tpvs
+                        If IsNothing(Tpv.Attributes.GetNamedItem("DeletionDate")) Then
                             ' The array grows to one spare slot per active terminal and is trimmed
-                            ' afterwards to exactly sucursales elements. Deleted terminals are not
+                            ' afterwards to exactly ContTpvs elements. Deleted terminals are not
                             ' counted.
-                            ReDim Preserve ConfiguracionLocales(i).Tpvs(sucursales + 1)
-                            ConfiguracionLocales(i).Tpvs(sucursales).Id = xmlNode1.Attributes.GetNamedItem("Id").Value
-                            ConfiguracionLocales(i).Tpvs(sucursales).Name = xmlNode1.Attributes.GetNamedItem("Name").Value
-                            sucursales = sucursales + 1
+                            ReDim Preserve ConfiguracionLocales(i).Tpvs(ContTpvs + 1)
+                            ConfiguracionLocales(i).Tpvs(ContTpvs).Id = Tpv.Attributes.GetNamedItem("Id").Value
+                            ConfiguracionLocales(i).Tpvs(ContTpvs).Name = Tpv.Attributes.GetNamedItem("Name").Value
+                            ContTpvs = ContTpvs + 1
                         End If
 
                     Next
                 Next
                 ' NumeroDeTpvs is a running total over all venues, and this function never resets
                 ' it.
-                NumeroDeTpvs = NumeroDeTpvs + sucursales
-                ConfiguracionLocales(i).NumeroDeTpvs = sucursales
-                ReDim Preserve ConfiguracionLocales(i).Tpvs((sucursales - 1))
+                NumeroDeTpvs = NumeroDeTpvs + ContTpvs
+                ConfiguracionLocales(i).NumeroDeTpvs = ContTpvs
+                ReDim Preserve ConfiguracionLocales(i).Tpvs((ContTpvs - 1))
                 ''''''''Almacenes
                 Dim ContAlmacenes As Integer = 0
-                Dim NodoCallAlmacen As XmlNodeList = Local.SelectNodes("Warehouses/Warehouse")
+                Dim NodoAlmacenesLocal As XmlNodeList = Local.SelectNodes("Warehouses/Warehouse")
                 ' Count + 1 slots, with NumeroDeAlmacenes holding the real count.
-                ReDim ConfiguracionLocales(i).Almacenes(NodoCallAlmacen.Count)
-                ConfiguracionLocales(i).NumeroDeAlmacenes = NodoCallAlmacen.Count
-                For Each Almacen In NodoCallAlmacen
+                ReDim ConfiguracionLocales(i).Almacenes(NodoAlmacenesLocal.Count)
+                ConfiguracionLocales(i).NumeroDeAlmacenes = NodoAlmacenesLocal.Count
+                For Each Almacen In NodoAlmacenesLocal
 
                     ConfiguracionLocales(i).Almacenes(ContAlmacenes).Id = Almacen.Attributes.GetNamedItem("Id").Value
                     ConfiguracionLocales(i).Almacenes(ContAlmacenes).Name = Almacen.Attributes.GetNamedItem("Name").Value
@@ -371,7 +371,7 @@ Module Configuraciones
     Function LeeConfiguracionDeCuentas(Fichero As String) As Boolean
 
         Dim Xml As XmlDocument
-        Dim NodoLocal, NodoAlmacen As XmlNodeList
+        Dim NodoLocal, NodoAlmacen, NodoCuentas As XmlNodeList
         Dim Local, Almacen, Nodo, Cuenta As XmlNode
         Dim Id, Ind, IndEmp As Integer
         Dim Longitud As Integer
@@ -521,19 +521,19 @@ Module Configuraciones
                             End If
 
 
-                            NodoAlmacen = Local.SelectNodes("Vats/Vat")
+                            NodoCuentas = Local.SelectNodes("Vats/Vat")
 
                             Pos = 0
-                            If NodoAlmacen.Count <> 0 Then
-                                For Each Almacen In NodoAlmacen
+                            If NodoCuentas.Count <> 0 Then
+                                For Each Cuenta In NodoCuentas
                                     ' Pos moves on only when the file's Id equals the Id already
                                     ' in slot Pos, so the Vat entries must follow the order of the
                                     ' general VAT list. An entry that is out of order is skipped,
                                     ' and every later entry is then compared against the same
                                     ' slot. More matching entries than slots raises an index error
                                     ' and the whole read returns False.
-                                    If ConfiguracionLocales(Ind).CuentasDeIva(Pos).Id = CDbl(Almacen.Attributes.GetNamedItem("Id").Value) Then
-                                        ConfiguracionLocales(Ind).CuentasDeIva(Pos).Account = Almacen.Attributes.GetNamedItem("Account").Value
+                                    If ConfiguracionLocales(Ind).CuentasDeIva(Pos).Id = CDbl(Cuenta.Attributes.GetNamedItem("Id").Value) Then
+                                        ConfiguracionLocales(Ind).CuentasDeIva(Pos).Account = Cuenta.Attributes.GetNamedItem("Account").Value
                                         Pos = Pos + 1
                                     End If
                                 Next
@@ -546,15 +546,15 @@ Module Configuraciones
                             End If
 
                             ' payment method
-                            NodoAlmacen = Local.SelectNodes("PaymentMethods/PaymentMethod")
+                            NodoCuentas = Local.SelectNodes("PaymentMethods/PaymentMethod")
 
                             Pos = 0
-                            If NodoAlmacen.Count <> 0 Then
-                                For Each Almacen In NodoAlmacen
+                            If NodoCuentas.Count <> 0 Then
+                                For Each Cuenta In NodoCuentas
                                     ' Same slot-order rule as the VAT accounts: entries must
                                     ' follow the order of the general payment list.
-                                    If ConfiguracionLocales(Ind).PaymentMethod(Pos).Id = CDbl(Almacen.Attributes.GetNamedItem("Id").Value) Then
-                                        ConfiguracionLocales(Ind).PaymentMethod(Pos).Account = Almacen.Attributes.GetNamedItem("Account").Value
+                                    If ConfiguracionLocales(Ind).PaymentMethod(Pos).Id = CDbl(Cuenta.Attributes.GetNamedItem("Id").Value) Then
+                                        ConfiguracionLocales(Ind).PaymentMethod(Pos).Account = Cuenta.Attributes.GetNamedItem("Account").Value
                                         Pos = Pos + 1
                                     End If
                                 Next
@@ -564,14 +564,14 @@ Module Configuraciones
                                 ConfiguracionLocales(Ind).CountPaymentMethod = ConfiguracionFormasDePago.Length - 1
                             End If
                             ' pos
-                            NodoAlmacen = Local.SelectNodes("Poss/Pos")
+                            NodoCuentas = Local.SelectNodes("Poss/Pos")
                             Pos = 0
-                            If NodoAlmacen.Count <> 0 Then
-                                For Each Almacen In NodoAlmacen
+                            If NodoCuentas.Count <> 0 Then
+                                For Each Cuenta In NodoCuentas
                                     ' Same order rule, here matched against the terminal array,
                                     ' which has exactly NumeroDeTpvs elements.
-                                    If ConfiguracionLocales(Ind).Tpvs(Pos).Id = CDbl(Almacen.Attributes.GetNamedItem("Id").Value) Then
-                                        ConfiguracionLocales(Ind).Tpvs(Pos).Suffix = Almacen.Attributes.GetNamedItem("Suffix").Value
+                                    If ConfiguracionLocales(Ind).Tpvs(Pos).Id = CDbl(Cuenta.Attributes.GetNamedItem("Id").Value) Then
+                                        ConfiguracionLocales(Ind).Tpvs(Pos).Suffix = Cuenta.Attributes.GetNamedItem("Suffix").Value
 
                                         Pos = Pos + 1
                                     End If
@@ -602,17 +602,17 @@ Module Configuraciones
 
                         If CDbl(ConfiguracionAlmacenes(Ind).IdAlmacen) = Id Then
 
-                            ''''''''''''''''''''''''''''''''''''''''' Obtiene longitud para el parámetro Cif'''''''''''''''''''''''''''''''''''''''''''''''''''
+                            ''''''''''''''''''''''''''''''''''''''''' Obtiene longitud para el parámetro CodigoAlmacen'''''''''''''''''''''''''''''''''''''''''''''''''''
 
                             Dim indiceEmpresa As Integer = ConfiguracionAlmacenes(Ind).IndiceEmpresa
                             Longitud = ConfiguracionEmpresas(indiceEmpresa).DigitosPlanContable
                             If Longitud <= 0 Then Longitud = 8
-                            Dim cif As String
+                            Dim CodigoAlmacen As String
                             If Longitud < 8 Then
-                                cif = ConfiguracionAlmacenes(Ind).IdAlmacen
+                                CodigoAlmacen = ConfiguracionAlmacenes(Ind).IdAlmacen
                             Else
                                 ' Same two-digit code as for venues: Id 7 gives "07".
-                                cif = (100 + CDbl(ConfiguracionAlmacenes(Ind).IdAlmacen)).ToString.Substring(1, 2)
+                                CodigoAlmacen = (100 + CDbl(ConfiguracionAlmacenes(Ind).IdAlmacen)).ToString.Substring(1, 2)
 
                             End If
                             '''''''''''''''''''''''''''''''''
@@ -623,7 +623,7 @@ Module Configuraciones
                                 ' ModoCuentaGenericaProveedores is tested before this file's
                                 ' ModoCuentaProveedores is read further down. The default account
                                 ' therefore follows the value held from before this pass.
-                                If ConfiguracionAlmacenes(Ind).ModoCuentaGenericaProveedores Then ConfiguracionAlmacenes(Ind).CuentaGenericaProveedores = ("400" & cif).PadRight(Longitud, "0") Else ConfiguracionAlmacenes(Ind).CuentaGenericaProveedores = ""
+                                If ConfiguracionAlmacenes(Ind).ModoCuentaGenericaProveedores Then ConfiguracionAlmacenes(Ind).CuentaGenericaProveedores = ("400" & CodigoAlmacen).PadRight(Longitud, "0") Else ConfiguracionAlmacenes(Ind).CuentaGenericaProveedores = ""
                             Else
                                 ConfiguracionAlmacenes(Ind).CuentaGenericaProveedores = Nodo.Attributes.GetNamedItem("Account").Value
                             End If
@@ -637,7 +637,7 @@ Module Configuraciones
 
                             Nodo = Almacen.SelectSingleNode("CuentaDiferenciasRedondeo")
                             If IsNothing(Nodo) Then
-                                ConfiguracionAlmacenes(Ind).CuentaDiferenciasPorRedondeo = ("669" & cif).PadRight(Longitud, "0")
+                                ConfiguracionAlmacenes(Ind).CuentaDiferenciasPorRedondeo = ("669" & CodigoAlmacen).PadRight(Longitud, "0")
                             Else
                                 ConfiguracionAlmacenes(Ind).CuentaDiferenciasPorRedondeo = Nodo.Attributes.GetNamedItem("Account").Value
                             End If
