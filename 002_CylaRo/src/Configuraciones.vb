@@ -229,13 +229,13 @@ Module Configuraciones
             If IsNothing(Nodo) Then Declaraciones.MySettings.RutaAis = "" Else Declaraciones.MySettings.RutaAis = Nodo.Attributes.GetNamedItem("Value").Value
 
             Nodo = Xml.SelectSingleNode("/Config/VersionAgora")
-            If IsNothing(Nodo) Then Declaraciones.MySettings.VersionAgora = 1 Else Declaraciones.MySettings.VersionAgora = CByte(Nodo.Attributes.GetNamedItem("Value").Value)
+            If IsNothing(Nodo) Then Declaraciones.MySettings.VersionAgora = VersionAgora.Restauracion Else Declaraciones.MySettings.VersionAgora = CByte(Nodo.Attributes.GetNamedItem("Value").Value)
 
             Nodo = Xml.SelectSingleNode("/Config/AplicacionContable")
             If IsNothing(Nodo) Then Declaraciones.MySettings.AplicacionContable = AplicacionContable.Contaplus Else Declaraciones.MySettings.AplicacionContable = CInt(Nodo.Attributes.GetNamedItem("Value").Value)
 
             Nodo = Xml.SelectSingleNode("/Config/Periodicidad")
-            If IsNothing(Nodo) Then Declaraciones.MySettings.Periodicidad = 2 Else Declaraciones.MySettings.Periodicidad = CByte(Nodo.Attributes.GetNamedItem("Value").Value)
+            If IsNothing(Nodo) Then Declaraciones.MySettings.Periodicidad = Periodicidad.Semanal Else Declaraciones.MySettings.Periodicidad = CByte(Nodo.Attributes.GetNamedItem("Value").Value)
 
             Nodo = Xml.SelectSingleNode("/Config/Agrupacion")
             If IsNothing(Nodo) Then Declaraciones.MySettings.Agrupacion = 0 Else Declaraciones.MySettings.Agrupacion = CByte(Nodo.Attributes.GetNamedItem("Value").Value)

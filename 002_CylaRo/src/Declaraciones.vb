@@ -260,19 +260,19 @@ Module Declaraciones
 
     '' PDV''
 
-    Public ConfiguracionLocales(999) As ConfiguracionLocal
+    Public ConfiguracionLocales(MaximoDeLocales) As ConfiguracionLocal
     ''' <summary>
     ''' A VB array declaration gives the upper bound, so each of these arrays holds 1000
     ''' entries, indices 0 to 999.
     ''' </summary>
-    Public ConfiguracionAlmacenes(999) As ConfiguracionAlmacen
-    Public ConfiguracionEmpresas(999) As ConfiguracionEmpresa
+    Public ConfiguracionAlmacenes(MaximoDeAlmacenes) As ConfiguracionAlmacen
+    Public ConfiguracionEmpresas(MaximoDeEmpresas) As ConfiguracionEmpresa
     ''' <summary>
     ''' Six entries, indices 0 to 5, unlike the 999 of MaximoDeSeries.
     ''' </summary>
     Public ConfiguracionSeries(5) As Serie
-    Public ConfiguracionFormasDePago(999) As PaymentMethod
-    Public ConfiguracionIvas(999) As Tax
+    Public ConfiguracionFormasDePago(MaximoDeFormasDePago) As PaymentMethod
+    Public ConfiguracionIvas(MaximoDeTiposDeIva) As Tax
     Public ConfiguracionCompras As ConfiguracionCompra
     ''' <summary>
     ''' 100 entries, indices 0 to 99.
@@ -314,7 +314,7 @@ Module Declaraciones
     Public Const MaximoDeAlmacenes = 999
     Public Const MaximoDeEmpresas = 999
 
-    Public Subcuentas(999) As SubCuenta
+    Public Subcuentas(MaximoDeSubcuentas) As SubCuenta
 
     ''' <summary>
     ''' Amounts in this structure and in the structures below are held as strings, not numbers.

@@ -211,13 +211,13 @@ Public Class Garnonor
                 End If
 
                 Select Case True
-                    Case MySettings.Periodicidad = 1
+                    Case MySettings.Periodicidad = Periodicidad.Diaria
                         hastaFecha = DateAdd(DateInterval.Day, -1, fechaActual)
 
                         If modoDepuracion Then
                             Debug_log("Diaria: ")
                         End If
-                    Case MySettings.Periodicidad = 2
+                    Case MySettings.Periodicidad = Periodicidad.Semanal
 
                         ' Si han pasado más de una Semana desde la última regularización, tomamos la fecha del último inicio de la semana
                         If diasSinTraspaso > 6 Then
@@ -232,7 +232,7 @@ Public Class Garnonor
                             Debug_log("Semanal: " & hastaFecha)
                         End If
 
-                    Case MySettings.Periodicidad = 3
+                    Case MySettings.Periodicidad = Periodicidad.Mensual
                         ' Si no han pasado 30 días desde la regularización.
                         If fechaActual.Day = 1 And diasSinTraspaso <= DateTime.DaysInMonth(desdeFecha.Year, desdeFecha.Month) Then
                             ' This gives the last day of desdeFecha's month: desdeFecha plus
@@ -255,7 +255,7 @@ Public Class Garnonor
                         If modoDepuracion Then
                             Debug_log("Mensual: ")
                         End If
-                    Case MySettings.Periodicidad = 4
+                    Case MySettings.Periodicidad = Periodicidad.Trimestral
                         ' Si han pasado más de 30 días (seguro hasta el final del mes), tomamos la fecha del último día del mes.
                         If fechaActual.Day = 1 And (fechaActual.Month = 1 Or fechaActual.Month = 4 Or fechaActual.Month = 7 Or fechaActual.Month = 10) Then
                             ' On the first day of a quarter, the end is the last day of the

@@ -262,7 +262,7 @@ Module Libreria
 
                         ' Subcuentas is reset to 1000 empty slots after each company, so the next
                         ' company starts with no accounts.
-                        Subcuentas = New SubCuenta(999) {}
+                        Subcuentas = New SubCuenta(MaximoDeSubcuentas) {}
 
                     Next
 
@@ -274,7 +274,7 @@ Module Libreria
                         Mensaje = "Exportando asientos. Empresa - " & ConfiguracionEmpresas(i).IdEmpresa
                         ExportaAsientosSage50(ConfiguracionEmpresas(i).IdEmpresa, i)
                         ExportaSubcuentasSage50(ConfiguracionEmpresas(i).IdEmpresa, i)
-                        Subcuentas = New SubCuenta(999) {}
+                        Subcuentas = New SubCuenta(MaximoDeSubcuentas) {}
                     Next
 
                 Case AplicacionContable.Contasol
@@ -314,7 +314,7 @@ Module Libreria
                         ExportaProveedoresContasol(ConfiguracionEmpresas(i).IdEmpresa, i)
 
 
-                        Subcuentas = New SubCuenta(999) {}
+                        Subcuentas = New SubCuenta(MaximoDeSubcuentas) {}
 
                     Next
 
@@ -331,7 +331,7 @@ Module Libreria
                     Mensaje = "Exportando subcuentas."
                     ExportaSubcuentasA3con()
 
-                    Subcuentas = New SubCuenta(999) {}
+                    Subcuentas = New SubCuenta(MaximoDeSubcuentas) {}
 
                     Exit Select
             End Select
