@@ -197,9 +197,9 @@ Module Libreria
 
     Public Function ProcesaFechas(ByVal DesdeFecha As Date, ByVal HastaFecha As Date, Optional ModeDebug As Boolean = False) As Integer
 
-        ' contfechas is the running entry number for the whole range. It starts at 1 and is shared by
-        ' every day. The function returns contfechas - 1, the number of entries made (0 when none).
-        Dim contfechas As Integer = 1
+        ' NumeroDeAsiento is the running entry number for the whole range. It starts at 1 and is shared by
+        ' every day. The function returns NumeroDeAsiento - 1, the number of entries made (0 when none).
+        Dim NumeroDeAsiento As Integer = 1
         Dim fecha As String
 
         ' Resets the send-file list to 100 slots (indexes 0 to 99) at the start of each run.
@@ -229,9 +229,9 @@ Module Libreria
             fecha = DateAdd(DateInterval.Day, i, DesdeFecha).ToString("yyyy-MM-dd")
             LineaLog("Fecha de Ventas - " + fecha)
             Mensaje = "Procesando " & CDate(fecha)
-            If ModeDebug = True Then Debug_log("Genera Fecha: " & fecha & " Asiento número: " & contfechas)
-            If GeneraFecha(fecha, contfechas, ModeDebug) Then
-                If ModeDebug = True Then Debug_log("Fecha traspasada: " & fecha & " Asiento número: " & contfechas)
+            If ModeDebug = True Then Debug_log("Genera Fecha: " & fecha & " Asiento número: " & NumeroDeAsiento)
+            If GeneraFecha(fecha, NumeroDeAsiento, ModeDebug) Then
+                If ModeDebug = True Then Debug_log("Fecha traspasada: " & fecha & " Asiento número: " & NumeroDeAsiento)
                 ' Only successful days advance UltimaFechaTraspasada. A failed day does not stop
                 ' later days from advancing it.
                 MySettings.UltimaFechaTraspasada = CDate(fecha)
@@ -242,9 +242,9 @@ Module Libreria
 
         Next
 
-        If ModeDebug = True Then Debug_log("Si asientonumero > 0 " & contfechas)
+        If ModeDebug = True Then Debug_log("Si asientonumero > 0 " & NumeroDeAsiento)
 
-        If contfechas > 1 Then 'Si hay un asiento
+        If NumeroDeAsiento > 1 Then 'Si hay un asiento
 
             Select Case MySettings.AplicacionContable
                 Case AplicacionContable.Contaplus
@@ -351,7 +351,7 @@ Module Libreria
 
         LineaLog("Tiempo de Proceso: " & Result)
 
-        Return contfechas - 1
+        Return NumeroDeAsiento - 1
     End Function
 
     Public Sub LineaLog(ByVal Texto As String)
