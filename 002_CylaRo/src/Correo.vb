@@ -13,8 +13,8 @@ Module Correo
         Dim numeroemp As Integer
         Dim k As Integer
         Dim i As Integer
-        Dim XX As Boolean
-        Dim MaximoComprobantes As Integer
+        Dim EnvioCorrecto As Boolean
+        Dim FicherosPorEmpresa As Integer
         Dim message As New MimeMessage()
         Dim Server As String
         Dim Port As Integer
@@ -61,31 +61,30 @@ Module Correo
 
             Select Case MySettings.AplicacionContable
                 Case AplicacionContable.A3con
-                    MaximoComprobantes = 1
+                    FicherosPorEmpresa = 1
                 Case AplicacionContable.Contaplus
-                    MaximoComprobantes = 2
+                    FicherosPorEmpresa = 2
                 Case AplicacionContable.SaecData
-                    MaximoComprobantes = 2
+                    FicherosPorEmpresa = 2
                 Case AplicacionContable.Contasol
-                    MaximoComprobantes = 6
+                    FicherosPorEmpresa = 6
             End Select
             If EnviarFicheros = True Then
                 ' Cleared for each company so the previous company's files are not carried
                 ' into this message.
                 Builder.Attachments.Clear()
                 Try
-                    ' Each company owns a block of MaximoComprobantes slots in FicherosEnvio.
+                    ' Each company owns a block of FicherosPorEmpresa slots in FicherosEnvio.
                     ' With Contasol, company index 2 reads slots 12 to 17. Index 16 would
                     ' start at slot 96 and run past the upper bound of 99, which raises inside
                     ' this Try.
-                    For k = i * MaximoComprobantes To (i * MaximoComprobantes) + MaximoComprobantes - 1
+                    For k = i * FicherosPorEmpresa To (i * FicherosPorEmpresa) + FicherosPorEmpresa - 1
                         If FicherosEnvio(k) <> "" Then
-                            Dim x2 = New MimePart() With {.Content = New MimeContent(System.IO.File.OpenRead(FicherosEnvio(k)), ContentEncoding.Default)}
-                            x2.ContentDisposition = New ContentDisposition(ContentDisposition.Attachment)
-                            x2.ContentTransferEncoding = ContentEncoding.Base64
-                            x2.FileName = Path.GetFileName(FicherosEnvio(k))
-                            Dim x1 = x2
-                            Builder.Attachments.Add(x1)
+                            Dim Adjunto = New MimePart() With {.Content = New MimeContent(System.IO.File.OpenRead(FicherosEnvio(k)), ContentEncoding.Default)}
+                            Adjunto.ContentDisposition = New ContentDisposition(ContentDisposition.Attachment)
+                            Adjunto.ContentTransferEncoding = ContentEncoding.Base64
+                            Adjunto.FileName = Path.GetFileName(FicherosEnvio(k))
+                            Builder.Attachments.Add(Adjunto)
                         End If
                     Next
                 Catch ex As Exception
@@ -106,24 +105,23 @@ Module Correo
                 client.Send(message)
                 client.Disconnect(True)
                 ' Un envío fallido de una empresa anterior no se da por bueno.
-                If i = 0 Then XX = True
+                If i = 0 Then EnvioCorrecto = True
             Catch ex As Exception
                 ' Sólo con la consola abierta: el servicio no tiene pantalla y el mensaje lo pararía.
                 If System.Windows.Forms.Application.OpenForms.Count > 0 Then MsgBox("Error al enviar el correo" & vbCrLf & ex.ToString)
                 Errores_Log(ex.ToString)
-                XX = False
+                EnvioCorrecto = False
             End Try
             ' Cierra los ficheros adjuntos de esta empresa.
             message.Body.Dispose()
         Next
         ' Devuelve False si falló el envío de cualquier empresa.
-        Return XX
+        Return EnvioCorrecto
 
     End Function
 
     Public Function IsValidEmail(Cuenta As String) As Boolean
-        Dim Valido As Boolean = True
-        Return Valido
+        Return True
     End Function
 
 
