@@ -415,15 +415,15 @@ Public Class Garnonor
     ''' </summary>
     Private Shared Function YaEsHora() As Boolean
         Dim dHoraEnvio As Date
-        Dim tHoraEnvio, tAhora As TimeSpan
+        Dim tHoraEnvio, tDesdeHoraEnvio As TimeSpan
 
         ' The time is formatted and parsed back, which keeps only the time of day.
         dHoraEnvio = MySettings.HoraEnvio.ToString("HH:mm:ss")
         tHoraEnvio = dHoraEnvio.TimeOfDay
-        tAhora = Now.TimeOfDay.Subtract(tHoraEnvio)
+        tDesdeHoraEnvio = Now.TimeOfDay.Subtract(tHoraEnvio)
         ' True only strictly after HoraEnvio. With 08:00:00 it is false at 08:00:00 and true at
         ' 08:00:01.
-        If tAhora.TotalMilliseconds > 0 Then
+        If tDesdeHoraEnvio.TotalMilliseconds > 0 Then
             YaEsHora = True
         Else
             YaEsHora = False
