@@ -376,7 +376,7 @@ Module Configuraciones
         Dim Id, Ind, IndEmp As Integer
         Dim Longitud As Integer
         Dim Pos As Integer
-        Dim tmp As String
+        Dim CodigoLocal As String
 
         Try
 
@@ -399,12 +399,12 @@ Module Configuraciones
                             If Longitud <= 0 Then Longitud = 8
                             ' Nos aseguramos de formar el strig con un dígito si es menor de 10
                             If Longitud < 8 Then
-                                tmp = ConfiguracionLocales(Ind).IdLocal
+                                CodigoLocal = ConfiguracionLocales(Ind).IdLocal
                             Else
                                 ' Two-digit venue code for 8 or more digits. Id 5 gives 105 and
                                 ' then "05"; Id 12 gives 112 and then "12". From Id 100 on, only
                                 ' the last two digits are kept, so Id 123 gives "23".
-                                tmp = (100 + CDbl(ConfiguracionLocales(Ind).IdLocal)).ToString.Substring(1, 2)
+                                CodigoLocal = (100 + CDbl(ConfiguracionLocales(Ind).IdLocal)).ToString.Substring(1, 2)
                             End If
 
                             ConfiguracionLocales(Ind).NombreDelLocal = Local.Attributes.GetNamedItem("Name").Value
@@ -414,7 +414,7 @@ Module Configuraciones
                             If IsNothing(Nodo) Then
                                 ' Example with 8 digits and venue 5: "430" & "05" = "43005",
                                 ' padded to "43005000".
-                                ConfiguracionLocales(Ind).CuentaClientes = ("430" & tmp).PadRight(Longitud, "0")
+                                ConfiguracionLocales(Ind).CuentaClientes = ("430" & CodigoLocal).PadRight(Longitud, "0")
                             Else
                                 ConfiguracionLocales(Ind).CuentaClientes = Nodo.Attributes.GetNamedItem("Account").Value
                             End If
@@ -427,7 +427,7 @@ Module Configuraciones
                             Nodo = Local.SelectSingleNode("CuentaGenericaClientes")
                             If IsNothing(Nodo) Then
                                 If ConfiguracionLocales(Ind).ModoCuentaGenerica Then
-                                    ConfiguracionLocales(Ind).CuentaGenerica = ("430" & tmp).PadRight(Longitud, "0")
+                                    ConfiguracionLocales(Ind).CuentaGenerica = ("430" & CodigoLocal).PadRight(Longitud, "0")
                                 Else
                                     ConfiguracionLocales(Ind).CuentaGenerica = ""
                                 End If
@@ -443,19 +443,19 @@ Module Configuraciones
                             End If
                             Nodo = Local.SelectSingleNode("CuentaDiferenciasRedondeo")
                             If IsNothing(Nodo) Then
-                                ConfiguracionLocales(Ind).CuentaDiferenciasPorRedondeo = ("769" & tmp).PadRight(Longitud, "0")
+                                ConfiguracionLocales(Ind).CuentaDiferenciasPorRedondeo = ("769" & CodigoLocal).PadRight(Longitud, "0")
                             Else
                                 ConfiguracionLocales(Ind).CuentaDiferenciasPorRedondeo = Nodo.Attributes.GetNamedItem("Account").Value
                             End If
                             Nodo = Local.SelectSingleNode("CuentaInvitaciones")
                             If IsNothing(Nodo) Then
-                                ConfiguracionLocales(Ind).CuentaInvitaciones = ("629" & tmp).PadRight(Longitud, "0")
+                                ConfiguracionLocales(Ind).CuentaInvitaciones = ("629" & CodigoLocal).PadRight(Longitud, "0")
                             Else
                                 ConfiguracionLocales(Ind).CuentaInvitaciones = Nodo.Attributes.GetNamedItem("Account").Value
                             End If
                             Nodo = Local.SelectSingleNode("CuentaPropinas")
                             If IsNothing(Nodo) Then
-                                ConfiguracionLocales(Ind).CuentaPropinas = ("465" & tmp).PadRight(Longitud, "0")
+                                ConfiguracionLocales(Ind).CuentaPropinas = ("465" & CodigoLocal).PadRight(Longitud, "0")
                             Else
                                 ConfiguracionLocales(Ind).CuentaPropinas = Nodo.Attributes.GetNamedItem("Account").Value
                             End If
@@ -494,28 +494,28 @@ Module Configuraciones
                                 ' digits and venue 5, BasicInvoice pads to 7 characters
                                 ' ("7000500") and the other three series pad to 6 ("700050",
                                 ' "708050").
-                                ConfiguracionLocales(Ind).Series(0).Prefix = ("700" & tmp).PadRight(Longitud - 1, "0")
+                                ConfiguracionLocales(Ind).Series(0).Prefix = ("700" & CodigoLocal).PadRight(Longitud - 1, "0")
                             Else
                                 ConfiguracionLocales(Ind).Series(0).Prefix = Nodo.Attributes.GetNamedItem("Prefix").Value
                             End If
 
                             Nodo = Local.SelectSingleNode("StandardInvoice")
                             If IsNothing(Nodo) Then
-                                ConfiguracionLocales(Ind).Series(1).Prefix = ("700" & tmp).PadRight(Longitud - 2, "0")
+                                ConfiguracionLocales(Ind).Series(1).Prefix = ("700" & CodigoLocal).PadRight(Longitud - 2, "0")
                             Else
                                 ConfiguracionLocales(Ind).Series(1).Prefix = Nodo.Attributes.GetNamedItem("Prefix").Value
                             End If
 
                             Nodo = Local.SelectSingleNode("BasicRefund")
                             If IsNothing(Nodo) Then
-                                ConfiguracionLocales(Ind).Series(2).Prefix = ("708" & tmp).PadRight(Longitud - 2, "0")
+                                ConfiguracionLocales(Ind).Series(2).Prefix = ("708" & CodigoLocal).PadRight(Longitud - 2, "0")
                             Else
                                 ConfiguracionLocales(Ind).Series(2).Prefix = Nodo.Attributes.GetNamedItem("Prefix").Value
                             End If
 
                             Nodo = Local.SelectSingleNode("StandardRefund")
                             If IsNothing(Nodo) Then
-                                ConfiguracionLocales(Ind).Series(3).Prefix = ("708" & tmp).PadRight(Longitud - 2, "0")
+                                ConfiguracionLocales(Ind).Series(3).Prefix = ("708" & CodigoLocal).PadRight(Longitud - 2, "0")
                             Else
                                 ConfiguracionLocales(Ind).Series(3).Prefix = Nodo.Attributes.GetNamedItem("Prefix").Value
                             End If
