@@ -155,7 +155,7 @@ Module AccesoSql
     ''' catch), or if the stored value matches no listed member.
     ''' </summary>
     Public Function ObtenerTipoDeDocumento(ByVal Serie As String) As String
-        Dim TipoDeDocumento As TipoDocumetoEnAgora
+        Dim TipoEnAgora As TipoDocumetoEnAgora
 
         Try
             If ConectaSqlServer() Then
@@ -167,33 +167,33 @@ Module AccesoSql
 
                 Select Case myReader.Item("DocumentType")
                     Case TipoDocumetoEnAgora.BasicInvoice
-                        TipoDeDocumento = TipoDocumetoEnAgora.BasicInvoice
+                        TipoEnAgora = TipoDocumetoEnAgora.BasicInvoice
                     Case TipoDocumetoEnAgora.StandardInvoice
-                        TipoDeDocumento = TipoDocumetoEnAgora.StandardInvoice
+                        TipoEnAgora = TipoDocumetoEnAgora.StandardInvoice
                     Case TipoDocumetoEnAgora.DeliveryNote
-                        TipoDeDocumento = TipoDocumetoEnAgora.DeliveryNote
+                        TipoEnAgora = TipoDocumetoEnAgora.DeliveryNote
                     Case TipoDocumetoEnAgora.BasicRefund
-                        TipoDeDocumento = TipoDocumetoEnAgora.BasicRefund
+                        TipoEnAgora = TipoDocumetoEnAgora.BasicRefund
                     Case TipoDocumetoEnAgora.StandardRefund
-                        TipoDeDocumento = TipoDocumetoEnAgora.StandardRefund
+                        TipoEnAgora = TipoDocumetoEnAgora.StandardRefund
                     Case TipoDocumetoEnAgora.SalesOrder
-                        TipoDeDocumento = TipoDocumetoEnAgora.SalesOrder
+                        TipoEnAgora = TipoDocumetoEnAgora.SalesOrder
                     Case TipoDocumetoEnAgora.IncomingOrder
-                        TipoDeDocumento = TipoDocumetoEnAgora.IncomingOrder
+                        TipoEnAgora = TipoDocumetoEnAgora.IncomingOrder
                     Case TipoDocumetoEnAgora.IncomingDeliveryNote
-                        TipoDeDocumento = TipoDocumetoEnAgora.IncomingDeliveryNote
+                        TipoEnAgora = TipoDocumetoEnAgora.IncomingDeliveryNote
                     Case TipoDocumetoEnAgora.PurchaseInvoice
-                        TipoDeDocumento = TipoDocumetoEnAgora.PurchaseInvoice
+                        TipoEnAgora = TipoDocumetoEnAgora.PurchaseInvoice
                 End Select
                 myReader.Close()
 
                 DesconectaSqlServer()
             End If
-            Return TipoDeDocumento.ToString()
+            Return TipoEnAgora.ToString()
         Catch ex As Exception
             Errores_Log(ex.ToString)
         End Try
-        Return TipoDeDocumento.ToString()
+        Return TipoEnAgora.ToString()
     End Function
     ''' <summary>
     ''' Rereads hibernate.cfg.xml from RutaAis on every call and replaces myConn. An unreadable file
