@@ -873,7 +873,7 @@ Module Contasol
         Dim NumAsiento As Integer
         Dim NumAsientoAnterior As Integer = 0
         Dim NumeroDeAsientoAnterior As Integer = 0
-        Dim Almacen As Integer
+        Dim Local As Integer
         Dim NombreDelFichero As String
         Dim CarpetaEmpresa As String
 
@@ -986,7 +986,7 @@ Module Contasol
             If Apunte.EmpresaContable = EmpresaContable Then
                 ' Sales-side register: every operation type except purchases and 0.
                 If Apunte.TipoDeOperacion <> Apuntes.TiposDeOperacion.Compras And Apunte.TipoDeOperacion <> 0 Then
-                    Almacen = CInt(Apunte.Local)
+                    Local = CInt(Apunte.Local)
                     ' Rows are grouped by consecutive source entry number, so each sales entry
                     ' yields one register row. Lines of the same entry must be adjacent in
                     ' Asientos.
@@ -1001,9 +1001,9 @@ Module Contasol
                             ' The register number is the last used output VAT number plus this
                             ' entry's position in the run. For example, with a last number of 500,
                             ' the first sales entry gets 501.
-                            Nuevafila("Codigo") = ConfiguracionEmpresas(ConfiguracionLocales(Almacen).IndiceEmpresa).UltimoNumeroRegistroIvaRepercutido + NumAsiento   'Código
+                            Nuevafila("Codigo") = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).UltimoNumeroRegistroIvaRepercutido + NumAsiento   'Código
                             Apunte.RegistroIva = Nuevafila("Codigo")
-                            Nuevafila("LibroDeIVA") = ConfiguracionEmpresas(ConfiguracionLocales(Almacen).IndiceEmpresa).LibroDeIva   'LibroDeIVa
+                            Nuevafila("LibroDeIVA") = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).LibroDeIva   'LibroDeIVa
                             Nuevafila("Fecha") = Apunte.FechaContable.Substring(6, 2) & "/" & Apunte.FechaContable.Substring(4, 2) & "/" & Apunte.FechaContable.Substring(0, 4) 'Fecha
                             Nuevafila("Cuenta") = Apunte.Cuenta   'Cuenta
                             Nuevafila("Factura") = Apunte.Documento   'Factura
@@ -1096,7 +1096,7 @@ Module Contasol
                         Case Apuntes.TiposDeOperacion.Tickets
                             Nuevafila("ClaveDeOperacion") = 9   'ClaveOperacion
                     End Select
-                    Nuevafila("TipoDeImpuesto") = CInt(ConfiguracionEmpresas(ConfiguracionLocales(Almacen).IndiceEmpresa).TratamientoImpuesto)      'TratamientoDeImpuesto
+                    Nuevafila("TipoDeImpuesto") = CInt(ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).TratamientoImpuesto)      'TratamientoDeImpuesto
                     Nuevafila("BaseExentaFacturaRectificativa") = 0 'BaseExentaFacturaRectificativa
                     Nuevafila("BaseImponibleACoste") = 0
                     ' The invoice range is written only for lines whose type is 0.
@@ -1149,9 +1149,9 @@ Module Contasol
         ' Slot +3 of this company's six send slots.
         FicherosEnvio(Empresa * 6 + 3) = CarpetaEmpresa & "\" & NombreDelFichero
 
-        ' The output register counter advances by the number of entries exported. Almacen is the
+        ' The output register counter advances by the number of entries exported. Local is the
         ' venue of the last sales line of this company, and it is 0 if none matched.
-        ConfiguracionEmpresas(ConfiguracionLocales(Almacen).IndiceEmpresa).UltimoNumeroRegistroIvaRepercutido += NumAsiento
+        ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).UltimoNumeroRegistroIvaRepercutido += NumAsiento
 
         LineaLog("Iva Repercutido contasol - Exportados: " & NumAsiento)
 
