@@ -132,7 +132,7 @@ Public Class A3Con_RegistrosDeIva
                 _baseImponible = value.PadLeft(14)
             Else
                 Dim unaCadenaEnCampoDouble As String
-                Dim cero As String
+                Dim enteros As String
                 Dim decimales As String
                 Dim signo As String
 
@@ -154,14 +154,14 @@ Public Class A3Con_RegistrosDeIva
                 posicionDeLaComa = unaCadenaEnCampoDouble.IndexOf(",")
                 If posicionDeLaComa > 0 Then
                     ' Integer parts of more than ten digits are not cut and widen the field.
-                    cero = unaCadenaEnCampoDouble.Substring(0, posicionDeLaComa).PadLeft(10, "0") ' Importe enteros
+                    enteros = unaCadenaEnCampoDouble.Substring(0, posicionDeLaComa).PadLeft(10, "0") ' Importe enteros
                     decimales = unaCadenaEnCampoDouble.Substring(posicionDeLaComa + 1).PadRight(2, "0") ' Importe Decimales
                 Else
-                    cero = unaCadenaEnCampoDouble.PadLeft(10, "0") ' Importe Enteros
+                    enteros = unaCadenaEnCampoDouble.PadLeft(10, "0") ' Importe Enteros
                     decimales = "00"
                 End If
 
-                _baseImponible = signo + cero + "." + decimales
+                _baseImponible = signo + enteros + "." + decimales
 
             End If
 
@@ -175,7 +175,7 @@ Public Class A3Con_RegistrosDeIva
                 _porcentajeDeIva = value.PadLeft(5)
             Else
                 Dim unaCadenaEnCampoDouble As String
-                Dim cero As String
+                Dim enteros As String
                 Dim decimales As String
                 Dim posicionDeLaComa As Integer
 
@@ -186,14 +186,14 @@ Public Class A3Con_RegistrosDeIva
                 unaCadenaEnCampoDouble = campoDouble.ToString
                 posicionDeLaComa = unaCadenaEnCampoDouble.IndexOf(",")
                 If posicionDeLaComa > 0 Then
-                    cero = unaCadenaEnCampoDouble.Substring(0, posicionDeLaComa).PadLeft(2, "0") ' Importe Enteros
+                    enteros = unaCadenaEnCampoDouble.Substring(0, posicionDeLaComa).PadLeft(2, "0") ' Importe Enteros
                     decimales = unaCadenaEnCampoDouble.Substring(posicionDeLaComa + 1).PadRight(2, "0") ' Importe Decimales
                 Else
-                    cero = unaCadenaEnCampoDouble.PadLeft(2, "0") ' Importe Enteros
+                    enteros = unaCadenaEnCampoDouble.PadLeft(2, "0") ' Importe Enteros
                     decimales = "00"
                 End If
 
-                _porcentajeDeIva = cero + "." + decimales
+                _porcentajeDeIva = enteros + "." + decimales
 
             End If
 
@@ -208,7 +208,7 @@ Public Class A3Con_RegistrosDeIva
             Else
 
                 Dim unaCadenaEnCampoDouble As String
-                Dim cero As String
+                Dim enteros As String
                 Dim decimales As String
                 Dim signo As String
 
@@ -224,15 +224,15 @@ Public Class A3Con_RegistrosDeIva
                 unaCadenaEnCampoDouble = campoDouble.ToString
                 posicionDeLaComa = unaCadenaEnCampoDouble.IndexOf(",")
                 If posicionDeLaComa > 0 Then
-                    cero = unaCadenaEnCampoDouble.Substring(0, posicionDeLaComa).PadLeft(10, "0") ' Importe enteros
+                    enteros = unaCadenaEnCampoDouble.Substring(0, posicionDeLaComa).PadLeft(10, "0") ' Importe enteros
                     decimales = unaCadenaEnCampoDouble.Substring(posicionDeLaComa + 1).PadRight(2, "0") ' Importe Decimales
                 Else
-                    cero = unaCadenaEnCampoDouble.PadLeft(10, "0") ' Importe enteros
+                    enteros = unaCadenaEnCampoDouble.PadLeft(10, "0") ' Importe enteros
                     decimales = "00"
                 End If
 
                 ' Same format as BaseImponible: "-42,1" gives "-0000000042.10".
-                _cuotaDeIva = signo + cero + "." + decimales
+                _cuotaDeIva = signo + enteros + "." + decimales
             End If
 
         End Set

@@ -105,7 +105,7 @@ Public Class A3Con_RegistrosSinIva
         Set(value As String)
 
             Dim unaCadenaEnCampoDouble As String
-            Dim cero As String
+            Dim enteros As String
             Dim decimales As String
             Dim signo As String
 
@@ -123,14 +123,14 @@ Public Class A3Con_RegistrosSinIva
             unaCadenaEnCampoDouble = campoDouble.ToString
             posicionDeLaComa = unaCadenaEnCampoDouble.IndexOf(",")
             If posicionDeLaComa > 0 Then
-                cero = unaCadenaEnCampoDouble.Substring(0, posicionDeLaComa).PadLeft(10, "0") ' Importe enteros
+                enteros = unaCadenaEnCampoDouble.Substring(0, posicionDeLaComa).PadLeft(10, "0") ' Importe enteros
                 decimales = unaCadenaEnCampoDouble.Substring(posicionDeLaComa + 1).PadRight(2, "0") ' Importe Decimales
             Else
-                cero = unaCadenaEnCampoDouble.PadLeft(10, "0") ' Importe enteros
+                enteros = unaCadenaEnCampoDouble.PadLeft(10, "0") ' Importe enteros
                 decimales = "00"
             End If
 
-            _importe = signo + cero + "." + decimales
+            _importe = signo + enteros + "." + decimales
 
         End Set
     End Property
