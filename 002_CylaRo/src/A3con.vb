@@ -81,7 +81,7 @@ Module A3con
                             Exit Do
                         End If
                         Indice_Subcuentas = Indice_Subcuentas + 1
-                    Loop While Indice_Subcuentas <= 999
+                    Loop While Indice_Subcuentas <= MaximoDeSubcuentas
                 End If
             End If
             ' Escribimos la línea de IVA
@@ -259,7 +259,7 @@ Module A3con
             Print(1, Subcuenta.Registro)
             Subcuenta = Nothing
             Indice_Subcuentas = Indice_Subcuentas + 1
-        Loop While Indice_Subcuentas <= 999
+        Loop While Indice_Subcuentas <= MaximoDeSubcuentas
         FileClose(1)
         LineaLog("Clientes/Proveedores - Proceso concluido")
     End Sub

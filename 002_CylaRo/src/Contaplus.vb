@@ -25,7 +25,7 @@ Module Contaplus
         FileOpen(2, CarpetaTrabajo & "\" & FicheroCsv, OpenMode.Append, OpenAccess.Write, OpenShare.LockWrite)
         ' The list ends at the first empty Id, so entries must be packed from index 0. An entry
         ' with an empty Title is skipped, but the scan goes on.
-        For i = 0 To 999
+        For i = 0 To MaximoDeSubcuentas
             If Subcuentas(i).Id = "" Then Exit For
             If Not Subcuentas(i).Title = "" Then
                 Sb = Subcuentas(i).Id '1

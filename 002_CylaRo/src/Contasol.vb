@@ -78,7 +78,7 @@ Module Contasol
 
             'Siguiente subcuenta
             i += 1
-        Loop Until i > 999
+        Loop Until i > MaximoDeSubcuentas
 
         'Volcamos los datos en la hoja
         HojaExcel.ImportDataTable("A1", TblSubcuentas, False)
@@ -235,7 +235,7 @@ Module Contasol
 
             'Siguiente subcuenta
             i += 1
-        Loop Until i > 999
+        Loop Until i > MaximoDeSubcuentas
 
         'Volcamos los datos en la hoja
         HojaExcel.ImportDataTable("A1", TblClientes, False)
@@ -381,7 +381,7 @@ Module Contasol
 
             'Siguiente subcuenta
             i += 1
-        Loop Until i > 999
+        Loop Until i > MaximoDeSubcuentas
 
         'Volcamos los datos en la hoja
         HojaExcel.ImportDataTable("A1", tblProveedores, False)
@@ -547,7 +547,7 @@ Module Contasol
                         Exit Do
                     End If
                     j += 1
-                Loop Until j > 999
+                Loop Until j > MaximoDeSubcuentas
 
                 ' Counts only the lines of this company that were written.
                 Contador += 1

@@ -19,7 +19,7 @@ Module Sage50
             End Try
         End If
         FileOpen(2, FicheroSub, OpenMode.Append, OpenAccess.Write, OpenShare.LockWrite)
-        For C = 0 To 999
+        For C = 0 To MaximoDeSubcuentas
             If Subcuentas(C).Id = "" Then Exit For
             Registro = Subcuentas(C).Id
             Registro = Registro & ";" & Subcuentas(C).Title.ToUpper.Replace(",", "").Replace(";", "")
