@@ -464,7 +464,7 @@ Public Class A3Con_RegistrosConIva
     Public WriteOnly Property TipoDeRegistro() As String
         Set(ByVal value As String)
             ' Operation type 4 maps to "2" and anything else to "1".
-            If value = 4 Then
+            If value = Apuntes.TiposDeOperacion.FacturaRectificativa Then
                 _tipoDeRegistro = "2"
             Else
                 _tipoDeRegistro = "1"
@@ -501,7 +501,7 @@ Public Class A3Con_RegistrosConIva
     Public WriteOnly Property TipoFactura() As String
         Set(ByVal value As String)
             ' Entry type 5 maps to "2" and anything else to "1".
-            If value = 5 Then
+            If value = Apuntes.TiposDeApunte.Proveedor Then
                 _tipoFactura = "2"
             Else
                 _tipoFactura = "1"

@@ -180,7 +180,7 @@ Module Contasol
             If Subcuentas(i).Id = "" Then Exit Do
             ' Customers only: type 0 with a fiscal name. Accounts without a fiscal name are left
             ' out of the customer file.
-            If Subcuentas(i).Type = 0 And Subcuentas(i).FiscalName <> "" Then       'ME QUEDO SOLO CON LOS CLIENTES
+            If Subcuentas(i).Type = TipoDeCuenta.Cliente And Subcuentas(i).FiscalName <> "" Then       'ME QUEDO SOLO CON LOS CLIENTES
                 Ncli += 1
                 Nuevafila = TblClientes.NewRow
                 ' Customer codes come from Account, while supplier codes come from Id.
@@ -328,7 +328,7 @@ Module Contasol
         Do
             If Subcuentas(i).Id = "" Then Exit Do
             ' Suppliers only: type 1 with a fiscal name.
-            If Subcuentas(i).Type = 1 And Subcuentas(i).FiscalName <> "" Then       'ME QUEDO SOLO CON LOS PROVEEDORES
+            If Subcuentas(i).Type = TipoDeCuenta.Proveedor And Subcuentas(i).FiscalName <> "" Then       'ME QUEDO SOLO CON LOS PROVEEDORES
                 Ncli += 1
                 NuevaFila = tblProveedores.NewRow
                 ' Supplier code is the subaccount Id, unlike customers, which use Account.
@@ -534,15 +534,15 @@ Module Contasol
                         ' exports keep only types 0 and 1.
                         Select Case Apunte.TipoDeApunte
                             Case Apuntes.TiposDeApunte.Proveedor
-                                Subcuentas(j).Type = 1
+                                Subcuentas(j).Type = TipoDeCuenta.Proveedor
                             Case Apuntes.TiposDeApunte.Cliente
-                                Subcuentas(j).Type = 0
+                                Subcuentas(j).Type = TipoDeCuenta.Cliente
                             Case Apuntes.TiposDeApunte.IvaVentas
-                                Subcuentas(j).Type = 2
+                                Subcuentas(j).Type = TipoDeCuenta.IvaRepercutido
                             Case Apuntes.TiposDeApunte.IvaCompras
-                                Subcuentas(j).Type = 3
+                                Subcuentas(j).Type = TipoDeCuenta.IvaSoportado
                             Case Else
-                                Subcuentas(j).Type = 4
+                                Subcuentas(j).Type = TipoDeCuenta.Otras
                         End Select
                         Exit Do
                     End If
@@ -985,7 +985,7 @@ Module Contasol
         For Each Apunte As Apuntes In Asientos
             If Apunte.EmpresaContable = EmpresaContable Then
                 ' Sales-side register: every operation type except purchases and 0.
-                If Apunte.TipoDeOperacion <> Apuntes.TiposDeOperacion.Compras And Apunte.TipoDeOperacion <> 0 Then
+                If Apunte.TipoDeOperacion <> Apuntes.TiposDeOperacion.Compras And Apunte.TipoDeOperacion <> Apuntes.TiposDeOperacion.SinDefinir Then
                     Local = CInt(Apunte.Local)
                     ' Rows are grouped by consecutive source entry number, so each sales entry
                     ' yields one register row. Lines of the same entry must be adjacent in
@@ -1100,7 +1100,7 @@ Module Contasol
                     Nuevafila("BaseExentaFacturaRectificativa") = 0 'BaseExentaFacturaRectificativa
                     Nuevafila("BaseImponibleACoste") = 0
                     ' The invoice range is written only for lines whose type is 0.
-                    If Apunte.TipoDeApunte = 0 Then
+                    If Apunte.TipoDeApunte = Apuntes.TiposDeApunte.Cliente Then
                         ' The invoice count is inclusive of both ends. For example, DesdeNumero
                         ' 101 and HastaNumero 150 give 50 invoices.
                         Nuevafila("NumeroDeFacturas") = Apunte.HastaNumero - Apunte.DesdeNumero + 1 'NumeroDeFacturas
