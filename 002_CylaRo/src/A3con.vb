@@ -271,10 +271,10 @@ End Module
 Public Class A3con_RegistrosAmpliacionFactura
     Public Const TipoDeFormatoRegistro As String = "5"
     Public Const TipoDeRegistro As String = "4"
-    Private ReadOnly _tipoDeFormato As String = "5"
+    Private ReadOnly _tipoDeFormato As String = TipoDeFormatoRegistro
     Private _codigoEmpresa As String
     Private _fechaDelApunte As String
-    Private ReadOnly _tipoDeRegistro As String = "4"
+    Private ReadOnly _tipoDeRegistro As String = TipoDeRegistro
     Private ReadOnly _reserva1 As String = StrDup(43, " ")
     Private ReadOnly _fechaFacturaRectificar As String = StrDup(8, " ")
     Private ReadOnly _numeroFacturaRectificar As String = StrDup(60, " ")
