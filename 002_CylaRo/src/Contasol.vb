@@ -256,7 +256,7 @@ Module Contasol
 
         Dim tblProveedores As New DataTable
         Dim NuevaFila As DataRow
-        Dim Ncli As Integer = 0
+        Dim Nprov As Integer = 0
         Dim NombreDelFichero As String
         Dim CarpetaEmpresa As String
 
@@ -329,7 +329,7 @@ Module Contasol
             If Subcuentas(i).Id = "" Then Exit Do
             ' Suppliers only: type 1 with a fiscal name.
             If Subcuentas(i).Type = TipoDeCuenta.Proveedor And Subcuentas(i).FiscalName <> "" Then       'ME QUEDO SOLO CON LOS PROVEEDORES
-                Ncli += 1
+                Nprov += 1
                 NuevaFila = tblProveedores.NewRow
                 ' Supplier code is the subaccount Id, unlike customers, which use Account.
                 NuevaFila("Codigo") = Subcuentas(i).Id  'Codproveedor
@@ -581,7 +581,7 @@ Module Contasol
         Dim EsRect As Boolean
         Dim NumAsiento As Integer = 0
         Dim NumAsientoAnterior As Integer = 0
-        Dim NumeroDeAsientoAnterior As Integer = 0
+        Dim UltimoAsientoAñadido As Integer = 0
         Dim Almacen As Integer
         Dim NombreDelFichero As String
         Dim CarpetaEmpresa As String
@@ -828,14 +828,14 @@ Module Contasol
                     Nuevafila("EjercicioDeLaFacturaRectificada") = 0
                     Nuevafila("ClaveDeOperacionIntracomunitaria") = 0
                     Nuevafila("FechaDeRealizacionDeLaOperacion") = Apunte.FechaContable.Substring(6, 2) & "/" & Apunte.FechaContable.Substring(4, 2) & "/" & Apunte.FechaContable.Substring(0, 4)
-                    If NumeroDeAsientoAnterior <> NumAsiento Then
+                    If UltimoAsientoAñadido <> NumAsiento Then
                         ' The row joins the table on the first line of each entry, while
-                        ' NumeroDeAsientoAnterior still lags NumAsiento. Later lines of the same
+                        ' UltimoAsientoAñadido still lags NumAsiento. Later lines of the same
                         ' entry keep writing to this same DataRow object, which is already in the
                         ' table, so their bases and rates still reach the exported row. Adding it
                         ' again would fail because the row already belongs to the table.
                         tblIvD.Rows.Add(Nuevafila)
-                        NumeroDeAsientoAnterior = NumAsiento
+                        UltimoAsientoAñadido = NumAsiento
                     End If
                 End If
             End If
@@ -872,7 +872,7 @@ Module Contasol
         Dim Nuevafila As DataRow
         Dim NumAsiento As Integer
         Dim NumAsientoAnterior As Integer = 0
-        Dim NumeroDeAsientoAnterior As Integer = 0
+        Dim UltimoAsientoAñadido As Integer = 0
         Dim Local As Integer
         Dim NombreDelFichero As String
         Dim CarpetaEmpresa As String
@@ -1126,9 +1126,9 @@ Module Contasol
                     Nuevafila("FechaDeRealizacionDeLaOperacion") = Apunte.FechaContable.Substring(6, 2) & "/" & Apunte.FechaContable.Substring(4, 2) & "/" & Apunte.FechaContable.Substring(0, 4)  'FechaDeRealizacionDeLaOperacion
                     ' Added on the first line of each entry. Later lines keep filling the same row
                     ' object already in the table.
-                    If NumeroDeAsientoAnterior <> NumAsiento Then
+                    If UltimoAsientoAñadido <> NumAsiento Then
                         tblIvA.Rows.Add(Nuevafila)
-                        NumeroDeAsientoAnterior = NumAsiento
+                        UltimoAsientoAñadido = NumAsiento
                     End If
                 End If
             End If
