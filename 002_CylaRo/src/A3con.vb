@@ -444,7 +444,7 @@ Public Class A3Con_RegistrosConIva
     Private _fechaFactura As String
     Private _numeroAmpliado As String
     Private _reserva3 As String = "".PadRight(196)
-    Private ReadOnly _monedaEnlace As String = "E"
+    Private ReadOnly _monedaEnlace As String = Moneda
     Private ReadOnly _generado As String = "N"
     Private ReadOnly _crLf As String = vbCrLf
 
