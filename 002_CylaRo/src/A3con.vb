@@ -81,7 +81,7 @@ Module A3con
                             Exit Do
                         End If
                         Indice_Subcuentas = Indice_Subcuentas + 1
-                    Loop While Indice_Subcuentas <= 999
+                    Loop While Indice_Subcuentas <= MaximoDeSubcuentas
                 End If
             End If
             ' Escribimos la línea de IVA
@@ -259,7 +259,7 @@ Module A3con
             Print(1, Subcuenta.Registro)
             Subcuenta = Nothing
             Indice_Subcuentas = Indice_Subcuentas + 1
-        Loop While Indice_Subcuentas <= 999
+        Loop While Indice_Subcuentas <= MaximoDeSubcuentas
         FileClose(1)
         LineaLog("Clientes/Proveedores - Proceso concluido")
     End Sub
@@ -271,10 +271,10 @@ End Module
 Public Class A3con_RegistrosAmpliacionFactura
     Public Const TipoDeFormatoRegistro As String = "5"
     Public Const TipoDeRegistro As String = "4"
-    Private ReadOnly _tipoDeFormato As String = "5"
+    Private ReadOnly _tipoDeFormato As String = TipoDeFormatoRegistro
     Private _codigoEmpresa As String
     Private _fechaDelApunte As String
-    Private ReadOnly _tipoDeRegistro As String = "4"
+    Private ReadOnly _tipoDeRegistro As String = TipoDeRegistro
     Private ReadOnly _reserva1 As String = StrDup(43, " ")
     Private ReadOnly _fechaFacturaRectificar As String = StrDup(8, " ")
     Private ReadOnly _numeroFacturaRectificar As String = StrDup(60, " ")
@@ -444,7 +444,7 @@ Public Class A3Con_RegistrosConIva
     Private _fechaFactura As String
     Private _numeroAmpliado As String
     Private _reserva3 As String = "".PadRight(196)
-    Private ReadOnly _monedaEnlace As String = "E"
+    Private ReadOnly _monedaEnlace As String = Moneda
     Private ReadOnly _generado As String = "N"
     Private ReadOnly _crLf As String = vbCrLf
 
@@ -464,7 +464,7 @@ Public Class A3Con_RegistrosConIva
     Public WriteOnly Property TipoDeRegistro() As String
         Set(ByVal value As String)
             ' Operation type 4 maps to "2" and anything else to "1".
-            If value = 4 Then
+            If value = Apuntes.TiposDeOperacion.FacturaRectificativa Then
                 _tipoDeRegistro = "2"
             Else
                 _tipoDeRegistro = "1"
@@ -501,7 +501,7 @@ Public Class A3Con_RegistrosConIva
     Public WriteOnly Property TipoFactura() As String
         Set(ByVal value As String)
             ' Entry type 5 maps to "2" and anything else to "1".
-            If value = 5 Then
+            If value = Apuntes.TiposDeApunte.Proveedor Then
                 _tipoFactura = "2"
             Else
                 _tipoFactura = "1"

@@ -78,7 +78,7 @@ Module Contasol
 
             'Siguiente subcuenta
             i += 1
-        Loop Until i > 999
+        Loop Until i > MaximoDeSubcuentas
 
         'Volcamos los datos en la hoja
         HojaExcel.ImportDataTable("A1", TblSubcuentas, False)
@@ -180,7 +180,7 @@ Module Contasol
             If Subcuentas(i).Id = "" Then Exit Do
             ' Customers only: type 0 with a fiscal name. Accounts without a fiscal name are left
             ' out of the customer file.
-            If Subcuentas(i).Type = 0 And Subcuentas(i).FiscalName <> "" Then       'ME QUEDO SOLO CON LOS CLIENTES
+            If Subcuentas(i).Type = TipoDeCuenta.Cliente And Subcuentas(i).FiscalName <> "" Then       'ME QUEDO SOLO CON LOS CLIENTES
                 Ncli += 1
                 Nuevafila = TblClientes.NewRow
                 ' Customer codes come from Account, while supplier codes come from Id.
@@ -235,7 +235,7 @@ Module Contasol
 
             'Siguiente subcuenta
             i += 1
-        Loop Until i > 999
+        Loop Until i > MaximoDeSubcuentas
 
         'Volcamos los datos en la hoja
         HojaExcel.ImportDataTable("A1", TblClientes, False)
@@ -256,7 +256,7 @@ Module Contasol
 
         Dim tblProveedores As New DataTable
         Dim NuevaFila As DataRow
-        Dim Ncli As Integer = 0
+        Dim Nprov As Integer = 0
         Dim NombreDelFichero As String
         Dim CarpetaEmpresa As String
 
@@ -328,8 +328,8 @@ Module Contasol
         Do
             If Subcuentas(i).Id = "" Then Exit Do
             ' Suppliers only: type 1 with a fiscal name.
-            If Subcuentas(i).Type = 1 And Subcuentas(i).FiscalName <> "" Then       'ME QUEDO SOLO CON LOS PROVEEDORES
-                Ncli += 1
+            If Subcuentas(i).Type = TipoDeCuenta.Proveedor And Subcuentas(i).FiscalName <> "" Then       'ME QUEDO SOLO CON LOS PROVEEDORES
+                Nprov += 1
                 NuevaFila = tblProveedores.NewRow
                 ' Supplier code is the subaccount Id, unlike customers, which use Account.
                 NuevaFila("Codigo") = Subcuentas(i).Id  'Codproveedor
@@ -381,7 +381,7 @@ Module Contasol
 
             'Siguiente subcuenta
             i += 1
-        Loop Until i > 999
+        Loop Until i > MaximoDeSubcuentas
 
         'Volcamos los datos en la hoja
         HojaExcel.ImportDataTable("A1", tblProveedores, False)
@@ -534,20 +534,20 @@ Module Contasol
                         ' exports keep only types 0 and 1.
                         Select Case Apunte.TipoDeApunte
                             Case Apuntes.TiposDeApunte.Proveedor
-                                Subcuentas(j).Type = 1
+                                Subcuentas(j).Type = TipoDeCuenta.Proveedor
                             Case Apuntes.TiposDeApunte.Cliente
-                                Subcuentas(j).Type = 0
+                                Subcuentas(j).Type = TipoDeCuenta.Cliente
                             Case Apuntes.TiposDeApunte.IvaVentas
-                                Subcuentas(j).Type = 2
+                                Subcuentas(j).Type = TipoDeCuenta.IvaRepercutido
                             Case Apuntes.TiposDeApunte.IvaCompras
-                                Subcuentas(j).Type = 3
+                                Subcuentas(j).Type = TipoDeCuenta.IvaSoportado
                             Case Else
-                                Subcuentas(j).Type = 4
+                                Subcuentas(j).Type = TipoDeCuenta.Otras
                         End Select
                         Exit Do
                     End If
                     j += 1
-                Loop Until j > 999
+                Loop Until j > MaximoDeSubcuentas
 
                 ' Counts only the lines of this company that were written.
                 Contador += 1
@@ -581,7 +581,7 @@ Module Contasol
         Dim EsRect As Boolean
         Dim NumAsiento As Integer = 0
         Dim NumAsientoAnterior As Integer = 0
-        Dim NumeroDeAsientoAnterior As Integer = 0
+        Dim UltimoAsientoAñadido As Integer = 0
         Dim Almacen As Integer
         Dim NombreDelFichero As String
         Dim CarpetaEmpresa As String
@@ -828,14 +828,14 @@ Module Contasol
                     Nuevafila("EjercicioDeLaFacturaRectificada") = 0
                     Nuevafila("ClaveDeOperacionIntracomunitaria") = 0
                     Nuevafila("FechaDeRealizacionDeLaOperacion") = Apunte.FechaContable.Substring(6, 2) & "/" & Apunte.FechaContable.Substring(4, 2) & "/" & Apunte.FechaContable.Substring(0, 4)
-                    If NumeroDeAsientoAnterior <> NumAsiento Then
+                    If UltimoAsientoAñadido <> NumAsiento Then
                         ' The row joins the table on the first line of each entry, while
-                        ' NumeroDeAsientoAnterior still lags NumAsiento. Later lines of the same
+                        ' UltimoAsientoAñadido still lags NumAsiento. Later lines of the same
                         ' entry keep writing to this same DataRow object, which is already in the
                         ' table, so their bases and rates still reach the exported row. Adding it
                         ' again would fail because the row already belongs to the table.
                         tblIvD.Rows.Add(Nuevafila)
-                        NumeroDeAsientoAnterior = NumAsiento
+                        UltimoAsientoAñadido = NumAsiento
                     End If
                 End If
             End If
@@ -872,8 +872,8 @@ Module Contasol
         Dim Nuevafila As DataRow
         Dim NumAsiento As Integer
         Dim NumAsientoAnterior As Integer = 0
-        Dim NumeroDeAsientoAnterior As Integer = 0
-        Dim Almacen As Integer
+        Dim UltimoAsientoAñadido As Integer = 0
+        Dim Local As Integer
         Dim NombreDelFichero As String
         Dim CarpetaEmpresa As String
 
@@ -985,8 +985,8 @@ Module Contasol
         For Each Apunte As Apuntes In Asientos
             If Apunte.EmpresaContable = EmpresaContable Then
                 ' Sales-side register: every operation type except purchases and 0.
-                If Apunte.TipoDeOperacion <> Apuntes.TiposDeOperacion.Compras And Apunte.TipoDeOperacion <> 0 Then
-                    Almacen = CInt(Apunte.Local)
+                If Apunte.TipoDeOperacion <> Apuntes.TiposDeOperacion.Compras And Apunte.TipoDeOperacion <> Apuntes.TiposDeOperacion.SinDefinir Then
+                    Local = CInt(Apunte.Local)
                     ' Rows are grouped by consecutive source entry number, so each sales entry
                     ' yields one register row. Lines of the same entry must be adjacent in
                     ' Asientos.
@@ -1001,9 +1001,9 @@ Module Contasol
                             ' The register number is the last used output VAT number plus this
                             ' entry's position in the run. For example, with a last number of 500,
                             ' the first sales entry gets 501.
-                            Nuevafila("Codigo") = ConfiguracionEmpresas(ConfiguracionLocales(Almacen).IndiceEmpresa).UltimoNumeroRegistroIvaRepercutido + NumAsiento   'Código
+                            Nuevafila("Codigo") = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).UltimoNumeroRegistroIvaRepercutido + NumAsiento   'Código
                             Apunte.RegistroIva = Nuevafila("Codigo")
-                            Nuevafila("LibroDeIVA") = ConfiguracionEmpresas(ConfiguracionLocales(Almacen).IndiceEmpresa).LibroDeIva   'LibroDeIVa
+                            Nuevafila("LibroDeIVA") = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).LibroDeIva   'LibroDeIVa
                             Nuevafila("Fecha") = Apunte.FechaContable.Substring(6, 2) & "/" & Apunte.FechaContable.Substring(4, 2) & "/" & Apunte.FechaContable.Substring(0, 4) 'Fecha
                             Nuevafila("Cuenta") = Apunte.Cuenta   'Cuenta
                             Nuevafila("Factura") = Apunte.Documento   'Factura
@@ -1096,11 +1096,11 @@ Module Contasol
                         Case Apuntes.TiposDeOperacion.Tickets
                             Nuevafila("ClaveDeOperacion") = 9   'ClaveOperacion
                     End Select
-                    Nuevafila("TipoDeImpuesto") = CInt(ConfiguracionEmpresas(ConfiguracionLocales(Almacen).IndiceEmpresa).TratamientoImpuesto)      'TratamientoDeImpuesto
+                    Nuevafila("TipoDeImpuesto") = CInt(ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).TratamientoImpuesto)      'TratamientoDeImpuesto
                     Nuevafila("BaseExentaFacturaRectificativa") = 0 'BaseExentaFacturaRectificativa
                     Nuevafila("BaseImponibleACoste") = 0
                     ' The invoice range is written only for lines whose type is 0.
-                    If Apunte.TipoDeApunte = 0 Then
+                    If Apunte.TipoDeApunte = Apuntes.TiposDeApunte.Cliente Then
                         ' The invoice count is inclusive of both ends. For example, DesdeNumero
                         ' 101 and HastaNumero 150 give 50 invoices.
                         Nuevafila("NumeroDeFacturas") = Apunte.HastaNumero - Apunte.DesdeNumero + 1 'NumeroDeFacturas
@@ -1126,9 +1126,9 @@ Module Contasol
                     Nuevafila("FechaDeRealizacionDeLaOperacion") = Apunte.FechaContable.Substring(6, 2) & "/" & Apunte.FechaContable.Substring(4, 2) & "/" & Apunte.FechaContable.Substring(0, 4)  'FechaDeRealizacionDeLaOperacion
                     ' Added on the first line of each entry. Later lines keep filling the same row
                     ' object already in the table.
-                    If NumeroDeAsientoAnterior <> NumAsiento Then
+                    If UltimoAsientoAñadido <> NumAsiento Then
                         tblIvA.Rows.Add(Nuevafila)
-                        NumeroDeAsientoAnterior = NumAsiento
+                        UltimoAsientoAñadido = NumAsiento
                     End If
                 End If
             End If
@@ -1149,9 +1149,9 @@ Module Contasol
         ' Slot +3 of this company's six send slots.
         FicherosEnvio(Empresa * 6 + 3) = CarpetaEmpresa & "\" & NombreDelFichero
 
-        ' The output register counter advances by the number of entries exported. Almacen is the
+        ' The output register counter advances by the number of entries exported. Local is the
         ' venue of the last sales line of this company, and it is 0 if none matched.
-        ConfiguracionEmpresas(ConfiguracionLocales(Almacen).IndiceEmpresa).UltimoNumeroRegistroIvaRepercutido += NumAsiento
+        ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).UltimoNumeroRegistroIvaRepercutido += NumAsiento
 
         LineaLog("Iva Repercutido contasol - Exportados: " & NumAsiento)
 
