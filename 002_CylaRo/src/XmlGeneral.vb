@@ -12,24 +12,24 @@ Partial Public Class XmlGeneral
         Dim NodosPago As XmlNodeList
         Dim NodosIva As XmlNodeList
         Dim Nodo, NodoPayment, NodoIva, Nodo1 As XmlNode
-        Dim CuentasDeIvas(Declaraciones.NumeroDeFormasDePago - 1) As Declaraciones.PaymentMethod
+        Dim FormasDePago(Declaraciones.NumeroDeFormasDePago - 1) As Declaraciones.PaymentMethod
         Dim TablaIvas(Declaraciones.NumeroDeTiposDeIva - 1) As Declaraciones.Tax
         Dim TablaTpvs(Declaraciones.NumeroDeTpvs - 1) As Declaraciones.Pos
         Dim Apunte As Apuntes
         Dim ImporteBrutoLiquido As Double
         Dim Cliente As Declaraciones.Clientes
-        Dim AceptaVariasCuentasDeCliente As Boolean
+        Dim PrimeraFacturaLeida As Boolean
         Dim Serie = ""
         Dim CuentaDeCliente As String
         Dim NumeroDeDocumento As Integer
         Dim TipoDeSerie As String
-        Dim NumeroDeFactura As String
+        Dim EmpresaContable As String
 
         Dim FechaContable As String
-        Dim concepto As String
+        Dim FechaCorta As String
         Dim Fecha As String
         Dim codigoTCliente As String
-        Dim CodigoTPV As Integer
+        Dim IdLocal As Integer
         Dim AccountCode As String
         Dim NumeroTicket As Integer
         Dim PoseId, TpvDelTicket, FormaDePago, posicion As Integer
@@ -38,10 +38,10 @@ Partial Public Class XmlGeneral
         Dim Importe, IvaRepercutido As Double
         Dim valor As String
         Dim Iva, contador, contador1, contador2 As Integer
-        Dim DiferenciaConIvaRepercutido, ImporteIva As Decimal
+        Dim TotalCliente, ImporteIva As Decimal
         Dim DiferenciaRedondeo As Decimal
         Dim VariosIvas As Boolean
-        Dim SumaApuntesHaber, SumaApuntesDebe As Decimal
+        Dim SumaVentas, SumaIvas As Decimal
         Dim DocType As String
         Dim DocId As Integer
         Dim CodigoPostal As String
@@ -62,10 +62,10 @@ Partial Public Class XmlGeneral
         If NodosTicket.Count = 0 Then
             Exit Function
         End If
-        AceptaVariasCuentasDeCliente = False
+        PrimeraFacturaLeida = False
 
 
-        Dim numerodocumento1 As String
+        Dim PrimerNumeroDeFactura As String
         Dim contadorasiento As Integer
         contador1 = 1
         contadorasiento = NumeroAsientoInicial
@@ -77,8 +77,8 @@ Partial Public Class XmlGeneral
             ReDim TablaIvas(Declaraciones.ConfiguracionLocales(Local).NumeroDeCuentasDeIva)
             Array.Copy(Declaraciones.ConfiguracionLocales(Local).CuentasDeIva, TablaIvas, Declaraciones.ConfiguracionLocales(Local).CuentasDeIva.Length)
 
-            ReDim CuentasDeIvas(Declaraciones.ConfiguracionLocales(Local).CountPaymentMethod)
-            Array.Copy(Declaraciones.ConfiguracionLocales(Local).PaymentMethod, CuentasDeIvas, Declaraciones.ConfiguracionLocales(Local).PaymentMethod.Length)
+            ReDim FormasDePago(Declaraciones.ConfiguracionLocales(Local).CountPaymentMethod)
+            Array.Copy(Declaraciones.ConfiguracionLocales(Local).PaymentMethod, FormasDePago, Declaraciones.ConfiguracionLocales(Local).PaymentMethod.Length)
 
             ReDim TablaTpvs(Declaraciones.ConfiguracionLocales(Local).NumeroDeTpvs)
             Array.Copy(Declaraciones.ConfiguracionLocales(Local).Tpvs, TablaTpvs, Declaraciones.ConfiguracionLocales(Local).Tpvs.Length)
@@ -98,26 +98,26 @@ Partial Public Class XmlGeneral
             DocId = Nodo.Attributes.GetNamedItem("Number").Value
 
             ' This records the number of the first invoice read, whatever its type or workplace.
-            If Not AceptaVariasCuentasDeCliente Then
-                AceptaVariasCuentasDeCliente = True
-                numerodocumento1 = CStr(DocId)
+            If Not PrimeraFacturaLeida Then
+                PrimeraFacturaLeida = True
+                PrimerNumeroDeFactura = CStr(DocId)
             End If
             Fecha = Nodo.Attributes.GetNamedItem("BusinessDay").Value
 
             ' BusinessDay is parsed with CDate in the current culture. The entry date is stored as
             ' yyyyMMdd.
             FechaContable = CDate(Fecha).ToString("yyyyMMdd")
-            concepto = CDate(Fecha).ToString("dd-MM-yy")
+            FechaCorta = CDate(Fecha).ToString("dd-MM-yy")
 
             TpvDelTicket = Nodo.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value
-            CodigoTPV = Declaraciones.ConfiguracionLocales(Local).IdLocal
+            IdLocal = Declaraciones.ConfiguracionLocales(Local).IdLocal
 
             ' This holds the site's company id, which is set as EmpresaContable on every line.
-            NumeroDeFactura = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
+            EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
 
             ' Only BasicInvoice documents whose Workplace Id equals the site's IdLocal are booked.
             ' All others are read and then skipped.
-            If DocType = "BasicInvoice" And CodigoTPV = TpvDelTicket Then
+            If DocType = "BasicInvoice" And IdLocal = TpvDelTicket Then
 
                 TipoDeSerie = Serie
                 '
@@ -216,9 +216,9 @@ Partial Public Class XmlGeneral
                             Iva = 1
 
                         End If
-                        TablaIvas(Iva).SumGrossAmount = TablaIvas(Iva).SumGrossAmount + CDec(GrossAmountL)
-                        TablaIvas(Iva).sumNetAmount = TablaIvas(Iva).sumNetAmount + CDec(NetAmountL)
-                        TablaIvas(Iva).SumVatAmount = TablaIvas(Iva).SumVatAmount + CDec(VatAmountL)
+                        TablaIvas(Iva).SumGrossAmount = TablaIvas(Iva).SumGrossAmount + GrossAmountL
+                        TablaIvas(Iva).sumNetAmount = TablaIvas(Iva).sumNetAmount + NetAmountL
+                        TablaIvas(Iva).SumVatAmount = TablaIvas(Iva).SumVatAmount + VatAmountL
                     End If
 
                 Next
@@ -246,7 +246,7 @@ Partial Public Class XmlGeneral
                         ' the ReDim above, which leaves CountPaymentMethod + 1 slots. Una forma de
                         ' pago que no está en el enlace se registra y se anota en la posición 1.
                         For contador = 0 To Declaraciones.ConfiguracionLocales(Local).CountPaymentMethod
-                            If CuentasDeIvas(contador).Id = FormaDePago Then
+                            If FormasDePago(contador).Id = FormaDePago Then
                                 Iva = contador
                                 Exit For
                             End If
@@ -258,7 +258,7 @@ Partial Public Class XmlGeneral
                         '
                         ' Acumulamos el importe de la forma de pago
                         '
-                        CuentasDeIvas(Iva).SumAmount = CuentasDeIvas(Iva).SumAmount + Importe
+                        FormasDePago(Iva).SumAmount = FormasDePago(Iva).SumAmount + Importe
 
                         ' posicion is set per payment, so the last payment's PosId decides which
                         ' terminal is credited with the invoice's net sales.
@@ -286,18 +286,18 @@ Partial Public Class XmlGeneral
                 ' Acumulamos las ventas por cada tipo de Tpv
                 '
 
-                ImporteBrutoLiquido = ImporteBrutoLiquido + CDec(NetAmountFactura)
+                ImporteBrutoLiquido = ImporteBrutoLiquido + NetAmountFactura
 
-                TablaTpvs(posicion).SumAmmount = TablaTpvs(posicion).SumAmmount + CDec(NetAmountFactura)
-                TablaTpvs(posicion).SumStandardInvoice = TablaTpvs(posicion).SumStandardInvoice + CDec(NetAmountFactura)
+                TablaTpvs(posicion).SumAmmount = TablaTpvs(posicion).SumAmmount + NetAmountFactura
+                TablaTpvs(posicion).SumStandardInvoice = TablaTpvs(posicion).SumStandardInvoice + NetAmountFactura
 
                 Cliente.Id = 0
                 Cliente.Tax = 0
                 ' Cliente is created new for each invoice, so these sums hold only this invoice's
                 ' totals.
-                Cliente.SumGrossAmount = Cliente.SumGrossAmount + CDec(GrossAmountFactura)
-                Cliente.SumNetAmount = Cliente.SumNetAmount + CDec(NetAmountFactura)
-                Cliente.SumVatAmount = Cliente.SumVatAmount + CDec(VatAmountFactura)
+                Cliente.SumGrossAmount = Cliente.SumGrossAmount + GrossAmountFactura
+                Cliente.SumNetAmount = Cliente.SumNetAmount + NetAmountFactura
+                Cliente.SumVatAmount = Cliente.SumVatAmount + VatAmountFactura
                 ' The result is stored on each VAT line as NumeroLineasIva. The posting loop also
                 ' skips unnamed slots and zero sums, so the two counts can differ.
                 NumeroLineasImporte = 0
@@ -311,7 +311,7 @@ Partial Public Class XmlGeneral
                 ' bound matches the payment loops.
                 NumeroLineasPago = 0
                 For contador = 0 To Declaraciones.ConfiguracionLocales(Local).CountPaymentMethod
-                    If Not IsNothing(CuentasDeIvas(contador).SumAmount) Then
+                    If Not IsNothing(FormasDePago(contador).SumAmount) Then
                         NumeroLineasPago = NumeroLineasPago + 1
                     End If
                 Next
@@ -321,7 +321,7 @@ Partial Public Class XmlGeneral
                 contador1 = 1
                 With Apunte
                     .Local = Local
-                    .EmpresaContable = NumeroDeFactura
+                    .EmpresaContable = EmpresaContable
                     .TipoDeApunte = Apuntes.TiposDeApunte.Cliente
                     If VariosIvas Then
                         .TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaConVariosIvas
@@ -362,9 +362,9 @@ Partial Public Class XmlGeneral
                 '
                 ' Calculamos la diferencia
                 '
-                DiferenciaConIvaRepercutido = CDec(Cliente.SumGrossAmount)
+                TotalCliente = CDec(Cliente.SumGrossAmount)
                 ' The sales credits are summed here so the rounding line can balance the entry.
-                SumaApuntesHaber = 0
+                SumaVentas = 0
                 ' TpvDelTicket is reused as the index. Its workplace value is no longer needed
                 ' after the site check.
                 For TpvDelTicket = 0 To Declaraciones.ConfiguracionLocales(Local).NumeroDeTpvs - 1
@@ -373,7 +373,7 @@ Partial Public Class XmlGeneral
                         contador1 = contador1 + 1
                         With Apunte
                             .Local = Local
-                            .EmpresaContable = NumeroDeFactura
+                            .EmpresaContable = EmpresaContable
                             .TipoDeApunte = Apuntes.TiposDeApunte.Ventas
                             If VariosIvas Then
                                 .TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaConVariosIvas
@@ -410,12 +410,12 @@ Partial Public Class XmlGeneral
                         End With
                         Declaraciones.Asientos.Add(Apunte)
 
-                        SumaApuntesHaber = SumaApuntesHaber + TablaTpvs(TpvDelTicket).SumAmmount
+                        SumaVentas = SumaVentas + TablaTpvs(TpvDelTicket).SumAmmount
                     End If
 
                 Next
 #Region "Iva"
-                SumaApuntesDebe = 0
+                SumaIvas = 0
                 NumeroLinea = 0
                 For Iva = 0 To Declaraciones.ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
 
@@ -448,7 +448,7 @@ Partial Public Class XmlGeneral
                         contador1 = contador1 + 1
                         With Apunte
                             .Local = Local
-                            .EmpresaContable = NumeroDeFactura
+                            .EmpresaContable = EmpresaContable
                             .TipoDeApunte = Apuntes.TiposDeApunte.IvaVentas
                             If VariosIvas Then
                                 .TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaConVariosIvas
@@ -486,7 +486,7 @@ Partial Public Class XmlGeneral
                         Declaraciones.Asientos.Add(Apunte)
                         ' The posted VAT, recalculated or not, is what the rounding line balances
                         ' against.
-                        SumaApuntesDebe = SumaApuntesDebe + CuotaIva
+                        SumaIvas = SumaIvas + CuotaIva
                     End If
                 Next
 #End Region
@@ -494,14 +494,14 @@ Partial Public Class XmlGeneral
                 ' Whatever keeps the entry from balancing goes to the rounding account: customer
                 ' debit minus sales credits minus VAT credits. Example: gross 10.00, sales 8.30
                 ' and recalculated VAT 1.74 give -0.04, posted as a negative credit.
-                DiferenciaRedondeo = CDec(DiferenciaConIvaRepercutido - SumaApuntesHaber - SumaApuntesDebe)
+                DiferenciaRedondeo = TotalCliente - SumaVentas - SumaIvas
 
                 If DiferenciaRedondeo <> 0 Then
                     Apunte = New Apuntes
                     contador1 = contador1 + 1
                     With Apunte
                         .Local = Local
-                        .EmpresaContable = NumeroDeFactura
+                        .EmpresaContable = EmpresaContable
                         .TipoDeApunte = Apuntes.TiposDeApunte.Redondeo
                         If VariosIvas Then
                             .TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaConVariosIvas
@@ -515,7 +515,7 @@ Partial Public Class XmlGeneral
                         .TituloCuenta = "Diferencias por redondeo"
                         .Concepto = "Aj.Red. N/Fac.Nº: " & TipoDeSerie & "/" & CStr(DocId)
                         .ImporteDebe = 0
-                        .ImporteHaber = CDec(DiferenciaRedondeo)
+                        .ImporteHaber = DiferenciaRedondeo
                         .BaseImponible = 0
                         .TipoDeIva = ""
                         .CuotaDeIva = 0
@@ -541,13 +541,13 @@ Partial Public Class XmlGeneral
                 For Iva = 0 To Declaraciones.ConfiguracionLocales(Local).CountPaymentMethod
                     ' A payment method needs a name, an account and a non-zero sum to be posted.
                     ' Otherwise neither its debit nor its customer credit is written.
-                    If CuentasDeIvas(Iva).Name <> "" And CuentasDeIvas(Iva).SumAmount <> 0 And CuentasDeIvas(Iva).Account <> "" Then
+                    If FormasDePago(Iva).Name <> "" And FormasDePago(Iva).SumAmount <> 0 And FormasDePago(Iva).Account <> "" Then
                         NumeroLinea = NumeroLinea + 1
                         Apunte = New Apuntes
                         contador1 = contador1 + 1
                         With Apunte
                             .Local = Local
-                            .EmpresaContable = NumeroDeFactura
+                            .EmpresaContable = EmpresaContable
                             .TipoDeApunte = Apuntes.TiposDeApunte.Cobro
                             If VariosIvas Then
                                 .TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaConVariosIvas
@@ -557,10 +557,10 @@ Partial Public Class XmlGeneral
                             .NumeroDeAsiento = contadorasiento
                             .NumeroDeApunte = contador1
                             .FechaContable = FechaContable
-                            .Cuenta = CuentasDeIvas(Iva).Account
-                            .TituloCuenta = CuentasDeIvas(Iva).Name
+                            .Cuenta = FormasDePago(Iva).Account
+                            .TituloCuenta = FormasDePago(Iva).Name
                             .Concepto = "Cobro N/Fac.Nº: " & TipoDeSerie & "/" & CStr(DocId)
-                            .ImporteDebe = CuentasDeIvas(Iva).SumAmount
+                            .ImporteDebe = FormasDePago(Iva).SumAmount
                             .Lineapago = NumeroLinea
                             .NumeroLineasPago = NumeroLineasPago
                             .ImporteHaber = 0
@@ -583,7 +583,7 @@ Partial Public Class XmlGeneral
                             .DepartamentoProyecto = Declaraciones.ConfiguracionLocales(Local).DepartamentoProyecto
 
                             ' Only methods whose Type is exactly "Efectivo" are flagged as cash.
-                            If CuentasDeIvas(Iva).Type = "Efectivo" Then
+                            If FormasDePago(Iva).Type = "Efectivo" Then
                                 .CobroEnMetalico = True
                             Else
                                 .CobroEnMetalico = False
@@ -596,13 +596,13 @@ Partial Public Class XmlGeneral
                 ' The same filter as the debit loop gives each payment debit a customer credit of
                 ' the same amount. This clears the customer charge booked first.
                 For Iva = 0 To Declaraciones.ConfiguracionLocales(Local).CountPaymentMethod
-                    If CuentasDeIvas(Iva).Name <> "" And CuentasDeIvas(Iva).SumAmount <> 0 And CuentasDeIvas(Iva).Account <> "" Then
+                    If FormasDePago(Iva).Name <> "" And FormasDePago(Iva).SumAmount <> 0 And FormasDePago(Iva).Account <> "" Then
 
                         Apunte = New Apuntes
                         contador1 = contador1 + 1
                         With Apunte
                             .Local = Local
-                            .EmpresaContable = NumeroDeFactura
+                            .EmpresaContable = EmpresaContable
                             .TipoDeApunte = Apuntes.TiposDeApunte.ClienteCobro
                             If VariosIvas Then
                                 .TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaConVariosIvas
@@ -620,7 +620,7 @@ Partial Public Class XmlGeneral
                             .Lineapago = NumeroLinea
                             .NumeroLineasPago = NumeroLineasPago
                             .ImporteDebe = 0
-                            .ImporteHaber = CuentasDeIvas(Iva).SumAmount
+                            .ImporteHaber = FormasDePago(Iva).SumAmount
                             .BaseImponible = 0
                             .TipoDeIva = ""
                             .CuotaDeIva = 0
