@@ -8,11 +8,11 @@ Partial Public Class XmlGeneral
     Public Function XML_StandardInvoices(ByVal Fichero As String, ByRef NumeroAsientoInicial As Integer, ByVal Local As Integer) As Boolean
         'Carga las facturas del fichero de intercambio
         Dim Factura As XmlNodeList
+        Dim Impuestos As XmlNodeList
         Dim Pagos As XmlNodeList
-        Dim impuestos As XmlNodeList
         Dim Ivas As XmlNode
+        Dim Impuesto As XmlNode
         Dim Pago As XmlNode
-        Dim impuesto As XmlNode
         Dim ClienteXML As XmlNode
         Dim FormasDePago(Declaraciones.NumeroDeFormasDePago - 1) As Declaraciones.PaymentMethod
         Dim Ivas_local(Declaraciones.NumeroDeTiposDeIva - 1) As Declaraciones.Tax
@@ -22,7 +22,7 @@ Partial Public Class XmlGeneral
         Dim Contador As Integer
         Dim Ceros As Integer
         Dim ContadorD As Integer
-        Dim PrimeraFactura As Boolean
+        Dim PrimeraFacturaLeida As Boolean
 
         Dim SerieDeVenta As String
         Dim Serie As String
@@ -46,7 +46,7 @@ Partial Public Class XmlGeneral
         Dim FormaDePagoId As Integer
         Dim PosicionDeTablaFormaPago As Integer
         Dim CountPaymentMethod As Integer
-        Dim numerolineasiva As Integer
+        Dim NumeroApunte As Integer
         Dim sumagrossamount As Decimal
         Dim SumaBases As Decimal
         Dim SumaImportes, ImporteFacturaCliente, Totalizacion As Decimal
@@ -57,8 +57,8 @@ Partial Public Class XmlGeneral
         Dim IdLocal, IdLocalAsiento As Integer
         Dim varios_iva As Boolean
         Dim CuentaGenerica As Boolean
-        Dim RatioDescuentos As Decimal
-        Dim SumaBasesVenta, SumaIvaVenta, Decrecimiento, Recargo As Decimal
+        Dim CuotaCalculada As Decimal
+        Dim SumaBasesVenta, SumaIvaVenta, Decrecimiento, DiferenciaRedondeo As Decimal
         Dim EmpresaContable As String = ""
         '
         ' Verificamos si el archivo está vacío
@@ -73,7 +73,7 @@ Partial Public Class XmlGeneral
             XML_StandardInvoices = False
         Else
             ContPagos = 1
-            PrimeraFactura = False
+            PrimeraFacturaLeida = False
             Contador = 1
             ' Entry numbers run on from the caller's start and go up by one only for invoices that
             ' pass the type and shop filter below.
@@ -98,10 +98,10 @@ Partial Public Class XmlGeneral
                 End Try
 
                 numfact = Linea.Attributes.GetNamedItem("Number").Value
-                Dim Codigo As String
-                If PrimeraFactura = False Then
-                    PrimeraFactura = True
-                    Codigo = numfact
+                Dim PrimerNumeroDeFactura As String
+                If PrimeraFacturaLeida = False Then
+                    PrimeraFacturaLeida = True
+                    PrimerNumeroDeFactura = numfact
                 End If
                 Dim FechaNegocio As String = Linea.Attributes.GetNamedItem("BusinessDay").Value
                 ' BusinessDay is parsed with CDate under the running culture and posted as
@@ -161,21 +161,21 @@ Partial Public Class XmlGeneral
                     ImporteFacturaCliente = Totalesxml.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ",")
                     BaseIvaFactura = Totalesxml.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")
                     ImporteIvaFactura = Totalesxml.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
-                    Pagos = Linea.SelectNodes("Totals/Taxes/Tax")
+                    Impuestos = Linea.SelectNodes("Totals/Taxes/Tax")
                     ' More than one Tax node marks the invoice as multi-rate, and every line of
                     ' its entry carries that operation type.
-                    If Pagos.Count > 1 Then
+                    If Impuestos.Count > 1 Then
                         varios_iva = True
                     Else
                         varios_iva = False
                     End If
                     ' Analizamos los totales por Tasa de Iva
-                    For Each Pago In Pagos
-                        If Not (IsNothing(Pago)) Then
-                            ImporteBrutoIva = Pago.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ",")
-                            PorcentajeIva = CDbl(Pago.Attributes.GetNamedItem("VatRate").Value.Replace(".", ","))
-                            BaseIva = Pago.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")
-                            CuotaIva = Pago.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
+                    For Each Impuesto In Impuestos
+                        If Not (IsNothing(Impuesto)) Then
+                            ImporteBrutoIva = Impuesto.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ",")
+                            PorcentajeIva = CDbl(Impuesto.Attributes.GetNamedItem("VatRate").Value.Replace(".", ","))
+                            BaseIva = Impuesto.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")
+                            CuotaIva = Impuesto.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
                             'Averiguamos el número de la cuenta de iva (redondeado: 0.07 * 100 no da 7 exacto)
                             PorcentajeIva = Math.Round(PorcentajeIva * 100, 2)
                             PosicionDeTablaIva = -1
@@ -199,15 +199,15 @@ Partial Public Class XmlGeneral
 
                     ' Payments are added per payment method by MethodId. Each payment also
                     ' resolves the till from its own PosId.
-                    impuestos = Linea.SelectNodes("Payments/Payment")
+                    Pagos = Linea.SelectNodes("Payments/Payment")
                     ' Sin pagos, la factura va al primer terminal.
                     PosicionDeTablaPuntoVenta = 0
                     Try
-                        For Each impuesto In impuestos
+                        For Each Pago In Pagos
 
-                            If impuesto Is Nothing Then Exit For
-                            FormaDePagoId = impuesto.Attributes.GetNamedItem("MethodId").Value
-                            Importe = impuesto.Attributes.GetNamedItem("Amount").Value.Replace(".", ",")
+                            If Pago Is Nothing Then Exit For
+                            FormaDePagoId = Pago.Attributes.GetNamedItem("MethodId").Value
+                            Importe = Pago.Attributes.GetNamedItem("Amount").Value.Replace(".", ",")
                             PosicionDeTablaFormaPago = -1
                             For fp = 0 To ConfiguracionLocales(Local).CountPaymentMethod
                                 If FormasDePago(fp).Id = FormaDePagoId Then
@@ -222,7 +222,7 @@ Partial Public Class XmlGeneral
                                 PosicionDeTablaFormaPago = 1
                             End If
                             FormasDePago(PosicionDeTablaFormaPago).SumAmount += Importe
-                            PuntoDeVenta = impuesto.Attributes.GetNamedItem("PosId").Value
+                            PuntoDeVenta = Pago.Attributes.GetNamedItem("PosId").Value
                             PosicionDeTablaPuntoVenta = -1
                             For IndiceTpv = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
                                 If ConfiguracionLocales(Local).Tpvs(IndiceTpv).Id = PuntoDeVenta Then
@@ -273,14 +273,14 @@ Partial Public Class XmlGeneral
                     Next
 
                     Dim AptoCliente As New Apuntes
-                    numerolineasiva = 1
+                    NumeroApunte = 1
                     With AptoCliente
                         .Local = Local
                         .EmpresaContable = EmpresaContable
                         .TipoDeApunte = Apuntes.TiposDeApunte.Cliente
                         If varios_iva Then .TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaConVariosIvas Else .TipoDeOperacion = Apuntes.TiposDeOperacion.OperacionHabitual
                         .NumeroDeAsiento = ContadorD
-                        .NumeroDeApunte = numerolineasiva
+                        .NumeroDeApunte = NumeroApunte
                         .FechaContable = Fecha
                         .Cuenta = Cliente.AccountCode
                         .TituloCuenta = Cliente.FiscalName
@@ -315,14 +315,14 @@ Partial Public Class XmlGeneral
                     For IndiceTpv = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
                         If Tpvs_local(IndiceTpv).Name <> "" And Tpvs_local(IndiceTpv).SumStandardInvoice <> 0 Then
                             AptoCliente = New Apuntes
-                            numerolineasiva += 1
+                            NumeroApunte += 1
                             With AptoCliente
                                 .Local = Local
                                 .EmpresaContable = EmpresaContable
                                 .TipoDeApunte = Apuntes.TiposDeApunte.Ventas
                                 If varios_iva Then .TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaConVariosIvas Else .TipoDeOperacion = Apuntes.TiposDeOperacion.OperacionHabitual
                                 .NumeroDeAsiento = ContadorD
-                                .NumeroDeApunte = numerolineasiva
+                                .NumeroDeApunte = NumeroApunte
                                 .FechaContable = Fecha
                                 ' The sales account is always Series(1)'s prefix plus the till
                                 ' suffix, whatever series the invoice carries.
@@ -361,8 +361,8 @@ Partial Public Class XmlGeneral
                             Dim Base As Decimal
                             Dim Cuota As Decimal
 
-                            RatioDescuentos = Math.Round(Ivas_local(PorcentajeIva).SumGrossAmount / (100 + Ivas_local(PorcentajeIva).Type) * Ivas_local(PorcentajeIva).Type, 2)
-                            Diferencia = Math.Round(RatioDescuentos - Ivas_local(PorcentajeIva).SumVatAmount, 2)
+                            CuotaCalculada = Math.Round(Ivas_local(PorcentajeIva).SumGrossAmount / (100 + Ivas_local(PorcentajeIva).Type) * Ivas_local(PorcentajeIva).Type, 2)
+                            Diferencia = Math.Round(CuotaCalculada - Ivas_local(PorcentajeIva).SumVatAmount, 2)
                             ' VB evaluates And before Or, so this reads as: recalculation is
                             ' switched on and the gap is at least 0.04 either way. The VAT is then
                             ' rebuilt from the gross as Gross / (100 + Type) × Type, rounded to
@@ -370,7 +370,7 @@ Partial Public Class XmlGeneral
                             ' summed tax lines give 20.95, the gap is 0.05 and 21.00 is posted.
                             ' Smaller gaps keep the summed figure.
                             If ConfiguracionLocales(Local).RecalcularIva And Diferencia >= 0.04 Or ConfiguracionLocales(Local).RecalcularIva And Diferencia <= -0.04 Then
-                                Cuota = RatioDescuentos
+                                Cuota = CuotaCalculada
                             Else
                                 Cuota = Ivas_local(PorcentajeIva).SumVatAmount
                             End If
@@ -379,14 +379,14 @@ Partial Public Class XmlGeneral
                             ' that number is passed as LineaIva.
                             Ceros += 1
                             AptoCliente = New Apuntes
-                            numerolineasiva += 1
+                            NumeroApunte += 1
                             With AptoCliente
                                 .Local = Local
                                 .EmpresaContable = EmpresaContable
                                 .TipoDeApunte = Apuntes.TiposDeApunte.IvaVentas
                                 If varios_iva Then .TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaConVariosIvas Else .TipoDeOperacion = Apuntes.TiposDeOperacion.OperacionHabitual
                                 .NumeroDeAsiento = ContadorD
-                                .NumeroDeApunte = numerolineasiva
+                                .NumeroDeApunte = NumeroApunte
                                 .FechaContable = Fecha
                                 .Cuenta = Ivas_local(PorcentajeIva).Account
                                 .TituloCuenta = "H.P. Iva Repercutido " & Ivas_local(PorcentajeIva).Type
@@ -428,23 +428,23 @@ Partial Public Class XmlGeneral
                     ' debit goes to the rounding account, so the entry always balances. Example:
                     ' gross 10.00, sales 8.26, VAT 1.73 gives a credit of 0.01. A negative gap is
                     ' posted as a negative credit, and no line is written when it is zero.
-                    Recargo = Totalizacion - SumaBasesVenta - SumaIvaVenta
-                    If Recargo <> 0 Then
+                    DiferenciaRedondeo = Totalizacion - SumaBasesVenta - SumaIvaVenta
+                    If DiferenciaRedondeo <> 0 Then
                         AptoCliente = New Apuntes
-                        numerolineasiva += 1
+                        NumeroApunte += 1
                         With AptoCliente
                             .Local = Local
                             .EmpresaContable = EmpresaContable
                             .TipoDeApunte = Apuntes.TiposDeApunte.Redondeo
                             If varios_iva Then .TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaConVariosIvas Else .TipoDeOperacion = Apuntes.TiposDeOperacion.OperacionHabitual
                             .NumeroDeAsiento = ContadorD
-                            .NumeroDeApunte = numerolineasiva
+                            .NumeroDeApunte = NumeroApunte
                             .FechaContable = Fecha
                             .Cuenta = ConfiguracionLocales(Local).CuentaDiferenciasPorRedondeo
                             .TituloCuenta = "Diferencias por redondeo"
                             .Concepto = "Aj.Red. N/Fac.Nº: " & SerieDeVenta & "/" & numfact
                             .ImporteDebe = 0
-                            .ImporteHaber = Recargo
+                            .ImporteHaber = DiferenciaRedondeo
                             .BaseImponible = 0
                             .TipoDeIva = ""
                             .CuotaDeIva = 0
@@ -468,23 +468,23 @@ Partial Public Class XmlGeneral
                     LineasDePago = 0
                     ' A payment method gives a collection only when it has a name, an account and
                     ' a non-zero total. Without an account the amount stays on the customer.
-                    For PorcentajePago = 0 To ConfiguracionLocales(Local).CountPaymentMethod
-                        If FormasDePago(PorcentajePago).Name <> "" And FormasDePago(PorcentajePago).SumAmount <> 0 And FormasDePago(PorcentajePago).Account <> "" Then
+                    For IndiceFormaPago = 0 To ConfiguracionLocales(Local).CountPaymentMethod
+                        If FormasDePago(IndiceFormaPago).Name <> "" And FormasDePago(IndiceFormaPago).SumAmount <> 0 And FormasDePago(IndiceFormaPago).Account <> "" Then
                             LineasDePago += 1
                             AptoCliente = New Apuntes
-                            numerolineasiva += 1
+                            NumeroApunte += 1
                             With AptoCliente
                                 .Local = Local
                                 .EmpresaContable = EmpresaContable
                                 .TipoDeApunte = Apuntes.TiposDeApunte.Cobro
                                 If varios_iva Then .TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaConVariosIvas Else .TipoDeOperacion = Apuntes.TiposDeOperacion.OperacionHabitual
                                 .NumeroDeAsiento = ContadorD
-                                .NumeroDeApunte = numerolineasiva
+                                .NumeroDeApunte = NumeroApunte
                                 .FechaContable = Fecha
-                                .Cuenta = FormasDePago(PorcentajePago).Account
-                                .TituloCuenta = FormasDePago(PorcentajePago).Name
+                                .Cuenta = FormasDePago(IndiceFormaPago).Account
+                                .TituloCuenta = FormasDePago(IndiceFormaPago).Name
                                 .Concepto = "Cobro N/Fac.Nº: " & SerieDeVenta & "/" & numfact
-                                .ImporteDebe = FormasDePago(PorcentajePago).SumAmount
+                                .ImporteDebe = FormasDePago(IndiceFormaPago).SumAmount
                                 .Lineapago = LineasDePago
                                 .NumeroLineasPago = NumeroLineasPago
                                 .ImporteHaber = 0
@@ -507,7 +507,7 @@ Partial Public Class XmlGeneral
                                 .DepartamentoProyecto = ConfiguracionLocales(Local).DepartamentoProyecto
                                 ' The cash flag is set only when the method's Type is exactly
                                 ' "Efectivo".
-                                If FormasDePago(PorcentajePago).Type = "Efectivo" Then .CobroEnMetalico = True Else .CobroEnMetalico = False
+                                If FormasDePago(IndiceFormaPago).Type = "Efectivo" Then .CobroEnMetalico = True Else .CobroEnMetalico = False
 
                             End With
                             Asientos.Add(AptoCliente)
@@ -517,17 +517,17 @@ Partial Public Class XmlGeneral
                     ' Each collection debit is matched here by a credit of the same amount to the
                     ' customer account. The credits follow all the debits, so the customer balance
                     ' is cleared for what was paid.
-                    For PorcentajePago = 0 To ConfiguracionLocales(Local).CountPaymentMethod
-                        If FormasDePago(PorcentajePago).Name <> "" And FormasDePago(PorcentajePago).SumAmount <> 0 And FormasDePago(PorcentajePago).Account <> "" Then
+                    For IndiceFormaPago = 0 To ConfiguracionLocales(Local).CountPaymentMethod
+                        If FormasDePago(IndiceFormaPago).Name <> "" And FormasDePago(IndiceFormaPago).SumAmount <> 0 And FormasDePago(IndiceFormaPago).Account <> "" Then
                             AptoCliente = New Apuntes
-                            numerolineasiva += 1
+                            NumeroApunte += 1
                             With AptoCliente
                                 .Local = Local
                                 .EmpresaContable = EmpresaContable
                                 .TipoDeApunte = Apuntes.TiposDeApunte.ClienteCobro
                                 If varios_iva Then .TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaConVariosIvas Else .TipoDeOperacion = Apuntes.TiposDeOperacion.OperacionHabitual
                                 .NumeroDeAsiento = ContadorD
-                                .NumeroDeApunte = numerolineasiva
+                                .NumeroDeApunte = NumeroApunte
                                 .FechaContable = Fecha
                                 .Cuenta = Cliente.AccountCode
                                 .TituloCuenta = Cliente.FiscalName
@@ -535,7 +535,7 @@ Partial Public Class XmlGeneral
                                 .Lineapago = LineasDePago
                                 .NumeroLineasPago = NumeroLineasPago
                                 .ImporteDebe = 0
-                                .ImporteHaber = FormasDePago(PorcentajePago).SumAmount
+                                .ImporteHaber = FormasDePago(IndiceFormaPago).SumAmount
                                 .BaseImponible = 0
                                 .TipoDeIva = ""
                                 .CuotaDeIva = 0
