@@ -16,11 +16,11 @@ Partial Public Class XmlGeneral
         Dim TipoDocumento As String = ""
         Dim Serie As String
         Dim Documento As Integer
-        Dim NumAsientoCadena As String
+        Dim PrimerNumeroDeFactura As String
         Dim NumApunte As Integer
         Dim SaleDate As String
-        Dim ConversionCountVariable As String
-        Dim ConversionCountVariable2 As String
+        Dim FechaDeNegocio As String
+        Dim IdPuestoDeTrabajo As String
         Dim Id As Integer
         Dim Tienda As Integer
         Dim NumCta As Integer
@@ -29,8 +29,8 @@ Partial Public Class XmlGeneral
         Dim Amount As Double
         Dim SumaTicket As Double
         Dim Totals As XmlNodeList
-        Dim Number As String
-        Dim ArrayDeMeses As String
+        Dim SerieDocumento As String
+        Dim FechaCorta As String
         Dim Descuadre As Decimal
         Dim Pagos As XmlNodeList
         Dim TotalesNode As XmlNode
@@ -38,7 +38,7 @@ Partial Public Class XmlGeneral
         Dim GrossAmount As Decimal
         Dim NetAmount As Decimal
         Dim VatAmount As Decimal
-        Dim AccountCodeFromXml As String
+        Dim CodigoCuenta As String
         Dim EmpresaContable As String = ""
         Dim ExportXmlFile As New XmlDocument()
         Dim Sumaposiciones As Integer
@@ -49,7 +49,7 @@ Partial Public Class XmlGeneral
         If DayInvoices.Count = 0 Then
             Return False
         End If
-        Dim Cont As Boolean = False
+        Dim PrimeraFacturaLeida As Boolean = False
 
         NumApunte = 1
         For Each Invoice As XmlNode In DayInvoices
@@ -74,22 +74,22 @@ Partial Public Class XmlGeneral
 
             'Obtiene los datos de la venta
             Documento = Invoice.Attributes.GetNamedItem("Number").Value
-            If Cont = False Then
-                Cont = True
+            If PrimeraFacturaLeida = False Then
+                PrimeraFacturaLeida = True
 
-                NumAsientoCadena = Documento
+                PrimerNumeroDeFactura = Documento
             End If
-            ConversionCountVariable = Invoice.Attributes.GetNamedItem("BusinessDay").Value
-            SaleDate = CDate(ConversionCountVariable).ToString("yyyyMMdd")
-            ArrayDeMeses = CDate(ConversionCountVariable).ToString("dd-MM-yy")
-            ConversionCountVariable2 = Invoice.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value
-            Tienda = ConversionCountVariable2
+            FechaDeNegocio = Invoice.Attributes.GetNamedItem("BusinessDay").Value
+            SaleDate = CDate(FechaDeNegocio).ToString("yyyyMMdd")
+            FechaCorta = CDate(FechaDeNegocio).ToString("dd-MM-yy")
+            IdPuestoDeTrabajo = Invoice.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value
+            Tienda = IdPuestoDeTrabajo
             Dim Localid As Integer = Declaraciones.ConfiguracionLocales(Local).IdLocal
             EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
             ' Only standard refunds whose Workplace Id matches this store's IdLocal are posted.
             ' Other invoices are skipped and consume no entry number.
             If TipoDocumento = "StandardRefund" And Localid = Tienda Then
-                Number = Serie
+                SerieDocumento = Serie
                 Dim ClienteRectificativa As New Declaraciones.Clientes
                 Dim NodoFacturaRectificada As XmlNode = Invoice.SelectSingleNode("RelatedInvoice")
                 Dim FacturaRectificada As String
@@ -131,15 +131,15 @@ Partial Public Class XmlGeneral
                             BaseCuentaClientes = Val(Declaraciones.ConfiguracionLocales(Local).PrefijoCuentaClientes)
                             'recalcular longitd de cuenta
                             Dim LongitudCliente As Integer = BaseCuentaClientes.ToString.Length
-                            AccountCodeFromXml = Libreria.GeneraCuentaContable(Declaraciones.ConfiguracionLocales(Local).IdLocal, Declaraciones.ConfiguracionLocales(Local).PrefijoCuentaClientes, Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, ClienteRectificativa.Id)
-                            ClienteRectificativa.AccountCode = AccountCodeFromXml
+                            CodigoCuenta = Libreria.GeneraCuentaContable(Declaraciones.ConfiguracionLocales(Local).IdLocal, Declaraciones.ConfiguracionLocales(Local).PrefijoCuentaClientes, Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, ClienteRectificativa.Id)
+                            ClienteRectificativa.AccountCode = CodigoCuenta
                         End If
                     Else
                         BaseCuentaClientes = Val(Declaraciones.ConfiguracionLocales(Local).PrefijoCuentaClientes)
                         'recalcular longitd de cuenta
                         Dim LongitudCliente As Integer = BaseCuentaClientes.ToString.Length
-                        AccountCodeFromXml = Libreria.GeneraCuentaContable(Declaraciones.ConfiguracionLocales(Local).IdLocal, Declaraciones.ConfiguracionLocales(Local).PrefijoCuentaClientes, Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, ClienteRectificativa.Id)
-                        ClienteRectificativa.AccountCode = AccountCodeFromXml
+                        CodigoCuenta = Libreria.GeneraCuentaContable(Declaraciones.ConfiguracionLocales(Local).IdLocal, Declaraciones.ConfiguracionLocales(Local).PrefijoCuentaClientes, Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, ClienteRectificativa.Id)
+                        ClienteRectificativa.AccountCode = CodigoCuenta
                     End If
 
                 End If
@@ -262,7 +262,7 @@ Partial Public Class XmlGeneral
                     .FechaContable = SaleDate
                     .Cuenta = ClienteRectificativa.AccountCode
                     .TituloCuenta = ClienteRectificativa.AccountCode
-                    .Concepto = "N/Abo. nº: " & Number & "/" & Documento
+                    .Concepto = "N/Abo. nº: " & SerieDocumento & "/" & Documento
                     ' Contaplus and SaecData take the refund as a negated amount on the same side
                     ' as a sale. Contasol takes the amount unchanged on the opposite side. For
                     ' example, a gross of -121.00 posts as credit 121.00 in the first case and
@@ -281,7 +281,7 @@ Partial Public Class XmlGeneral
                     .BaseImponible = Nothing
                     .TipoDeIva = ""
                     .CuotaDeIva = Nothing
-                    .Serie = Number
+                    .Serie = SerieDocumento
                     .ContrapartidaDeIva = ""
                     .Documento = Documento
                     .DesdeNumero = Documento
@@ -301,8 +301,8 @@ Partial Public Class XmlGeneral
                 Declaraciones.Asientos.Add(NotasCredito)
 
 
-                Dim SumaVentas As Decimal = ClienteRectificativa.SumGrossAmount
-                Dim SumaAbonos As Decimal = 0
+                Dim TotalCliente As Decimal = ClienteRectificativa.SumGrossAmount
+                Dim SumaVentas As Decimal = 0
                 'Apuntes de ventas.
                 For Ventas = 0 To Declaraciones.ConfiguracionLocales(Local).NumeroDeTpvs - 1
                     If Tpv(Ventas).Name <> "" And Tpv(Ventas).SumStandardRefund <> 0 Then
@@ -318,7 +318,7 @@ Partial Public Class XmlGeneral
                             .FechaContable = SaleDate
                             .Cuenta = Declaraciones.ConfiguracionLocales(Local).Series(3).Prefix & Tpv(Ventas).Suffix
                             .TituloCuenta = "Vtas. " & Tpv(Ventas).Name
-                            .Concepto = "N/Abo.Nº: " & Number & "/" & Documento
+                            .Concepto = "N/Abo.Nº: " & SerieDocumento & "/" & Documento
                             If Declaraciones.MySettings.AplicacionContable = Declaraciones.AplicacionContable.Contaplus Or Declaraciones.MySettings.AplicacionContable = Declaraciones.AplicacionContable.SaecData Then
                                 .ImporteDebe = Tpv(Ventas).SumAmmount * (-1)
                                 .ImporteHaber = 0
@@ -330,7 +330,7 @@ Partial Public Class XmlGeneral
                             .BaseImponible = Nothing
                             .TipoDeIva = ""
                             .CuotaDeIva = Nothing
-                            .Serie = Number
+                            .Serie = SerieDocumento
                             .ContrapartidaDeIva = ""
                             .Documento = Documento
                             .DesdeNumero = Documento
@@ -347,13 +347,13 @@ Partial Public Class XmlGeneral
                             .DepartamentoProyecto = Declaraciones.ConfiguracionLocales(Local).DepartamentoProyecto
                         End With
                         Declaraciones.Asientos.Add(NotasCredito)
-                        SumaAbonos += Tpv(Ventas).SumStandardRefund
+                        SumaVentas += Tpv(Ventas).SumStandardRefund
                     End If
                 Next
                 'Apuntes de IVA
                 Dim SumaIvas As Decimal = 0
-                Dim Base As Decimal
-                Dim redondeo As Decimal
+                Dim CuotaCalculada As Decimal
+                Dim CuotaIva As Decimal
                 Sumaposiciones = 0
                 For K = 0 To Declaraciones.ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
 
@@ -361,18 +361,18 @@ Partial Public Class XmlGeneral
 
                         ' The VAT is recomputed from the gross as gross / (100 + rate) * rate,
                         ' rounded to 2 places. For example, a gross of -121.00 at rate 21 gives
-                        ' -21.00. Base holds this recomputed VAT amount, not a taxable base.
-                        Base = Math.Round((Cuentasdeiva(K).SumGrossAmount / (100 + Cuentasdeiva(K).Type) * Cuentasdeiva(K).Type), 2)
-                        Descuadre = Math.Round(Base - Cuentasdeiva(K).SumVatAmount, 2)
+                        ' -21.00. CuotaCalculada holds this recomputed VAT amount.
+                        CuotaCalculada = Math.Round((Cuentasdeiva(K).SumGrossAmount / (100 + Cuentasdeiva(K).Type) * Cuentasdeiva(K).Type), 2)
+                        Descuadre = Math.Round(CuotaCalculada - Cuentasdeiva(K).SumVatAmount, 2)
                         ' The recomputed VAT replaces the XML VAT only when RecalcularIva is on
                         ' and the two differ by 0.04 or more either way. For example, an XML VAT
                         ' of -20.95 against a recomputed -21.00 gives a gap of 0.05, so -21.00 is
                         ' posted. Smaller gaps keep the XML figure.
                         If (Declaraciones.ConfiguracionLocales(Local).RecalcularIva = True And Descuadre >= 0.04) _
                             Or (Declaraciones.ConfiguracionLocales(Local).RecalcularIva = True And Descuadre <= -0.04) Then
-                            redondeo = Base
+                            CuotaIva = CuotaCalculada
                         Else
-                            redondeo = Cuentasdeiva(K).SumVatAmount
+                            CuotaIva = Cuentasdeiva(K).SumVatAmount
                         End If
                         ' Sumaposiciones is reset before each refund's VAT lines, so LineaIva
                         ' numbers them 1, 2, 3 within the entry.
@@ -389,14 +389,14 @@ Partial Public Class XmlGeneral
                             .FechaContable = SaleDate
                             .Cuenta = Cuentasdeiva(K).Account
                             .TituloCuenta = "H.P. Iva Repercutido " & Cuentasdeiva(K).Type
-                            .Concepto = "N/Abo.Nº: " & Number & "/" & Documento
+                            .Concepto = "N/Abo.Nº: " & SerieDocumento & "/" & Documento
                             If Declaraciones.MySettings.AplicacionContable = Declaraciones.AplicacionContable.Contaplus Or Declaraciones.MySettings.AplicacionContable = Declaraciones.AplicacionContable.SaecData Then
-                                .ImporteDebe = -redondeo
+                                .ImporteDebe = -CuotaIva
                                 .ImporteHaber = 0
                             End If
                             If Declaraciones.MySettings.AplicacionContable = Declaraciones.AplicacionContable.Contasol Then
                                 .ImporteDebe = 0
-                                .ImporteHaber = redondeo
+                                .ImporteHaber = CuotaIva
                             End If
                             ' The taxable base comes from the summed XML net amounts, negated. The
                             ' VAT amount is the chosen figure, negated too.
@@ -404,9 +404,9 @@ Partial Public Class XmlGeneral
                             .LineaIva = sumaposiciones
                             .NumeroLineasIva = NLineasIva
                             .TipoDeIva = Cuentasdeiva(K).Type
-                            .CuotaDeIva = -redondeo
+                            .CuotaDeIva = -CuotaIva
                             .ContrapartidaDeIva = ClienteRectificativa.AccountCode
-                            .Serie = Number
+                            .Serie = SerieDocumento
                             .Documento = Documento
                             .DesdeNumero = Documento
                             .HastaNumero = Nothing
@@ -422,7 +422,7 @@ Partial Public Class XmlGeneral
                             .DepartamentoProyecto = Declaraciones.ConfiguracionLocales(Local).DepartamentoProyecto
                         End With
                         Declaraciones.Asientos.Add(NotasCredito)
-                        SumaIvas = SumaIvas + redondeo
+                        SumaIvas = SumaIvas + CuotaIva
 
                     End If
                 Next
@@ -431,7 +431,7 @@ Partial Public Class XmlGeneral
                 ' the net of the sales lines, less the VAT posted. For example, gross -121.00, net
                 ' -100.00 and VAT -21.01 leave 0.01, which goes to the rounding-differences
                 ' account.
-                DiferenciaRedondeo = SumaVentas - SumaAbonos - SumaIvas
+                DiferenciaRedondeo = TotalCliente - SumaVentas - SumaIvas
 
                 ' A rounding line is added only when the entry would not balance otherwise.
                 If DiferenciaRedondeo <> 0 Then
@@ -447,7 +447,7 @@ Partial Public Class XmlGeneral
                         .FechaContable = SaleDate
                         .Cuenta = Declaraciones.ConfiguracionLocales(Local).CuentaDiferenciasPorRedondeo
                         .TituloCuenta = "Diferencias por redondeo"
-                        .Concepto = "Aj.Red. N/Abo.Nº: " & Number & "/" & Documento
+                        .Concepto = "Aj.Red. N/Abo.Nº: " & SerieDocumento & "/" & Documento
                         If Declaraciones.MySettings.AplicacionContable = Declaraciones.AplicacionContable.Contaplus Or Declaraciones.MySettings.AplicacionContable = Declaraciones.AplicacionContable.SaecData Then
                             .ImporteDebe = 0
                             .ImporteHaber = DiferenciaRedondeo
@@ -459,7 +459,7 @@ Partial Public Class XmlGeneral
                         .BaseImponible = Nothing
                         .TipoDeIva = ""
                         .CuotaDeIva = Nothing
-                        .Serie = Number
+                        .Serie = SerieDocumento
                         .ContrapartidaDeIva = ""
                         .Documento = Documento
                         .DesdeNumero = Documento
@@ -497,7 +497,7 @@ Partial Public Class XmlGeneral
                             .FechaContable = SaleDate
                             .Cuenta = PaymentMethod(Cobros).Account
                             .TituloCuenta = PaymentMethod(Cobros).Name
-                            .Concepto = "Dev. N/Abo.Nº: " & Number & "/" & Documento
+                            .Concepto = "Dev. N/Abo.Nº: " & SerieDocumento & "/" & Documento
                             .Lineapago = NPagoCaja
                             .NumeroLineasPago = NLineasPagos
                             If Declaraciones.MySettings.AplicacionContable = Declaraciones.AplicacionContable.Contaplus Or Declaraciones.MySettings.AplicacionContable = Declaraciones.AplicacionContable.SaecData Then
@@ -511,7 +511,7 @@ Partial Public Class XmlGeneral
                             .BaseImponible = Nothing
                             .TipoDeIva = ""
                             .CuotaDeIva = Nothing
-                            .Serie = Number
+                            .Serie = SerieDocumento
                             .ContrapartidaDeIva = ""
                             .Documento = Documento
                             .DesdeNumero = Documento
@@ -554,7 +554,7 @@ Partial Public Class XmlGeneral
                             .FechaContable = SaleDate
                             .Cuenta = ClienteRectificativa.AccountCode
                             .TituloCuenta = ClienteRectificativa.FiscalName
-                            .Concepto = "Dev. N/Abo.Nº: " & Number & "/" & Documento
+                            .Concepto = "Dev. N/Abo.Nº: " & SerieDocumento & "/" & Documento
                             .Lineapago = NPagoCaja
                             .NumeroLineasPago = NLineasPagos
                             If Declaraciones.MySettings.AplicacionContable = Declaraciones.AplicacionContable.Contaplus Or Declaraciones.MySettings.AplicacionContable = Declaraciones.AplicacionContable.SaecData Then
@@ -568,7 +568,7 @@ Partial Public Class XmlGeneral
                             .BaseImponible = Nothing
                             .TipoDeIva = ""
                             .CuotaDeIva = Nothing
-                            .Serie = Number
+                            .Serie = SerieDocumento
                             .ContrapartidaDeIva = ""
                             .Documento = Documento
                             .DesdeNumero = Documento
