@@ -11,21 +11,21 @@ Partial Public Class XmlGeneral
     Function XML_BasicRefunds(ByVal Fichero As String, ByRef NumeroAsientoInicial As Integer, Local As Integer) As Boolean
         Dim xmlDoc As New XmlDocument, XmlNodoInvoices As XmlNodeList, XmlNodoPayments As XmlNodeList, XmlNodoTaxes As XmlNodeList
         Dim XmlNodoInvoice As XmlNode, XmlNodoPayment As XmlNode, XmlNodoTax As XmlNode, XmlNodoCustomer As XmlNode, XmlNodoRelatedInvoice As XmlNode
-        Dim Asiento As Apuntes, Apunte As Integer, FormasdePago(NumeroDeFormasDePago - 1) As Declaraciones.PaymentMethod, TiposdeIva(NumeroDeTiposDeIva - 1) As Declaraciones.Tax
+        Dim Asiento As Apuntes, NumeroApunte As Integer, FormasdePago(NumeroDeFormasDePago - 1) As Declaraciones.PaymentMethod, TiposdeIva(NumeroDeTiposDeIva - 1) As Declaraciones.Tax
         Dim Tpvs(NumeroDeTpvs - 1) As Declaraciones.Pos, Cliente As Declaraciones.Clientes
         Dim SerieFactura As String = "", ClientePlaceHolder As Double
         Dim DocSerie As String, FacturaRectificada As String
-        Dim IndiceTpv As Integer
+        Dim IdPuestoDeTrabajo As Integer
         Dim TotalDocumento As Double
         Dim BaseImponibleDelIva As Decimal, LineaIva As Integer, Tax As Decimal
         Dim LineaPago As Integer, IndicePaymentMethod As Integer, ImportePago As Double
-        Dim IdFormapago As Integer, IndiceOrderTicket As Integer, Tpv As Integer, IndiceTpv2 As Integer
+        Dim IdFormapago As Integer, IndiceTpv As Integer, IdLocal As Integer, IdTpv As Integer
         Dim TaxRate As Double, DocType As String, LineaIva1 As Integer
-        Dim ImporteBiCalculado As Decimal = 0
+        Dim CuotaCalculada As Decimal = 0
         Dim DiferenciaIva As Decimal
         Dim DiferenciasPorRedondeo As Decimal
         Dim CodigoInterno As String
-        Dim GrossAmount As Decimal, NumeroDeLineasResumen As String
+        Dim GrossAmount As Decimal, PrimerNumeroDeFactura As String
         Dim IvaTax As Decimal
         Dim NumeroDeLineasIva As Integer, NumeroDeLineasFormasDePago As Integer
         Dim BasicTax As Decimal
@@ -51,7 +51,7 @@ Partial Public Class XmlGeneral
             Return False
         End If
 
-        Dim ContadorDocs As Boolean = False
+        Dim PrimeraFacturaLeida As Boolean = False
 
         For Each XmlNodoInvoice In XmlNodoInvoices
             ' Rebuilt from the local's configuration for every invoice before any sums are added.
@@ -76,9 +76,9 @@ Partial Public Class XmlGeneral
             ' The invoice number must be numeric, because it is assigned to an Integer outside any
             ' Try.
             NumeroDeFactura = XmlNodoInvoice.Attributes.GetNamedItem("Number").Value
-            ' Keeps the number of the first invoice read from the file. ContadorDocs stops later
-            ' invoices from overwriting it.
-            If ContadorDocs = False Then ContadorDocs = True : NumeroDeLineasResumen = NumeroDeFactura
+            ' Keeps the number of the first invoice read from the file. PrimeraFacturaLeida stops
+            ' later invoices from overwriting it.
+            If PrimeraFacturaLeida = False Then PrimeraFacturaLeida = True : PrimerNumeroDeFactura = NumeroDeFactura
             Dim DocDate As String = XmlNodoInvoice.Attributes.GetNamedItem("BusinessDay").Value
             ' CDate parses BusinessDay with the current culture. FechaEntrada is the eight-digit
             ' year-month-day form used as the posting date.
@@ -86,12 +86,12 @@ Partial Public Class XmlGeneral
             fechadocumento = CDate(DocDate).ToString("dd-MM-yy")
             ' Only invoices whose Workplace Id equals the local's IdLocal are posted. Invoices
             ' from other workplaces add no lines and take no entry number.
-            IndiceTpv = CInt(XmlNodoInvoice.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value)
-            Tpv = CInt(ConfiguracionLocales(Local).IdLocal)
+            IdPuestoDeTrabajo = CInt(XmlNodoInvoice.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value)
+            IdLocal = CInt(ConfiguracionLocales(Local).IdLocal)
             EmpresaContable = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
 
 
-            If DocType = "BasicRefund" And Tpv = IndiceTpv Then
+            If DocType = "BasicRefund" And IdLocal = IdPuestoDeTrabajo Then
                 DocSerie = SerieFactura
                 ' Cliente is reset for every refund, so its sums below hold this invoice only.
                 Cliente = Nothing
@@ -178,7 +178,7 @@ Partial Public Class XmlGeneral
 
                 XmlNodoPayments = XmlNodoInvoice.SelectNodes("Payments/Payment")
                 ' Sin pagos, el abono va al primer terminal.
-                IndiceOrderTicket = 0
+                IndiceTpv = 0
 
                 ' A failure in any payment is shown and logged with the series and number, and the
                 ' rest of this invoice is still posted.
@@ -197,14 +197,14 @@ Partial Public Class XmlGeneral
                             ' la posición 1.
                             If IndicePaymentMethod = -1 Then LineaLog("La tabla de formas de pago no se corresponde con la definida en el enlace para las ventas") : IndicePaymentMethod = 1
                             FormasdePago(IndicePaymentMethod).SumAmount += ImportePago
-                            IndiceTpv2 = CInt(XmlNodoPayment.Attributes.GetNamedItem("PosId").Value)
-                            IndiceOrderTicket = -1
+                            IdTpv = CInt(XmlNodoPayment.Attributes.GetNamedItem("PosId").Value)
+                            IndiceTpv = -1
                             For I = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
-                                If ConfiguracionLocales(Local).Tpvs(I).Id = IndiceTpv2 Then IndiceOrderTicket = I : Exit For
+                                If ConfiguracionLocales(Local).Tpvs(I).Id = IdTpv Then IndiceTpv = I : Exit For
                             Next
                             ' A PosId not among the configured terminals is logged, and slot 1 is
                             ' used.
-                            If IndiceOrderTicket = -1 Then LineaLog("La tabla de Puntos de venta no se corresponde con la definida en el enlace") : IndiceOrderTicket = 1
+                            If IndiceTpv = -1 Then LineaLog("La tabla de Puntos de venta no se corresponde con la definida en el enlace") : IndiceTpv = 1
                         End If
                     Next
                 Catch ex As Exception
@@ -216,8 +216,8 @@ Partial Public Class XmlGeneral
                 ' processed. SumAmmount is what gets posted, and SumStandardRefund decides whether
                 ' the terminal gets a line and feeds the rounding total.
                 TotalDocumento += BaseImponibleDelIva
-                Tpvs(IndiceOrderTicket).SumAmmount += BaseImponibleDelIva
-                Tpvs(IndiceOrderTicket).SumStandardRefund += BaseImponibleDelIva
+                Tpvs(IndiceTpv).SumAmmount += BaseImponibleDelIva
+                Tpvs(IndiceTpv).SumStandardRefund += BaseImponibleDelIva
                 ' The customer Id is cleared only after it has been used to build the account
                 ' code.
                 Cliente.Id = 0 : Cliente.Tax = 0
@@ -246,7 +246,7 @@ Partial Public Class XmlGeneral
 
                 Asiento = New Apuntes
 
-                Apunte = 1
+                NumeroApunte = 1
 
                 With Asiento
 
@@ -255,7 +255,7 @@ Partial Public Class XmlGeneral
                     .TipoDeApunte = Apuntes.TiposDeApunte.Cliente
                     .TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaRectificativa
                     .NumeroDeAsiento = NumeroDeAsiento1
-                    .NumeroDeApunte = Apunte
+                    .NumeroDeApunte = NumeroApunte
                     .FechaContable = FechaEntrada
                     .Cuenta = Cliente.AccountCode
                     .TituloCuenta = Cliente.AccountCode
@@ -299,14 +299,14 @@ Partial Public Class XmlGeneral
                     ' SumaTotalesTpvs.
                     If Tpvs(I).Name = "" Or Tpvs(I).SumStandardRefund = 0 Then GoTo Tpv1
                     Asiento = New Apuntes
-                    Apunte += 1
+                    NumeroApunte += 1
                     With Asiento
                         .Local = Local
                         .EmpresaContable = EmpresaContable
                         .TipoDeApunte = Apuntes.TiposDeApunte.Ventas
                         .TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaRectificativa
                         .NumeroDeAsiento = NumeroDeAsiento1
-                        .NumeroDeApunte = Apunte
+                        .NumeroDeApunte = NumeroApunte
                         .FechaContable = FechaEntrada
                         ' The sales account is the prefix of series 3 followed by the terminal
                         ' suffix. For example, "7000" and "01" give "700001".
@@ -352,20 +352,20 @@ Tpv1:
                     ' Recomputes the VAT from the gross at this rate, rounded to two decimals. For
                     ' example, a gross of 121.00 at rate 21 gives 121.00 / 121 * 21 = 21.00. From
                     ' here on ImporteBi holds the VAT amount to post, not a taxable base.
-                    ImporteBiCalculado = Math.Round(TiposdeIva(I).SumGrossAmount / (100 + TiposdeIva(I).Type) * TiposdeIva(I).Type, 2)
+                    CuotaCalculada = Math.Round(TiposdeIva(I).SumGrossAmount / (100 + TiposdeIva(I).Type) * TiposdeIva(I).Type, 2)
 
-                    DiferenciaIva = Math.Round(ImporteBiCalculado - TiposdeIva(I).SumVatAmount, 2)
+                    DiferenciaIva = Math.Round(CuotaCalculada - TiposdeIva(I).SumVatAmount, 2)
 
                     ' The recomputed VAT replaces the XML sum only when RecalcularIva is set and
                     ' the two differ by 0.04 or more either way. For example, 21.00 against 20.95
                     ' (a difference of 0.05) takes 21.00, while 21.00 against 20.97 keeps 20.97.
-                    If (ConfiguracionLocales(Local).RecalcularIva And CDec(DiferenciaIva) >= 4.0E-02) Or (ConfiguracionLocales(Local).RecalcularIva And CDec(DiferenciaIva) <= -4.0E-02) Then ImporteBi = ImporteBiCalculado Else ImporteBi = CDec(TiposdeIva(I).SumVatAmount)
+                    If (ConfiguracionLocales(Local).RecalcularIva And DiferenciaIva >= 4.0E-02) Or (ConfiguracionLocales(Local).RecalcularIva And DiferenciaIva <= -4.0E-02) Then ImporteBi = CuotaCalculada Else ImporteBi = CDec(TiposdeIva(I).SumVatAmount)
 
                     LineaIva1 = LineaIva1 + 1
 
                     Asiento = New Apuntes
 
-                    Apunte += 1
+                    NumeroApunte += 1
 
                     With Asiento
                         .Local = Local
@@ -373,7 +373,7 @@ Tpv1:
                         .TipoDeApunte = Apuntes.TiposDeApunte.IvaVentas
                         .TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaRectificativa
                         .NumeroDeAsiento = NumeroDeAsiento1
-                        .NumeroDeApunte = Apunte
+                        .NumeroDeApunte = NumeroApunte
                         .FechaContable = FechaEntrada
                         .Cuenta = TiposdeIva(I).Account
                         .TituloCuenta = "H.P. Iva Repercutido " & TiposdeIva(I).Type
@@ -415,13 +415,13 @@ TaxAccount1:
                 ' terminal lines posted minus the VAT lines posted. For example, 121.00 - 100.00 -
                 ' 20.99 leaves 0.01, which goes to CuentaDiferenciasPorRedondeo. When the
                 ' difference is exactly zero, no rounding line is written.
-                DiferenciasPorRedondeo = (CDec(ImporteTotales) - CDec(SumaTotalesTpvs)) - CDec(SumaLineasIva)
+                DiferenciasPorRedondeo = (ImporteTotales - SumaTotalesTpvs) - SumaLineasIva
 
                 If DiferenciasPorRedondeo = 0 Then GoTo Redondeo
 
                 Asiento = New Apuntes
 
-                Apunte += 1
+                NumeroApunte += 1
 
                 With Asiento
                     .Local = Local
@@ -429,7 +429,7 @@ TaxAccount1:
                     .TipoDeApunte = Apuntes.TiposDeApunte.Redondeo
                     .TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaRectificativa
                     .NumeroDeAsiento = NumeroDeAsiento1
-                    .NumeroDeApunte = Apunte
+                    .NumeroDeApunte = NumeroApunte
                     .FechaContable = FechaEntrada
                     .Cuenta = ConfiguracionLocales(Local).CuentaDiferenciasPorRedondeo
                     .TituloCuenta = "Diferencias por redondeo"
@@ -468,14 +468,14 @@ Redondeo:
                 For I = 0 To ConfiguracionLocales(Local).CountPaymentMethod
                     If FormasdePago(I).Name = "" Or FormasdePago(I).SumAmount = 0 Or FormasdePago(I).Account = "" Then GoTo Cobro
                     Asiento = New Apuntes
-                    Apunte += 1
+                    NumeroApunte += 1
                     With Asiento
                         .Local = Local
                         .EmpresaContable = EmpresaContable
                         .TipoDeApunte = Apuntes.TiposDeApunte.Cobro
                         .TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaRectificativa
                         .NumeroDeAsiento = NumeroDeAsiento1
-                        .NumeroDeApunte = Apunte
+                        .NumeroDeApunte = NumeroApunte
                         .FechaContable = FechaEntrada
                         .Cuenta = FormasdePago(I).Account
                         .TituloCuenta = FormasdePago(I).Name
@@ -514,14 +514,14 @@ Cobro:
                 For I = 0 To ConfiguracionLocales(Local).CountPaymentMethod
                     If FormasdePago(I).Name = "" Or FormasdePago(I).SumAmount = 0 Or FormasdePago(I).Account = "" Then GoTo Cobro1
                     Asiento = New Apuntes
-                    Apunte += 1
+                    NumeroApunte += 1
                     With Asiento
                         .Local = Local
                         .EmpresaContable = EmpresaContable
                         .TipoDeApunte = Apuntes.TiposDeApunte.ClienteCobro
                         .TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaRectificativa
                         .NumeroDeAsiento = NumeroDeAsiento1
-                        .NumeroDeApunte = Apunte
+                        .NumeroDeApunte = NumeroApunte
                         .FechaContable = FechaEntrada
                         .Cuenta = Cliente.AccountCode
                         .TituloCuenta = Cliente.FiscalName
