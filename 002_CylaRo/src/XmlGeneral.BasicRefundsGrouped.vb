@@ -19,15 +19,15 @@ Partial Public Class XmlGeneral
         Dim PaymentsRefund As XmlNodeList
         Dim TaxRefund As XmlNodeList
         Dim reader As XmlDocument
-        Dim Documento As XmlNode
-        Dim documentop As XmlNode
-        Dim documentoI As XmlNode
+        Dim NodoTotales As XmlNode
+        Dim NodoPago As XmlNode
+        Dim NodoImpuesto As XmlNode
 
         Dim Refunds As XmlNodeList
         Dim Refund As XmlNode
 
         Dim Numero As Integer
-        Dim FechaAsiento As String
+        Dim FechaCorta As String
         Dim SerieFactura As String
         Dim NumeroFactura As Integer
         Dim FechaFactura As String
@@ -36,20 +36,20 @@ Partial Public Class XmlGeneral
         Dim NombdeSerie As String
         Dim ConceptoTotal As String
         Dim NumeroDeTotales As Integer
-        Dim amount As Double, PaymentCode As Integer
-        Dim PaymentMethodCode As Integer
-        Dim numerotpv As Integer, numero1 As Integer
+        Dim amount As Double, IdFormaPago As Integer
+        Dim IndiceFormaPago As Integer
+        Dim IdTpv As Integer, IndiceTpv As Integer
         Dim NumeroLocal As Integer
         Dim indice As Integer
-        Dim TotalVAmount As Decimal
-        Dim TvA As Double
-        Dim TbA As Decimal
-        Dim ToA As Decimal
+        Dim ImporteBrutoIva As Decimal
+        Dim PorcentajeIva As Double
+        Dim BaseIva As Decimal
+        Dim CuotaIva As Decimal
         Dim NumeroDelIva As Integer
 
-        Dim PaymentAmount As Decimal
+        Dim SumaVentas As Decimal
         Dim TaxAmount As Decimal
-        Dim TotalAmount As Decimal
+        Dim TotalCliente As Decimal
         Dim CuotaCalculada As Decimal
         Dim TotalGAmount As Double
         Dim DesdeNumero As String = "9999999"
@@ -60,11 +60,11 @@ Partial Public Class XmlGeneral
 
         Dim NumeroDeApuntes As Integer, ii As Integer, II2 As Integer
         Dim apunte As Apuntes
-        Dim TipoOperacion As String
+        Dim TipoDocumento As String
         Dim NumeroLineasPago As Integer
         Dim Formadepago() As PaymentMethod
-        Dim NumeroLineasIva As Integer
-        Dim TotalVentasIva As Decimal
+        Dim LineaIva As Integer
+        Dim SumaIvas As Decimal
         Dim Dif As Decimal
         Dim DiferenciasPorRedondeo As Decimal
 
@@ -99,9 +99,9 @@ Partial Public Class XmlGeneral
             ' When DocumentType is absent, GetNamedItem returns Nothing and reading Value throws.
             ' The catch then derives the type from the series instead.
             Try
-                TipoOperacion = Refund.Attributes.GetNamedItem("DocumentType").Value
+                TipoDocumento = Refund.Attributes.GetNamedItem("DocumentType").Value
             Catch ex As Exception
-                TipoOperacion = ObtenerTipoDeDocumento(SerieFactura)
+                TipoDocumento = ObtenerTipoDeDocumento(SerieFactura)
             End Try
 
             NumeroFactura = Refund.Attributes.GetNamedItem("Number").Value
@@ -109,7 +109,7 @@ Partial Public Class XmlGeneral
             ' CDate parses BusinessDay with the current culture. FechaFactura in yyyyMMdd form
             ' becomes FechaContable on every line, taken from the last invoice read.
             FechaFactura = CDate(FechaFacturada).ToString("yyyyMMdd")
-            FechaAsiento = CDate(FechaFacturada).ToString("dd-MM-yy")
+            FechaCorta = CDate(FechaFacturada).ToString("dd-MM-yy")
 
             NumeroLocal = Refund.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value
 
@@ -117,7 +117,7 @@ Partial Public Class XmlGeneral
 
             DEmpresa = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
 
-            If TipoOperacion = "BasicRefund" And NumeroDeTotales = NumeroLocal Then
+            If TipoDocumento = "BasicRefund" And NumeroDeTotales = NumeroLocal Then
                 ' NombdeSerie is the first two characters of Serie and ends up holding the value
                 ' from the last matching refund. Every line's Serie and ConceptoTotal use it.
                 NombdeSerie = Microsoft.VisualBasic.Left(SerieFactura, 2)
@@ -126,14 +126,14 @@ Partial Public Class XmlGeneral
                 If NumeroFactura < DesdeNumero Then DesdeNumero = NumeroFactura
                 If NumeroFactura > HastaNumero Then HastaNumero = NumeroFactura
 
-                Documento = Refund.SelectSingleNode("Totals")
+                NodoTotales = Refund.SelectSingleNode("Totals")
 
                 ' The export uses "." as the decimal point. Swapping it for "," lets the implicit
                 ' Decimal conversion parse it under a comma-decimal culture, turning "12.50" into
                 ' "12,50" and then 12.5. The other amount attributes below follow the same rule.
-                GrossAmount = Documento.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ",")
-                BaseImponible = Documento.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")
-                TaxAmount = Documento.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
+                GrossAmount = NodoTotales.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ",")
+                BaseImponible = NodoTotales.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")
+                TaxAmount = NodoTotales.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
 
                 ' Refunds carrying a RelatedInvoice element widen a second number range, which is
                 ' written out as FacturaRectificada on the customer line. El rango es el de los
@@ -149,19 +149,19 @@ Partial Public Class XmlGeneral
 
                 TaxRefund = Refund.SelectNodes("Totals/Taxes/Tax")
 
-                For Each documentoI In TaxRefund
-                    If Not (IsNothing(documentoI)) Then
+                For Each NodoImpuesto In TaxRefund
+                    If Not (IsNothing(NodoImpuesto)) Then
 
-                        TotalVAmount = documentoI.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ",")
-                        TvA = documentoI.Attributes.GetNamedItem("VatRate").Value.Replace(".", ",")
+                        ImporteBrutoIva = NodoImpuesto.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ",")
+                        PorcentajeIva = NodoImpuesto.Attributes.GetNamedItem("VatRate").Value.Replace(".", ",")
 
-                        TbA = documentoI.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")
-                        ToA = documentoI.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
+                        BaseIva = NodoImpuesto.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")
+                        CuotaIva = NodoImpuesto.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
                         ' Redondeado: 0.07 * 100 en coma flotante no da 7 exacto.
-                        TvA = Math.Round(TvA * 100, 2)
+                        PorcentajeIva = Math.Round(PorcentajeIva * 100, 2)
                         NumeroDelIva = -1
                         For ii = 0 To ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
-                            If Ivas(ii).Type = TvA Then
+                            If Ivas(ii).Type = PorcentajeIva Then
                                 NumeroDelIva = ii
                                 Exit For
                             End If
@@ -172,58 +172,58 @@ Partial Public Class XmlGeneral
                             LineaLog("La tabla de Ivas no se corresponde con la definida en el enlace")
                             NumeroDelIva = 1
                         End If
-                        Ivas(NumeroDelIva).SumGrossAmount += Convert.ToDouble(TotalVAmount)
-                        Ivas(NumeroDelIva).sumNetAmount += Convert.ToDouble(TbA)
-                        Ivas(NumeroDelIva).SumVatAmount += Convert.ToDouble(ToA)
+                        Ivas(NumeroDelIva).SumGrossAmount += Convert.ToDouble(ImporteBrutoIva)
+                        Ivas(NumeroDelIva).sumNetAmount += Convert.ToDouble(BaseIva)
+                        Ivas(NumeroDelIva).SumVatAmount += Convert.ToDouble(CuotaIva)
                     End If
                 Next
 
                 PaymentsRefund = Refund.SelectNodes("Payments/Payment")
                 ' Sin pagos, el abono va al primer terminal.
-                numero1 = 0
+                IndiceTpv = 0
 
                 ' Any error while reading payments is shown and logged with the series and number.
                 ' The refund's totals are still accumulated after the catch.
                 Try
-                    For Each documentop In PaymentsRefund
-                        If documentop Is Nothing Then Exit For
-                        PaymentCode = documentop.Attributes.GetNamedItem("MethodId").Value
-                        amount = documentop.Attributes.GetNamedItem("Amount").Value.Replace(".", ",")
-                        PaymentMethodCode = -1
+                    For Each NodoPago In PaymentsRefund
+                        If NodoPago Is Nothing Then Exit For
+                        IdFormaPago = NodoPago.Attributes.GetNamedItem("MethodId").Value
+                        amount = NodoPago.Attributes.GetNamedItem("Amount").Value.Replace(".", ",")
+                        IndiceFormaPago = -1
                         ' The upper bound is inclusive here because ReDim to CountPaymentMethod
                         ' created CountPaymentMethod + 1 elements.
                         For indice = 0 To ConfiguracionLocales(Local).CountPaymentMethod
-                            If Formadepago(indice).Id = PaymentCode Then
-                                PaymentMethodCode = indice
+                            If Formadepago(indice).Id = IdFormaPago Then
+                                IndiceFormaPago = indice
                                 Exit For
                             End If
                         Next
                         ' Una forma de pago que no está en el enlace se registra y se anota en la
                         ' posición 1.
-                        If PaymentMethodCode = -1 Then
+                        If IndiceFormaPago = -1 Then
                             LineaLog("La tabla de formas de pago no se corresponde con la definida en el enlace para las ventas")
-                            PaymentMethodCode = 1
+                            IndiceFormaPago = 1
                         End If
-                        Formadepago(PaymentMethodCode).SumAmount += amount
+                        Formadepago(IndiceFormaPago).SumAmount += amount
 
-                        numerotpv = documentop.Attributes.GetNamedItem("PosId").Value
+                        IdTpv = NodoPago.Attributes.GetNamedItem("PosId").Value
 
-                        numero1 = -1
+                        IndiceTpv = -1
 
                         ' The terminal index comes from the PosId of the last payment read for
                         ' this refund. The Tpvs copy is indexed in the same order as the
                         ' configuration.
                         For indice = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
-                            If ConfiguracionLocales(Local).Tpvs(indice).Id = numerotpv Then
-                                numero1 = indice
+                            If ConfiguracionLocales(Local).Tpvs(indice).Id = IdTpv Then
+                                IndiceTpv = indice
                                 Exit For
                             End If
                         Next
                         ' Un punto de venta desconocido se registra y usa la posición 1, como en
                         ' los demás documentos.
-                        If numero1 = -1 Then
+                        If IndiceTpv = -1 Then
                             LineaLog("La tabla de Puntos de venta no se corresponde con la definida en el enlace")
-                            numero1 = 1
+                            IndiceTpv = 1
                         End If
                     Next
                 Catch ex As Exception
@@ -234,8 +234,8 @@ Partial Public Class XmlGeneral
                 ' Terminal sales lines carry the net amount and the customer line carries the
                 ' gross. VAT lines and rounding account for the difference.
                 TotalGAmount += Convert.ToDouble(BaseImponible)
-                Tpvs(numero1).SumAmmount += Convert.ToDouble(BaseImponible)
-                Tpvs(numero1).SumBasicInvoice += Convert.ToDouble(BaseImponible)
+                Tpvs(IndiceTpv).SumAmmount += Convert.ToDouble(BaseImponible)
+                Tpvs(IndiceTpv).SumBasicInvoice += Convert.ToDouble(BaseImponible)
                 cliente.Id = 0
                 cliente.Tax = 0
                 cliente.SumGrossAmount += Convert.ToDouble(GrossAmount)
@@ -340,9 +340,9 @@ Partial Public Class XmlGeneral
         End With
 
         Asientos.Add(apunte)
-        TotalAmount = cliente.SumGrossAmount
+        TotalCliente = cliente.SumGrossAmount
 
-        PaymentAmount = 0
+        SumaVentas = 0
         For Numero = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
             ' Terminals without a name or with zero refunds get no line. Their net then falls into
             ' the rounding difference.
@@ -396,13 +396,13 @@ Partial Public Class XmlGeneral
                     .DepartamentoProyecto = Declaraciones.ConfiguracionLocales(Local).DepartamentoProyecto
                 End With
                 Asientos.Add(apunte)
-                ' Only terminals that produced a line count toward PaymentAmount, so the rounding
+                ' Only terminals that produced a line count toward SumaVentas, so the rounding
                 ' balance matches what was posted.
-                PaymentAmount += Tpvs(Numero).SumBasicInvoice
+                SumaVentas += Tpvs(Numero).SumBasicInvoice
             End If
         Next
 
-        TotalVentasIva = 0
+        SumaIvas = 0
 
         For Numero = 0 To ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
             ' Each configured rate with non-zero gross gets one output VAT line, whose counterpart
@@ -424,7 +424,7 @@ Partial Public Class XmlGeneral
                 Else
                     TaxAmount = Ivas(Numero).SumVatAmount
                 End If
-                NumeroLineasIva += 1
+                LineaIva += 1
                 apunte = New Apuntes
                 NumeroDeApuntes += 1
                 With apunte
@@ -438,7 +438,7 @@ Partial Public Class XmlGeneral
                     .Cuenta = Ivas(Numero).Account
                     .TituloCuenta = "H.P. Iva Repercutido " & Ivas(Numero).Type
                     .Concepto = "Abo.: " & ConceptoTotal
-                    .LineaIva = NumeroLineasIva
+                    .LineaIva = LineaIva
                     .NumeroLineasIva = NumeroDeTotales
                     If MySettings.AplicacionContable = AplicacionContable.Contaplus Or
                         MySettings.AplicacionContable = AplicacionContable.SaecData Then
@@ -480,7 +480,7 @@ Partial Public Class XmlGeneral
 
                 Asientos.Add(apunte)
 
-                TotalVentasIva += TaxAmount
+                SumaIvas += TaxAmount
             End If
         Next
 
@@ -488,7 +488,7 @@ Partial Public Class XmlGeneral
         ' For example, 121.00 - 100.00 - 20.97 = 0.03 goes to the rounding account, which keeps
         ' the entry balanced when recomputed or per-invoice rounded tax differs from gross minus
         ' net.
-        DiferenciasPorRedondeo = TotalAmount - PaymentAmount - TotalVentasIva
+        DiferenciasPorRedondeo = TotalCliente - SumaVentas - SumaIvas
 
         If DiferenciasPorRedondeo <> 0 Then
             apunte = New Apuntes
