@@ -56,10 +56,10 @@ Partial Public Class XmlGeneral
         Dim IndiceFormapago As Integer
         Dim IndiceDatafono As Integer
 
-        Dim ImportePagadoEfectivo As Double
+        Dim ImportePropina As Double
         Dim TotalPago As Double
         Dim CuotaIva As Decimal
-        Dim BruImp As Decimal
+        Dim CuotaCalculada As Decimal
 
 
         Dim ImporteTicket As Decimal
@@ -76,7 +76,7 @@ Partial Public Class XmlGeneral
 
         Dim IdEmpresaActual As String = ""
 
-        Dim PosID As Integer
+        Dim IdPuestoDeTrabajo As Integer
 
         Dim doc As New XmlDocument
         doc.Load(Fichero)
@@ -86,8 +86,8 @@ Partial Public Class XmlGeneral
         ' A file with no Invoice nodes books nothing and leaves the entry number unchanged.
         If nodeList.Count = 0 Then Return False
 
-        Dim decGrossAmountAcumulado As Double
-        Dim decLinesBaseTaxAcumulado As Double
+        Dim decBaseAcumulada As Double
+        Dim decIvaAcumulado As Double
 
         Dim decSumLineasBruto As Double
         Dim decSumLineasBase As Double
@@ -115,13 +115,13 @@ Partial Public Class XmlGeneral
             ' This date is set before the document type and store filter is applied.
             FechaCont = CDate(BusinessDay_Aux).ToString("yyyyMMdd")
             Dim Fecha_doc = CDate(BusinessDay_Aux).ToString("dd-MM-yy")
-            PosID = nodeInvoice.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value
+            IdPuestoDeTrabajo = nodeInvoice.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value
             Dim Id_Local As Integer = ConfiguracionLocales(Local).IdLocal
             IdEmpresaActual = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
 
 
             '' Exportar las facturas simplificadas  
-            If DocumentType = "BasicInvoice" And Id_Local = PosID Then
+            If DocumentType = "BasicInvoice" And Id_Local = IdPuestoDeTrabajo Then
                 ' Facturas
 
                 Serie_Format = Left(Serie, 2)
@@ -168,17 +168,17 @@ Partial Public Class XmlGeneral
 
                             '' Si el P.V.P. Incluye IVA 
                             '' la Base imp = P.V.P. / (1 + Porcentaje de IVA)
-                            decGrossAmountAcumulado += (ImporteDelCliente / (1 + nodelinea.Attributes.GetNamedItem("VatRate").Value.Replace(".", ",")))
+                            decBaseAcumulada += (ImporteDelCliente / (1 + nodelinea.Attributes.GetNamedItem("VatRate").Value.Replace(".", ",")))
 
                             '** Calculamos la Cuota de IVA de cada una de las Lineas y las acumulamos
                             '' La cuota = Base imp de la Línea * Porcentaje de IVA
-                            decLinesBaseTaxAcumulado += ImporteDelCliente - decGrossAmountAcumulado
+                            decIvaAcumulado += ImporteDelCliente - decBaseAcumulada
 
                         End If
                     Next
                     decSumLineasBruto += ImporteDelCliente
-                    decSumLineasBase += decGrossAmountAcumulado
-                    decSumLineasIva += decLinesBaseTaxAcumulado
+                    decSumLineasBase += decBaseAcumulada
+                    decSumLineasIva += decIvaAcumulado
                 Next
 
 
@@ -236,7 +236,7 @@ Partial Public Class XmlGeneral
                         Formapago = nodePayments.Attributes.GetNamedItem("MethodId").Value
                         ' The tip amount is read only when VersionAgora is 1.
                         If MySettings.VersionAgora = 1 Then
-                            ImportePagadoEfectivo = nodePayments.Attributes.GetNamedItem("TipAmount").Value.Replace(".", ",")
+                            ImportePropina = nodePayments.Attributes.GetNamedItem("TipAmount").Value.Replace(".", ",")
                         End If
                         TotalPago = nodePayments.Attributes.GetNamedItem("Amount").Value.Replace(".", ",")
 
@@ -256,7 +256,7 @@ Partial Public Class XmlGeneral
                             IndiceFormapago = 1
                         End If
                         FormasDePago(IndiceFormapago).SumAmount += TotalPago
-                        FormasDePago(IndiceFormapago).SumTipAmount += ImportePagadoEfectivo
+                        FormasDePago(IndiceFormapago).SumTipAmount += ImportePropina
 
                         '' Comprobamos de qué tipo de TPV es el pago
                         Datafono = nodePayments.Attributes.GetNamedItem("PosId").Value
@@ -439,15 +439,15 @@ Partial Public Class XmlGeneral
 
                 ' VAT is recomputed from the accumulated VAT-inclusive gross. Example: 10.00 at 21
                 ' gives 10 / 121 * 21 = 1.7355, rounded to 1.74.
-                BruImp = Math.Round(Ivas(i).SumGrossAmount / (100 + Ivas(i).Type) * Ivas(i).Type, 2)
+                CuotaCalculada = Math.Round(Ivas(i).SumGrossAmount / (100 + Ivas(i).Type) * Ivas(i).Type, 2)
 
 
-                Dim Resta As Decimal = Math.Round((BruImp - Ivas(i).SumVatAmount), 2)
+                Dim Resta As Decimal = Math.Round((CuotaCalculada - Ivas(i).SumVatAmount), 2)
                 ' The recomputed amount is used only when RecalcularIva is on and it differs from
                 ' the export's summed VAT by at least one cent. Otherwise the export's own VAT is
                 ' kept.
                 If ConfiguracionLocales(Local).RecalcularIva And Math.Abs(Resta) >= 0.01 Then
-                    CuotaIva = BruImp
+                    CuotaIva = CuotaCalculada
                 Else
                     CuotaIva = Ivas(i).SumVatAmount
                 End If
