@@ -12,7 +12,7 @@ Partial Public Class XmlGeneral
         Dim PurchaseInvoice, IncomingDeliveryNotes, Totals, Tax, Payment, Supplier As XmlNode
         Dim PorcentajeIva As Double
         Dim NetAmount, VatAmount, GrossAmount As Decimal
-        Dim TaxNetAmount, TaxNetVatAmount, TaxGrossAmount As Decimal
+        Dim NetAmountTotales, VatAmountTotales, GrossAmountTotales As Decimal
         Dim PvpVatAmount As Double
         Dim IndexTax, IndexTaxSelect As Integer
         Dim SumIvaAmount, SumBaseImponible As Decimal
@@ -148,9 +148,9 @@ Partial Public Class XmlGeneral
                     ' The XML uses '.' as decimal separator while CDec parses with the current
                     ' culture, so the swap assumes a comma-decimal culture. Math.Round on Decimal
                     ' rounds half to even: "12.345" becomes 12.34 and "12.355" becomes 12.36.
-                    TaxNetAmount = (Math.Round(CDec(Totals.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")), 2))
-                    TaxNetVatAmount = (Math.Round(CDec(Totals.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")), 2))
-                    TaxGrossAmount = (Math.Round(CDec(Totals.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ",")), 2))
+                    NetAmountTotales = (Math.Round(CDec(Totals.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")), 2))
+                    VatAmountTotales = (Math.Round(CDec(Totals.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")), 2))
+                    GrossAmountTotales = (Math.Round(CDec(Totals.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ",")), 2))
                     Lista_Taxes = IncomingDeliveryNotes.SelectNodes("Totals/Taxes/Tax")
                     For Each Tax In Lista_Taxes
                         If Not IsNothing(Tax) Then
@@ -232,9 +232,9 @@ Partial Public Class XmlGeneral
                 ' These invoice-level totals feed only Cliente's sums. The posted amounts come
                 ' from the delivery-note sums above.
                 Totals = PurchaseInvoice.SelectSingleNode("Totals")
-                TaxNetAmount = (Math.Round(CDec(Totals.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")), 2))
-                TaxNetVatAmount = (Math.Round(CDec(Totals.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")), 2))
-                TaxGrossAmount = (Math.Round(CDec(Totals.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ",")), 2))
+                NetAmountTotales = (Math.Round(CDec(Totals.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")), 2))
+                VatAmountTotales = (Math.Round(CDec(Totals.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")), 2))
+                GrossAmountTotales = (Math.Round(CDec(Totals.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ",")), 2))
 
                 Lista_Taxes = PurchaseInvoice.SelectNodes("Totals/Taxes/Tax")
                 For Each Tax In Lista_Taxes
@@ -293,9 +293,9 @@ Partial Public Class XmlGeneral
                     Libreria.Errores_Log(ex.ToString & " Documento: " & Serie & "-" & Documento)
                 End Try
 
-                Cliente.SumGrossAmount = TaxGrossAmount
-                Cliente.SumNetAmount = TaxNetAmount
-                Cliente.SumVatAmount = TaxNetVatAmount
+                Cliente.SumGrossAmount = GrossAmountTotales
+                Cliente.SumNetAmount = NetAmountTotales
+                Cliente.SumVatAmount = VatAmountTotales
 
                 ' A cero antes de la línea del proveedor, que lleva base y cuota 0 como la de la
                 ' primera factura, y el bucle de abajo acumula sólo lo de esta factura.
@@ -339,11 +339,11 @@ Partial Public Class XmlGeneral
                     If Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).IndiceEmpresa).IdEmpresa <> "" Then
 
                         ' Every warehouse is scanned over its own count of VAT accounts.
-                        Dim NumeroLineasIvaCeros As Integer = Declaraciones.ConfiguracionAlmacenes(i).NumeroDeCuentasDeIva - 1
+                        Dim UltimoIndiceIva As Integer = Declaraciones.ConfiguracionAlmacenes(i).NumeroDeCuentasDeIva - 1
                         PvpVatAmount = 0
                         ' PvpVatAmount is reused as the slot index here; its Double value is
                         ' converted to Integer when used as an array index.
-                        Do While PvpVatAmount <= NumeroLineasIvaCeros
+                        Do While PvpVatAmount <= UltimoIndiceIva
                             ' One purchases debit per warehouse and rate with a non-zero net
                             ' amount, on that warehouse's purchase account.
                             If Vat(i, PvpVatAmount).sumNetAmount <> 0 Then
