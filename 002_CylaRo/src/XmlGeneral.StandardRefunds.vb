@@ -8,7 +8,7 @@ Partial Public Class XmlGeneral
     ''' no Invoice nodes. Otherwise it returns True, even if no invoice matched.
     ''' </summary>
     Public Function XML_StandardRefunds(Fichero As String, ByRef NumeroAsientoInicial As Integer, Local As Integer) As Boolean
-        Dim PaymentMethod(Declaraciones.NumeroDeFormasDePago - 1) As Declaraciones.PaymentMethod
+        Dim FormasDePago(Declaraciones.NumeroDeFormasDePago - 1) As Declaraciones.PaymentMethod
         Dim Cuentasdeiva(Declaraciones.NumeroDeTiposDeIva - 1) As Declaraciones.Tax
         Dim Tpv(Declaraciones.NumeroDeTpvs - 1) As Declaraciones.Pos
         Dim Rate As Double
@@ -59,8 +59,8 @@ Partial Public Class XmlGeneral
             ' to CountPaymentMethod inclusive.
             ReDim Cuentasdeiva(Declaraciones.ConfiguracionLocales(Local).NumeroDeCuentasDeIva)
             Array.Copy(Declaraciones.ConfiguracionLocales(Local).CuentasDeIva, Cuentasdeiva, Declaraciones.ConfiguracionLocales(Local).CuentasDeIva.Length)
-            ReDim PaymentMethod(Declaraciones.ConfiguracionLocales(Local).CountPaymentMethod)
-            Array.Copy(Declaraciones.ConfiguracionLocales(Local).PaymentMethod, PaymentMethod, Declaraciones.ConfiguracionLocales(Local).PaymentMethod.Length)
+            ReDim FormasDePago(Declaraciones.ConfiguracionLocales(Local).CountPaymentMethod)
+            Array.Copy(Declaraciones.ConfiguracionLocales(Local).PaymentMethod, FormasDePago, Declaraciones.ConfiguracionLocales(Local).PaymentMethod.Length)
             ReDim Tpv(Declaraciones.ConfiguracionLocales(Local).NumeroDeTpvs)
             Array.Copy(Declaraciones.ConfiguracionLocales(Local).Tpvs, Tpv, Declaraciones.ConfiguracionLocales(Local).Tpvs.Length)
             Serie = Invoice.Attributes.GetNamedItem("Serie").Value
@@ -193,7 +193,7 @@ Partial Public Class XmlGeneral
                         Amount = Pay.Attributes.GetNamedItem("Amount").Value.Replace(".", ",")
                         IndicePago = -1
                         For j As Integer = 0 To Declaraciones.ConfiguracionLocales(Local).CountPaymentMethod
-                            If PaymentMethod(j).Id = PayId Then
+                            If FormasDePago(j).Id = PayId Then
                                 IndicePago = j
                                 Exit For
                             End If
@@ -204,7 +204,7 @@ Partial Public Class XmlGeneral
                             Libreria.LineaLog("La tabla de formas de pago no se corresponde con la definida en el enlace para las ventas")
                             IndicePago = 1
                         End If
-                        PaymentMethod(IndicePago).SumAmount += Amount
+                        FormasDePago(IndicePago).SumAmount += Amount
                         ' Tienda is reused here to hold the payment's PosId. NumCta ends up as the
                         ' POS of the last payment, and the whole invoice net is booked to that POS
                         ' below. An unknown POS is logged and falls back to index 1.
@@ -243,7 +243,7 @@ Partial Public Class XmlGeneral
                 Next
                 Dim NLineasPagos As Integer = 0
                 For k As Integer = 0 To Declaraciones.ConfiguracionLocales(Local).CountPaymentMethod
-                    If Not IsNothing(PaymentMethod(k).SumAmount) Then NLineasPagos += 1
+                    If Not IsNothing(FormasDePago(k).SumAmount) Then NLineasPagos += 1
                 Next
 
                 '******************Generación de Apunte*******************
@@ -484,7 +484,7 @@ Partial Public Class XmlGeneral
                     ' Only methods with a name, a non-zero total and an account get a line. The
                     ' same test guards the customer settlement lines below, so the two sets always
                     ' pair up.
-                    If PaymentMethod(Cobros).Name <> "" And PaymentMethod(Cobros).SumAmount <> 0 And PaymentMethod(Cobros).Account <> "" Then
+                    If FormasDePago(Cobros).Name <> "" And FormasDePago(Cobros).SumAmount <> 0 And FormasDePago(Cobros).Account <> "" Then
                         NotasCredito = New Apuntes
                         NumApunte += 1
                         With NotasCredito
@@ -495,17 +495,17 @@ Partial Public Class XmlGeneral
                             .NumeroDeAsiento = NumeroAsientoInicial
                             .NumeroDeApunte = NumApunte
                             .FechaContable = SaleDate
-                            .Cuenta = PaymentMethod(Cobros).Account
-                            .TituloCuenta = PaymentMethod(Cobros).Name
+                            .Cuenta = FormasDePago(Cobros).Account
+                            .TituloCuenta = FormasDePago(Cobros).Name
                             .Concepto = "Dev. N/Abo.Nº: " & SerieDocumento & "/" & Documento
                             .Lineapago = NPagoCaja
                             .NumeroLineasPago = NLineasPagos
                             If Declaraciones.MySettings.AplicacionContable = Declaraciones.AplicacionContable.Contaplus Or Declaraciones.MySettings.AplicacionContable = Declaraciones.AplicacionContable.SaecData Then
                                 .ImporteDebe = 0
-                                .ImporteHaber = PaymentMethod(Cobros).SumAmount * (-1)
+                                .ImporteHaber = FormasDePago(Cobros).SumAmount * (-1)
                             End If
                             If Declaraciones.MySettings.AplicacionContable = Declaraciones.AplicacionContable.Contasol Then
-                                .ImporteDebe = PaymentMethod(Cobros).SumAmount
+                                .ImporteDebe = FormasDePago(Cobros).SumAmount
                                 .ImporteHaber = 0
                             End If
                             .BaseImponible = Nothing
@@ -528,7 +528,7 @@ Partial Public Class XmlGeneral
                             .FacturaRectificada = FacturaRectificada
                             ' Cash is flagged only when Type is exactly "Efectivo"; the comparison
                             ' is case-sensitive.
-                            If PaymentMethod(Cobros).Type = "Efectivo" Then
+                            If FormasDePago(Cobros).Type = "Efectivo" Then
                                 .CobroEnMetalico = True
                             Else
                                 .CobroEnMetalico = False
@@ -540,7 +540,7 @@ Partial Public Class XmlGeneral
                 Next
                 'apuntes Cliente Cobros
                 For Cobros = 0 To Declaraciones.ConfiguracionLocales(Local).CountPaymentMethod
-                    If PaymentMethod(Cobros).Name <> "" And PaymentMethod(Cobros).SumAmount <> 0 And PaymentMethod(Cobros).Account <> "" Then
+                    If FormasDePago(Cobros).Name <> "" And FormasDePago(Cobros).SumAmount <> 0 And FormasDePago(Cobros).Account <> "" Then
                         NotasCredito = New Apuntes
                         NumApunte += 1
 
@@ -558,12 +558,12 @@ Partial Public Class XmlGeneral
                             .Lineapago = NPagoCaja
                             .NumeroLineasPago = NLineasPagos
                             If Declaraciones.MySettings.AplicacionContable = Declaraciones.AplicacionContable.Contaplus Or Declaraciones.MySettings.AplicacionContable = Declaraciones.AplicacionContable.SaecData Then
-                                .ImporteDebe = PaymentMethod(Cobros).SumAmount * (-1)
+                                .ImporteDebe = FormasDePago(Cobros).SumAmount * (-1)
                                 .ImporteHaber = 0
                             End If
                             If Declaraciones.MySettings.AplicacionContable = Declaraciones.AplicacionContable.Contasol Then
                                 .ImporteDebe = 0
-                                .ImporteHaber = PaymentMethod(Cobros).SumAmount
+                                .ImporteHaber = FormasDePago(Cobros).SumAmount
                             End If
                             .BaseImponible = Nothing
                             .TipoDeIva = ""
