@@ -87,7 +87,7 @@ Partial Public Class XmlA3con
         ' Entry numbering starts at the caller's value and is advanced once per entry written.
         NumeroDeFacturaTotales = NumeroAsientoInicial
         ' El efectivo y su marca son de todas las facturas del resumen.
-        ImporteEnMEtalico = 0.0
+        ImporteEnMetalico = 0.0
         EnMetalico = False
         Dim ContadorCobrosEnMetalico As Integer = 0
         Dim ContadorCobrosNOMetalico As Integer = 0
@@ -154,7 +154,7 @@ Partial Public Class XmlA3con
                     End If
                     PaymentMethod(IndiceFormaPago).SumAmount += Importe
                     If PaymentMethod(IndiceFormaPago).Type = "Efectivo" Then
-                        ImporteEnMEtalico += Importe
+                        ImporteEnMetalico += Importe
                         ContadorCobrosEnMetalico += 1
                     Else
                         ContadorCobrosNOMetalico += 1
@@ -310,7 +310,7 @@ SaltarIVAs:
         Apunte_VO.Region = ""
         Apunte_VO.ZipCode = ""
         Apunte_VO.CobroEnMetalico = EnMetalico
-        Apunte_VO.importeEnMetalico = ImporteEnMEtalico
+        Apunte_VO.importeEnMetalico = ImporteEnMetalico
 
         Asientos.Add(Apunte_VO)
         Apunte_VO = Nothing
@@ -367,7 +367,7 @@ SaltarIVAs:
                     .Region = ""
                     .ZipCode = ""
                     .CobroEnMetalico = EnMetalico
-                    .importeEnMetalico = ImporteEnMEtalico
+                    .importeEnMetalico = ImporteEnMetalico
                 End With
 
                 Asientos.Add(Apunte_VO_Pasivo)
@@ -418,7 +418,7 @@ SaltarIVAs:
             Apunte_VO.Region = ""
             Apunte_VO.ZipCode = ""
             Apunte_VO.CobroEnMetalico = EnMetalico
-            Apunte_VO.importeEnMetalico = ImporteEnMEtalico
+            Apunte_VO.importeEnMetalico = ImporteEnMetalico
 
             Asientos.Add(Apunte_VO)
             Apunte_VO = Nothing
@@ -465,7 +465,7 @@ SaltarIVAs:
                         .Region = ""
                         .ZipCode = ""
                         .CobroEnMetalico = EnMetalico
-                        .importeEnMetalico = ImporteEnMEtalico
+                        .importeEnMetalico = ImporteEnMetalico
                     End With
 
                     Asientos.Add(Apunte_VO_Pasivo_Nuevo)
@@ -565,7 +565,7 @@ SaltarIVAs:
                     .Region = ""
                     .ZipCode = ""
                     .CobroEnMetalico = EnMetalico
-                    .importeEnMetalico = ImporteEnMEtalico
+                    .importeEnMetalico = ImporteEnMetalico
                 End With
 
                 Asientos.Add(Apunte_VO)

@@ -183,7 +183,7 @@ Partial Public Class XmlA3con
 
                     'Carga de los totales de Pagos
 
-                    ImporteEnMEtalico = 0
+                    ImporteEnMetalico = 0
                     EnMetalico = False
                     NumeroDePos = 0
 
@@ -213,7 +213,7 @@ Partial Public Class XmlA3con
                         ' The cash test is an exact match on the type name "Efectivo". The
                         ' same test drives CobroEnMetalico on the payment lines.
                         If MedioPago(Posicion).Type = "Efectivo" Then
-                            ImporteEnMEtalico += ImporteFormadepago
+                            ImporteEnMetalico += ImporteFormadepago
                             ContadorEfectivo = ContadorEfectivo + 1
                         Else
                             ContadorOtrosPagos = ContadorOtrosPagos + 1
@@ -347,7 +347,7 @@ NoHayPagos:
                     LineaAsiento.Region = Cliente.Region
                     LineaAsiento.ZipCode = Cliente.ZipCode
                     LineaAsiento.CobroEnMetalico = EnMetalico
-                    LineaAsiento.importeEnMetalico = ImporteEnMEtalico
+                    LineaAsiento.importeEnMetalico = ImporteEnMetalico
                     Asientos.Add(LineaAsiento)
 
 
@@ -398,7 +398,7 @@ NoHayPagos:
                                     LineaAsiento.Region = ""
                                     LineaAsiento.ZipCode = ""
                                     LineaAsiento.CobroEnMetalico = EnMetalico
-                                    LineaAsiento.importeEnMetalico = ImporteEnMEtalico
+                                    LineaAsiento.importeEnMetalico = ImporteEnMetalico
 
                                     Asientos.Add(LineaAsiento)
                                 End If
@@ -493,7 +493,7 @@ NoHayPagos:
                             LineaAsiento.Region = ""
                             LineaAsiento.ZipCode = ""
                             LineaAsiento.CobroEnMetalico = EnMetalico
-                            LineaAsiento.importeEnMetalico = ImporteEnMEtalico
+                            LineaAsiento.importeEnMetalico = ImporteEnMetalico
 
                             Asientos.Add(LineaAsiento)
                         End If

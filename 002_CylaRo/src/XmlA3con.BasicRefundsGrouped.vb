@@ -106,7 +106,7 @@ Partial Public Class XmlA3con
 
         AsientoInicial = NumeroAsientoInicial
         ' El efectivo y su marca son de todos los abonos del resumen.
-        ImporteEnMEtalico = 0
+        ImporteEnMetalico = 0
         EnMetalico = False
         Dim ContadorDeFormasEnMeTalico As Integer = 0
         Dim ContadorDeFormasNOMetalico As Integer = 0
@@ -169,7 +169,7 @@ Partial Public Class XmlA3con
                     End If
                     FormasDePagoTmp(IndiceFormaDePAgoTmp).SumAmount += ImportePago
                     If FormasDePagoTmp(IndiceFormaDePAgoTmp).Type = "Efectivo" Then
-                        ImporteEnMEtalico += ImportePago
+                        ImporteEnMetalico += ImportePago
                         ContadorDeFormasEnMeTalico += 1
                     Else
                         ContadorDeFormasNOMetalico += 1
@@ -309,7 +309,7 @@ Partial Public Class XmlA3con
         apunte.Region = ""
         apunte.ZipCode = ""
         apunte.CobroEnMetalico = EnMetalico
-        apunte.importeEnMetalico = ImporteEnMEtalico
+        apunte.importeEnMetalico = ImporteEnMetalico
         Asientos.Add(apunte)
 
         For d = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
@@ -351,7 +351,7 @@ Partial Public Class XmlA3con
                         apunte.Region = ""
                         apunte.ZipCode = ""
                         apunte.CobroEnMetalico = EnMetalico
-                        apunte.importeEnMetalico = ImporteEnMEtalico
+                        apunte.importeEnMetalico = ImporteEnMetalico
                         Asientos.Add(apunte)
                     End If
                 Next
@@ -437,7 +437,7 @@ Partial Public Class XmlA3con
                 apunte.Region = ""
                 apunte.ZipCode = ""
                 apunte.CobroEnMetalico = EnMetalico
-                apunte.importeEnMetalico = ImporteEnMEtalico
+                apunte.importeEnMetalico = ImporteEnMetalico
                 Asientos.Add(apunte)
                 apunte = Nothing
             End If

@@ -160,7 +160,7 @@ Partial Public Class XmlA3con
                     NumeroLineasPago = 0
                     ImporteProveedor = 0
                     ' El efectivo y su marca son de todos los albaranes de la factura.
-                    ImporteEnMEtalico = 0
+                    ImporteEnMetalico = 0
                     PagosEnEfectivo = 0
                     OtrosPagos = 0
                     EnMetalico = False
@@ -309,7 +309,7 @@ Partial Public Class XmlA3con
                             FormasDePagoAlmacen(IndiceFormaDePago).SumAmount += ImporteFormaPago
 
                             If FormasDePagoAlmacen(IndiceFormaDePago).Type = "Efectivo" Then
-                                ImporteEnMEtalico += ImporteFormaPago
+                                ImporteEnMetalico += ImporteFormaPago
                                 PagosEnEfectivo += 1
                             Else
                                 OtrosPagos += 1
@@ -445,7 +445,7 @@ Partial Public Class XmlA3con
                     Apunte.Region = reg.Region
                     Apunte.ZipCode = reg.ZipCode
                     Apunte.CobroEnMetalico = EnMetalico
-                    Apunte.importeEnMetalico = ImporteEnMEtalico
+                    Apunte.importeEnMetalico = ImporteEnMetalico
                     Declaraciones.Asientos.Add(Apunte)
 
                     totaldocumento = CDec(reg.SumGrossAmount)
@@ -496,7 +496,7 @@ Partial Public Class XmlA3con
                                         .Region = reg.Region
                                         .ZipCode = reg.ZipCode
                                         .CobroEnMetalico = EnMetalico
-                                        .importeEnMetalico = ImporteEnMEtalico
+                                        .importeEnMetalico = ImporteEnMetalico
                                     End With
                                     Declaraciones.Asientos.Add(Apunte)
                                     TotalBases += CDbl(IvasAlmacen(IndiceLocal, CInt(PporIva)).sumNetAmount)
@@ -544,7 +544,7 @@ Partial Public Class XmlA3con
                                         .Region = reg.Region
                                         .ZipCode = reg.ZipCode
                                         .CobroEnMetalico = EnMetalico
-                                        .importeEnMetalico = ImporteEnMEtalico
+                                        .importeEnMetalico = ImporteEnMetalico
                                     End With
                                     Declaraciones.Asientos.Add(Apunte)
                                     TotalIvas += CDbl(IvasAlmacen(IndiceLocal, CInt(PporIva)).SumVatAmount)
@@ -591,7 +591,7 @@ Partial Public Class XmlA3con
                             .Region = ""
                             .ZipCode = ""
                             .CobroEnMetalico = EnMetalico
-                            .importeEnMetalico = ImporteEnMEtalico
+                            .importeEnMetalico = ImporteEnMetalico
                         End With
                         Declaraciones.Asientos.Add(Apunte)
                     End If
@@ -683,7 +683,7 @@ Partial Public Class XmlA3con
                             Apunte.Region = reg.Region
                             Apunte.ZipCode = reg.ZipCode
                             Apunte.CobroEnMetalico = EnMetalico
-                            Apunte.importeEnMetalico = ImporteEnMEtalico
+                            Apunte.importeEnMetalico = ImporteEnMetalico
                             Declaraciones.Asientos.Add(Apunte)
 
                         End If

@@ -165,7 +165,7 @@ Partial Public Class XmlA3con
 
                 ' This is a class field, so it must be reset here or cash would carry over from
                 ' the previous invoice.
-                ImporteEnMEtalico = 0
+                ImporteEnMetalico = 0
                 EnMetalico = False
                 posIndex = 0
                 Dim ContadorPaymentMethod As Integer = 0
@@ -192,7 +192,7 @@ Partial Public Class XmlA3con
                         paymentMethodsA3(paymentIndex).SumAmount += paymentAmount
 
                         If paymentMethodsA3(paymentIndex).Type = "Efectivo" Then
-                            ImporteEnMEtalico += paymentAmount
+                            ImporteEnMetalico += paymentAmount
                             ContadorPaymentMethod += 1
                         Else
                             ContadorPaymentMethodTarjeta += 1
@@ -343,7 +343,7 @@ Partial Public Class XmlA3con
                     .Region = cliente.Region
                     .ZipCode = cliente.ZipCode
                     .CobroEnMetalico = EnMetalico
-                    .importeEnMetalico = ImporteEnMEtalico
+                    .importeEnMetalico = ImporteEnMetalico
 
                 End With
                 Asientos.Add(Apunte)
@@ -396,7 +396,7 @@ Partial Public Class XmlA3con
                                     .Region = ""
                                     .ZipCode = ""
                                     .CobroEnMetalico = EnMetalico
-                                    .importeEnMetalico = ImporteEnMEtalico
+                                    .importeEnMetalico = ImporteEnMetalico
                                 End With
 
                                 Asientos.Add(Apunte)
@@ -503,7 +503,7 @@ Partial Public Class XmlA3con
                             .ZipCode = cliente.ZipCode
 
                             .CobroEnMetalico = EnMetalico
-                            .importeEnMetalico = ImporteEnMEtalico
+                            .importeEnMetalico = ImporteEnMetalico
                         End With
                         Asientos.Add(Apunte2)
                     End If

@@ -254,7 +254,7 @@ Partial Public Class XmlA3con
             CuotaIvaTotal = nodoTotales.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
 
 
-            ImporteEnMEtalico = 0
+            ImporteEnMetalico = 0
             EnMetalico = False
             IndicePuesto = 0
             NumLineasFormasDePagoNoCero = 0
@@ -295,7 +295,7 @@ Partial Public Class XmlA3con
 
                 If (Tpv(IndiceMedioPago).Type = "Efectivo") Then
 
-                    ImporteEnMEtalico += ImporteLineaPago
+                    ImporteEnMetalico += ImporteLineaPago
                     NumLineasFormasDePagoNoCero += 1
                 Else
                     NumLineasFormasDePago += 1
@@ -468,7 +468,7 @@ Partial Public Class XmlA3con
             Asiento.ZipCode = cliente.ZipCode
 
             Asiento.CobroEnMetalico = EnMetalico
-            Asiento.importeEnMetalico = ImporteEnMEtalico
+            Asiento.importeEnMetalico = ImporteEnMetalico
 
 
             Asientos.Add(Asiento)
@@ -543,7 +543,7 @@ Partial Public Class XmlA3con
                             Asiento.Region = ""
                             Asiento.ZipCode = ""
                             Asiento.CobroEnMetalico = EnMetalico
-                            Asiento.importeEnMetalico = ImporteEnMEtalico
+                            Asiento.importeEnMetalico = ImporteEnMetalico
 
                             Asientos.Add(Asiento)
 
@@ -694,7 +694,7 @@ Partial Public Class XmlA3con
                         .ZipCode = ""
 
                         .CobroEnMetalico = EnMetalico
-                        .importeEnMetalico = ImporteEnMEtalico
+                        .importeEnMetalico = ImporteEnMetalico
 
 
                     End With

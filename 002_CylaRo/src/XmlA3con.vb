@@ -14,7 +14,7 @@ Partial Public Class XmlA3con
     ''' </summary>
     Dim EnMetalico As Boolean
 
-    Dim ImporteEnMEtalico As Decimal
+    Dim ImporteEnMetalico As Decimal
 
     ''' <summary>
     ''' Posts every plain sales invoice in the export file whose workplace matches the configured
@@ -209,7 +209,7 @@ Partial Public Class XmlA3con
                 Dim VatAmount As Decimal = TotalesNode.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
 
 
-                ImporteEnMEtalico = 0
+                ImporteEnMetalico = 0
                 EnMetalico = False
                 PosSinError = 0
 
@@ -248,7 +248,7 @@ Partial Public Class XmlA3con
 
                     ' Cash is recognised only by an exact, case-sensitive Type of "Efectivo".
                     If FilePeriodos(PaymentPosition).Type = "Efectivo" Then
-                        ImporteEnMEtalico += ImportePago
+                        ImporteEnMetalico += ImportePago
                         NumeroDePagosEnMetalico += 1
                     Else
                         NumeroDePagosEnTarjeta += 1
@@ -405,7 +405,7 @@ Partial Public Class XmlA3con
                     .Region = Clientes.Region
                     .ZipCode = Clientes.ZipCode
                     .CobroEnMetalico = EnMetalico
-                    .importeEnMetalico = ImporteEnMEtalico
+                    .importeEnMetalico = ImporteEnMetalico
                 End With
 
                 Asientos.Add(ApuntesContables)
@@ -460,7 +460,7 @@ Partial Public Class XmlA3con
                                     .Region = ""
                                     .ZipCode = ""
                                     .CobroEnMetalico = EnMetalico
-                                    .importeEnMetalico = ImporteEnMEtalico
+                                    .importeEnMetalico = ImporteEnMetalico
                                 End With
 
                                 Asientos.Add(ApuntesContables)
@@ -564,7 +564,7 @@ Partial Public Class XmlA3con
                             .Region = Clientes.Region
                             .ZipCode = Clientes.ZipCode
                             .CobroEnMetalico = EnMetalico
-                            .importeEnMetalico = ImporteEnMEtalico
+                            .importeEnMetalico = ImporteEnMetalico
                         End With
                         Asientos.Add(ApuntesContables)
 
