@@ -107,12 +107,12 @@ Partial Public Class XmlA3con
             ' day of the last invoice read.
             FechaDeVentasTickets = CDate(fecha).ToString("yyyyMMdd")
             Dim DayFormated As String = CDate(fecha).ToString("dd-MM-yy")
-            Dim TargetPosIdToCheck As Integer = CInt(FacturaNode.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value)
-            Dim LocalIdToCheck As Integer = ConfiguracionLocales(Local).IdLocal
+            Dim IdLocalDocumento As Integer = CInt(FacturaNode.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value)
+            Dim IdLocal As Integer = ConfiguracionLocales(Local).IdLocal
             CodigoEmpresa = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
             ' Only simple invoices whose Workplace Id equals this outlet's IdLocal are
             ' accumulated. All others only update the date and company code.
-            If TipoDeDocumento = "BasicInvoice" And LocalIdToCheck = TargetPosIdToCheck Then
+            If TipoDeDocumento = "BasicInvoice" And IdLocal = IdLocalDocumento Then
                 Serie = SerieFacturaTotales
                 If NumeroDeFactura < PrimeraFactura Then
                     PrimeraFactura = NumeroDeFactura

@@ -20,8 +20,8 @@ Partial Public Class XmlA3con
         Dim TipoDeDocumento As String = "", Fecha, FechaFormateada As String, CuentaBase As String, NumeroAsiento As Integer
         Dim Invoices, Payments, Taxes As System.Xml.XmlNodeList
         Dim reference, Invoice, Payment, Customer, Totals, Tax As XmlNode
-        Dim Serie, SerieFactura, Uid As String, Puntoventa2 As XmlNode, Puntoventa3 As Integer, Posicion As Integer
-        Dim NumeroDeMedioPago, IdPos, NumeroDePos, NumeroDeIva, ContadorEfectivo, ContadorOtrosPagos As Integer
+        Dim Serie, SerieFactura, Uid As String, Puntoventa2 As XmlNode, IdLocalDocumento As Integer, Posicion As Integer
+        Dim NumeroDeMedioPago, IdPos, FilaTpv, NumeroDeIva, ContadorEfectivo, ContadorOtrosPagos As Integer
         Dim i, j, k As Integer, l As Double
         Dim ImporteFormadepago As Double, ImporteTotalVentas As Double
         Dim FactorIva, TasaIva As Double
@@ -30,7 +30,7 @@ Partial Public Class XmlA3con
         Dim ContadorLinea As Integer, Numerofactura As Integer
         Dim LineaFacturaDe As String, NumeroDeCuenta As Double, ContadorFormasDePago As Integer
         Dim LineaAsiento As Apuntes, ContadorApunte As Integer
-        Dim NumeroFacturaInicial As String, NumeroIva As Integer, ID_Local As Integer, ID_Empresa As String = ""
+        Dim NumeroFacturaInicial As String, NumeroIva As Integer, IdLocal As Integer, ID_Empresa As String = ""
         Dim xmlBase As XmlDocument = New XmlDocument()
         xmlBase.Load(Fichero)
         Invoices = xmlBase.SelectNodes("//Invoices/Invoice") 'Lista de facturas
@@ -67,8 +67,8 @@ Partial Public Class XmlA3con
                 FechaFormateada = CDate(Fecha).ToString("yyyyMMdd")
                 LineaFacturaDe = CDate(Fecha).ToString("dd-MM-yy")
                 Puntoventa2 = Invoice.SelectSingleNode("Workplace")
-                Puntoventa3 = Puntoventa2.Attributes.GetNamedItem("Id").Value
-                ID_Local = ConfiguracionLocales(Local).IdLocal
+                IdLocalDocumento = Puntoventa2.Attributes.GetNamedItem("Id").Value
+                IdLocal = ConfiguracionLocales(Local).IdLocal
                 ID_Empresa = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
 
 
@@ -103,7 +103,7 @@ Partial Public Class XmlA3con
                 ' Only BasicRefund documents whose Workplace Id equals this store's IdLocal
                 ' produce entries. Other invoices are read but leave no lines and do not
                 ' advance the entry number.
-                If TipoDeDocumento = "BasicRefund" And ID_Local = Puntoventa3 Then
+                If TipoDeDocumento = "BasicRefund" And IdLocal = IdLocalDocumento Then
 
                     'Inicio de cuatro variables necesarias para recuperar datos de las facturas rectificativas
                     Uid = ""
@@ -185,7 +185,7 @@ Partial Public Class XmlA3con
 
                     ImporteEnMetalico = 0
                     EnMetalico = False
-                    NumeroDePos = 0
+                    FilaTpv = 0
 
                     ContadorEfectivo = 0
                     ContadorOtrosPagos = 0
@@ -219,18 +219,18 @@ Partial Public Class XmlA3con
                             ContadorOtrosPagos = ContadorOtrosPagos + 1
                         End If
                         IdPos = Payment.Attributes.GetNamedItem("PosId").Value
-                        NumeroDePos = -1
+                        FilaTpv = -1
 
                         For j = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
                             If ConfiguracionLocales(Local).Tpvs(j).Id = IdPos Then
-                                NumeroDePos = j
+                                FilaTpv = j
                                 Exit For
                             End If
                         Next
                         ' An unknown PosId is logged and falls back to till index 1.
-                        If NumeroDePos = -1 Then
+                        If FilaTpv = -1 Then
                             LineaLog("La tabla de Puntos de venta no se corresponde con la definida en el enlace")
-                            NumeroDePos = 1
+                            FilaTpv = 1
                         End If
 
                     Next
@@ -274,10 +274,10 @@ NoHayPagos:
                                 NumeroDeIva = 1
                             End If
                             ' Todos los impuestos del abono van al TPV del último cobro leído
-                            ' arriba. Sin cobros, NumeroDePos se queda en 0.
-                            ElPos(NumeroDePos, NumeroDeIva).BaseImponible += Base
-                            ElPos(NumeroDePos, NumeroDeIva).TotalImporte += ImporteLinea
-                            ElPos(NumeroDePos, NumeroDeIva).CuotaDeIva += Cuota
+                            ' arriba. Sin cobros, FilaTpv se queda en 0.
+                            ElPos(FilaTpv, NumeroDeIva).BaseImponible += Base
+                            ElPos(FilaTpv, NumeroDeIva).TotalImporte += ImporteLinea
+                            ElPos(FilaTpv, NumeroDeIva).CuotaDeIva += Cuota
                         End If
 
                     Next

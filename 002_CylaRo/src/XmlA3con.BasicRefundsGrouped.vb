@@ -16,7 +16,7 @@ Partial Public Class XmlA3con
         Dim PaymentMethodNodes As XmlNodeList
         Dim VatNodes As XmlNodeList
         Dim Node As XmlNode
-        Dim IndiceFormaPago As Integer
+        Dim FilaTpv As Integer
         Dim IndiceCtaIva As Integer
         Dim SumaBase As Decimal
         Dim SumaIva As Decimal
@@ -128,11 +128,11 @@ Partial Public Class XmlA3con
             fechacontable = CDate(n.Attributes.GetNamedItem("BusinessDay").Value).ToString("yyyyMMdd")
             Dim fechatrabajoticket = CDate(n.Attributes.GetNamedItem("BusinessDay").Value).ToString("dd-MM-yy")
 
-            Dim IdPuntoTrabajo As Integer = n.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value
+            Dim IdLocalDocumento As Integer = n.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value
             Dim IdLocal As Integer = ConfiguracionLocales(Local).IdLocal
             EmpresaContable = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
 
-            If DocumentType = "BasicRefund" And IdLocal = IdPuntoTrabajo Then
+            If DocumentType = "BasicRefund" And IdLocal = IdLocalDocumento Then
 
                 serie = SerieFactura
                 If NumeroDeFactura < numeroinicial Then numeroinicial = NumeroDeFactura
@@ -148,47 +148,47 @@ Partial Public Class XmlA3con
                 SumaBase = Totales.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")
                 SumaIva = Totales.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
                 PaymentMethodNodes = n.SelectNodes("Payments/Payment")
-                IndiceFormaPago = 0
+                FilaTpv = 0
                 For Each PaymentMethodNode In PaymentMethodNodes
                     If PaymentMethodNode Is Nothing Then Exit For
                     Dim idFormaPago As Integer = PaymentMethodNode.Attributes.GetNamedItem("MethodId").Value
 
                     Dim ImportePago As Double = PaymentMethodNode.Attributes.GetNamedItem("Amount").Value.Replace(".", ",")
-                    Dim IndiceFormaDePAgoTmp As Integer = -1
+                    Dim IndiceFormaPago As Integer = -1
                     For i As Integer = 0 To ConfiguracionLocales(Local).CountPaymentMethod
                         If FormasDePagoTmp(i).Id = idFormaPago Then
-                            IndiceFormaDePAgoTmp = i
+                            IndiceFormaPago = i
                             Exit For
                         End If
                     Next
                     ' Unknown payment ids are logged and their amount is booked to slot 1, so slot
                     ' 1 must exist.
-                    If IndiceFormaDePAgoTmp = -1 Then
+                    If IndiceFormaPago = -1 Then
                         LineaLog("La tabla de formas de pago no se corresponde con la definida en el enlace para las ventas")
-                        IndiceFormaDePAgoTmp = 1
+                        IndiceFormaPago = 1
                     End If
-                    FormasDePagoTmp(IndiceFormaDePAgoTmp).SumAmount += ImportePago
-                    If FormasDePagoTmp(IndiceFormaDePAgoTmp).Type = "Efectivo" Then
+                    FormasDePagoTmp(IndiceFormaPago).SumAmount += ImportePago
+                    If FormasDePagoTmp(IndiceFormaPago).Type = "Efectivo" Then
                         ImporteEnMetalico += ImportePago
                         ContadorDeFormasEnMeTalico += 1
                     Else
                         ContadorDeFormasNOMetalico += 1
                     End If
-                    ' El PosId de cada cobro elige la fila del TPV. Tras el bucle IndiceFormaPago
+                    ' El PosId de cada cobro elige la fila del TPV. Tras el bucle FilaTpv
                     ' es el TPV del último cobro y todo el IVA del abono va a esa fila; sin
                     ' cobros, a la fila 0.
                     Dim PosId As Integer = PaymentMethodNode.Attributes.GetNamedItem("PosId").Value
-                    IndiceFormaPago = -1
+                    FilaTpv = -1
                     For i As Integer = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
                         If ConfiguracionLocales(Local).Tpvs(i).Id = PosId Then
-                            IndiceFormaPago = i
+                            FilaTpv = i
                             Exit For
                         End If
                     Next
                     ' Unknown tills are logged and fall back to row 1.
-                    If IndiceFormaPago = -1 Then
+                    If FilaTpv = -1 Then
                         LineaLog("La tabla de Puntos de venta no se corresponde con la definida en el enlace")
-                        IndiceFormaPago = 1
+                        FilaTpv = 1
                     End If
 
                 Next
@@ -221,9 +221,9 @@ Partial Public Class XmlA3con
                         LineaLog("La tabla de Ivas no se corresponde con la definida en el enlace")
                         Indice = 1
                     End If
-                    IvasPorTpv(IndiceFormaPago, Indice).BaseImponible += txtTotalIvaBase
-                    IvasPorTpv(IndiceFormaPago, Indice).TotalImporte += txtTotalIvaTotales
-                    IvasPorTpv(IndiceFormaPago, Indice).CuotaDeIva += txtTotalIvaImporteTotal
+                    IvasPorTpv(FilaTpv, Indice).BaseImponible += txtTotalIvaBase
+                    IvasPorTpv(FilaTpv, Indice).TotalImporte += txtTotalIvaTotales
+                    IvasPorTpv(FilaTpv, Indice).CuotaDeIva += txtTotalIvaImporteTotal
                 Next
 
 

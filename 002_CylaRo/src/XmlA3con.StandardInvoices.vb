@@ -70,9 +70,9 @@ Partial Public Class XmlA3con
             FechaCorta = CDate(xn2.Attributes.GetNamedItem("BusinessDay").Value).ToString("yyyyMMdd")
             FechaLarga = CDate(xn2.Attributes.GetNamedItem("BusinessDay").Value).ToString("dd-MM-yy")
 
-            Dim intDemasiado As Integer = xn2.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value
+            Dim IdLocalDocumento As Integer = xn2.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value
 
-            Dim LocalLimpio As Integer = CInt(ConfiguracionLocales(Local).IdLocal)
+            Dim IdLocal As Integer = CInt(ConfiguracionLocales(Local).IdLocal)
             IdEmpresa = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
 
             ' The per-terminal, per-rate grid is rebuilt for every invoice. Each invoice's VAT
@@ -106,7 +106,7 @@ Partial Public Class XmlA3con
 
             ' Only standard invoices whose Workplace Id equals the configured store Id are posted.
             ' Any other document is skipped and does not use up an entry number.
-            If TipoDeDocumento = "StandardInvoice" And ((LocalLimpio = (intDemasiado))) Then
+            If TipoDeDocumento = "StandardInvoice" And ((IdLocal = (IdLocalDocumento))) Then
 
                 Dim SerieFacturaLimpia As String = SerieFactura
 

@@ -14,7 +14,7 @@ Partial Public Class XmlA3con
                                  Local As Integer) As Boolean
 
 
-        Dim Tpv(NumeroDeFormasDePago - 1) As PaymentMethod
+        Dim FormasDePago(NumeroDeFormasDePago - 1) As PaymentMethod
         Dim Iva(NumeroDeTiposDeIva - 1) As Tax
 
         Dim Pos(NumeroDeTpvs - 1, NumeroDeTiposDeIva - 1) As Pos
@@ -38,7 +38,7 @@ Partial Public Class XmlA3con
 
         Dim SerieActual As String
         Dim Asiento As Apuntes
-        Dim Puesto As Integer
+        Dim IdLocalDocumento As Integer
         Dim TipoDocumento As String = ""
         Dim IdEmpresa As String = ""
         Dim cliente As Clientes
@@ -122,7 +122,7 @@ Partial Public Class XmlA3con
 
             FechaDeRegistro = CDate(FechaEmision).ToString("dd-MM-yy")
 
-            Puesto = nodo.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value
+            IdLocalDocumento = nodo.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value
 
             IdLocal = ConfiguracionLocales(Local).IdLocal
 
@@ -137,9 +137,9 @@ Partial Public Class XmlA3con
             Array.Copy(ConfiguracionLocales(Local).CuentasDeIva, Iva, ConfiguracionLocales(Local).CuentasDeIva.Length)
 
 
-            ReDim Tpv(ConfiguracionLocales(Local).CountPaymentMethod)
+            ReDim FormasDePago(ConfiguracionLocales(Local).CountPaymentMethod)
 
-            Array.Copy(ConfiguracionLocales(Local).PaymentMethod, Tpv, ConfiguracionLocales(Local).PaymentMethod.Length)
+            Array.Copy(ConfiguracionLocales(Local).PaymentMethod, FormasDePago, ConfiguracionLocales(Local).PaymentMethod.Length)
 
 
             ' Pos is rebuilt for every invoice, so each cell holds only the current invoice's
@@ -161,7 +161,7 @@ Partial Public Class XmlA3con
 
             ' VB's And evaluates both sides. Only refunds whose Workplace Id equals the store's
             ' IdLocal are booked. All other invoices jump to Final, so they use no entry number.
-            If TipoDocumento = "StandardRefund" And IdLocal = Puesto Then
+            If TipoDocumento = "StandardRefund" And IdLocal = IdLocalDocumento Then
                 SerieActual = Serie
 
                 cliente = New Clientes()
@@ -276,7 +276,7 @@ Partial Public Class XmlA3con
                 ' The loop runs to CountPaymentMethod inclusive, matching the extra slot left by
                 ' the ReDim above.
                 For k = 0 To ConfiguracionLocales(Local).CountPaymentMethod
-                    If Tpv(k).Id = IdFormaPago Then
+                    If FormasDePago(k).Id = IdFormaPago Then
                         IndiceMedioPago = k
                         Exit For
                     End If
@@ -289,11 +289,11 @@ Partial Public Class XmlA3con
                     IndiceMedioPago = 1
                 End If
 
-                Tpv(IndiceMedioPago).SumAmount += ImporteLineaPago
+                FormasDePago(IndiceMedioPago).SumAmount += ImporteLineaPago
 
                 'comprobamos el tipo de pago 
 
-                If (Tpv(IndiceMedioPago).Type = "Efectivo") Then
+                If (FormasDePago(IndiceMedioPago).Type = "Efectivo") Then
 
                     ImporteEnMetalico += ImporteLineaPago
                     NumLineasFormasDePagoNoCero += 1
@@ -412,7 +412,7 @@ Partial Public Class XmlA3con
             ' Cuenta las formas de pago con nombre, cuenta e importe, las que llevan líneas de
             ' cobro abajo. Es el total de "n de total" en cada línea de cobro.
             For j = 0 To ConfiguracionLocales(Local).CountPaymentMethod
-                If Tpv(j).Name <> "" And Not Tpv(j).SumAmount = 0 And Tpv(j).Account <> "" Then
+                If FormasDePago(j).Name <> "" And Not FormasDePago(j).SumAmount = 0 And FormasDePago(j).Account <> "" Then
                     NumeroLineasPagoCaja += 1
                 End If
             Next
@@ -562,7 +562,7 @@ Partial Public Class XmlA3con
 
                 ' Each qualifying method gives a pair: a credit on the method's account and an
                 ' equal debit on the customer account, so the pair nets to zero.
-                If Tpv(j).Name <> "" And Not Tpv(j).SumAmount = 0 And Tpv(j).Account <> "" Then
+                If FormasDePago(j).Name <> "" And Not FormasDePago(j).SumAmount = 0 And FormasDePago(j).Account <> "" Then
 
                     LineaPago += 1
                     Asiento = New Apuntes
@@ -589,13 +589,13 @@ Partial Public Class XmlA3con
                         .NumeroDeApunte = Linea
                         .FechaContable = FechaContable
 
-                        .Cuenta = Tpv(j).Account
-                        .TituloCuenta = Tpv(j).Name
+                        .Cuenta = FormasDePago(j).Account
+                        .TituloCuenta = FormasDePago(j).Name
 
                         .Concepto = "Dev.N/Abo.nº: " & SerieActual & "/" & Numero
 
                         .ImporteDebe = 0
-                        .ImporteHaber = -Tpv(j).SumAmount
+                        .ImporteHaber = -FormasDePago(j).SumAmount
 
                         .Lineapago = LineaPago       ' Apuntes de forma de pago
                         .NumeroLineasPago = NumeroLineasPagoCaja 'Numero de lineas de pago
@@ -626,7 +626,7 @@ Partial Public Class XmlA3con
 
                         ' The cash flag here belongs to this method. The matching customer line
                         ' below takes the invoice-level flag instead.
-                        If Tpv(j).Type = "Efectivo" Then
+                        If FormasDePago(j).Type = "Efectivo" Then
                             .CobroEnMetalico = True
 
                         Else
@@ -667,7 +667,7 @@ Partial Public Class XmlA3con
                         .Lineapago = LineaPago
                         .NumeroLineasPago = NumeroLineasPagoCaja
 
-                        .ImporteDebe = -Tpv(j).SumAmount
+                        .ImporteDebe = -FormasDePago(j).SumAmount
                         .ImporteHaber = 0
 
 

@@ -24,7 +24,7 @@ Partial Public Class XmlA3con
     ''' </summary>
     Function XML_BasicInvoices(ByVal Fichero As String, ByRef NumeroAsientoInicial As Integer, ByVal Local As Integer) As Boolean
         Dim NumeroDeAsiento As Integer = NumeroAsientoInicial
-        Dim FilePeriodos() As Declaraciones.PaymentMethod
+        Dim FormasDePago() As Declaraciones.PaymentMethod
         Dim ArrayIva() As Declaraciones.Tax
         Dim Tpv(Declaraciones.NumeroDeTpvs - 1, Declaraciones.NumeroDeTiposDeIva - 1) As Pos
         Dim NodoDeserie As String
@@ -32,23 +32,23 @@ Partial Public Class XmlA3con
         Dim Numero As Integer
         Dim Fecha As String
         Dim FechaDeNegocio As String
-        Dim Tpvid As Integer
+        Dim IdLocalDocumento As Integer
         Dim IvaPorcentaje As Double
         Dim TotalImporte As Decimal
         Dim BaseImponible As Decimal
         Dim CuotaDeiva As Decimal
         Dim Vatrate As Double
-        Dim CuentaDeIva As Integer
-        Dim PosSinError As Integer
-        Dim LocalId As Integer
+        Dim ColumnaIva As Integer
+        Dim FilaTpv As Integer
+        Dim IdLocal As Integer
         Dim Empresa As String
-        Dim GrCount As Integer
+        Dim NumeroLineasIva As Integer
         Dim contador As Integer
-        Dim TotalFacturas As Double
-        Dim CuentaFajas As Boolean
+        Dim SumaBasesImponibles As Double
+        Dim MultiplesIvas As Boolean
         Dim Cont As Integer
 
-        ReDim FilePeriodos(Declaraciones.NumeroDeFormasDePago - 1)
+        ReDim FormasDePago(Declaraciones.NumeroDeFormasDePago - 1)
 
         Dim xdoc As New Xml.XmlDocument
         xdoc.Load(Fichero)
@@ -96,8 +96,8 @@ Partial Public Class XmlA3con
 
             ' Only invoices whose Workplace Id equals the store's IdLocal are posted; the others
             ' are read but produce no lines and use no entry number.
-            Tpvid = Invoice.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value
-            LocalId = ConfiguracionLocales(Local).IdLocal
+            IdLocalDocumento = Invoice.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value
+            IdLocal = ConfiguracionLocales(Local).IdLocal
 
             Empresa = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
 
@@ -132,10 +132,10 @@ Partial Public Class XmlA3con
             ' The payment methods are refreshed from configuration for each invoice before the
             ' payment amounts are added into SumAmount. The array has CountPaymentMethod + 1
             ' slots, which is why the loops below run to CountPaymentMethod inclusive.
-            ReDim FilePeriodos(ConfiguracionLocales(Local).CountPaymentMethod)
-            Array.Copy(ConfiguracionLocales(Local).PaymentMethod, FilePeriodos, ConfiguracionLocales(Local).PaymentMethod.Length)
+            ReDim FormasDePago(ConfiguracionLocales(Local).CountPaymentMethod)
+            Array.Copy(ConfiguracionLocales(Local).PaymentMethod, FormasDePago, ConfiguracionLocales(Local).PaymentMethod.Length)
 
-            If typeNumber = "BasicInvoice" And LocalId = Tpvid Then
+            If typeNumber = "BasicInvoice" And IdLocal = IdLocalDocumento Then
 
                 Serie = NodoDeserie
                 Dim Clientes As New Clientes
@@ -211,10 +211,10 @@ Partial Public Class XmlA3con
 
                 ImporteEnMetalico = 0
                 EnMetalico = False
-                PosSinError = 0
+                FilaTpv = 0
 
-                Dim NumeroDePagosEnTarjeta As Integer = 0
-                Dim NumeroDePagosEnMetalico As Integer = 0
+                Dim OtrosPagos As Integer = 0
+                Dim PagosEnEfectivo As Integer = 0
                 'pagos.
                 Dim paymentslist As XmlNodeList = Invoice.SelectNodes("Payments/Payment")
                 For Each Payment As XmlNode In paymentslist
@@ -231,7 +231,7 @@ Partial Public Class XmlA3con
                     PaymentPosition = -1
 
                     For cont = 0 To ConfiguracionLocales(Local).CountPaymentMethod
-                        If FilePeriodos(cont).Id = FormaDePagoId Then
+                        If FormasDePago(cont).Id = FormaDePagoId Then
                             PaymentPosition = cont
                             Exit For
                         End If
@@ -244,43 +244,43 @@ Partial Public Class XmlA3con
 
                     End If
 
-                    FilePeriodos(PaymentPosition).SumAmount += ImportePago
+                    FormasDePago(PaymentPosition).SumAmount += ImportePago
 
                     ' Cash is recognised only by an exact, case-sensitive Type of "Efectivo".
-                    If FilePeriodos(PaymentPosition).Type = "Efectivo" Then
+                    If FormasDePago(PaymentPosition).Type = "Efectivo" Then
                         ImporteEnMetalico += ImportePago
-                        NumeroDePagosEnMetalico += 1
+                        PagosEnEfectivo += 1
                     Else
-                        NumeroDePagosEnTarjeta += 1
+                        OtrosPagos += 1
                     End If
 
 
                     PuntoDeVentaId = Payment.Attributes.GetNamedItem("PosId").Value
-                    ' PosSinError queda en el TPV del último cobro y todos los impuestos de la
+                    ' FilaTpv queda en el TPV del último cobro y todos los impuestos de la
                     ' factura van a esa fila. Sin cobros se queda en 0.
-                    PosSinError = -1
+                    FilaTpv = -1
 
                     For CountPayment = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
                         If ConfiguracionLocales(Local).Tpvs(CountPayment).Id = PuntoDeVentaId Then
-                            PosSinError = CountPayment
+                            FilaTpv = CountPayment
                             Exit For
                         End If
 
                     Next
 
                     ' An unknown till is logged and its taxes go to row 1.
-                    If PosSinError = -1 Then
+                    If FilaTpv = -1 Then
                         LineaLog("La tabla de Puntos de venta no se corresponde con la definida en el enlace")
-                        PosSinError = 1
+                        FilaTpv = 1
                     End If
 
                 Next
                 'Recuperamos los diferentes Ivas con sus bases e importes parciales.
 
-                If NumeroDePagosEnTarjeta > 0 Then
+                If OtrosPagos > 0 Then
                     EnMetalico = False
                 Else
-                    If NumeroDePagosEnMetalico > 0 Then
+                    If PagosEnEfectivo > 0 Then
                         EnMetalico = True
 
                     End If
@@ -290,9 +290,9 @@ Partial Public Class XmlA3con
                 ' More than one Tax node marks the customer and payment lines as
                 ' FacturaConVariosIvas.
                 If TaxesList.Count > 1 Then
-                    CuentaFajas = True
+                    MultiplesIvas = True
                 Else
-                    CuentaFajas = False
+                    MultiplesIvas = False
                 End If
 
                 For Each TaxNode As XmlNode In TaxesList
@@ -308,32 +308,32 @@ Partial Public Class XmlA3con
                         ' product.
                         IvaPorcentaje = Vatrate * 100
 
-                        CuentaDeIva = -1
+                        ColumnaIva = -1
 
                         For contador = 0 To ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
                             If ArrayIva(contador).Type = IvaPorcentaje Then
-                                CuentaDeIva = contador
+                                ColumnaIva = contador
                                 Exit For
                             End If
 
                         Next
 
                         ' An unknown rate is logged and its amounts go to column 1.
-                        If CuentaDeIva = -1 Then
+                        If ColumnaIva = -1 Then
                             LineaLog("La tabla de Ivas no se corresponde con la definida en el enlace")
-                            CuentaDeIva = 1
+                            ColumnaIva = 1
                         End If
 
-                        Tpv(PosSinError, CuentaDeIva).BaseImponible += BaseImponible
-                        Tpv(PosSinError, CuentaDeIva).TotalImporte += TotalImporte
-                        Tpv(PosSinError, CuentaDeIva).CuotaDeIva += CuotaDeiva
+                        Tpv(FilaTpv, ColumnaIva).BaseImponible += BaseImponible
+                        Tpv(FilaTpv, ColumnaIva).TotalImporte += TotalImporte
+                        Tpv(FilaTpv, ColumnaIva).CuotaDeIva += CuotaDeiva
 
                     End If
 
 
                 Next
                 'Calculamos el total de facturas.
-                TotalFacturas += NetAmount
+                SumaBasesImponibles += NetAmount
 
                 ' Clientes is new for each invoice, so the sums below hold only this invoice's
                 ' totals. Id is cleared only after it has been used to generate the account.
@@ -346,23 +346,23 @@ Partial Public Class XmlA3con
 
                 'Cuenta los Ivas diferentes
 
-                GrCount = 0
-                ' GrCount is written to every VAT line as NumeroLineasIva, together with its own
+                NumeroLineasIva = 0
+                ' This count is written to every VAT line as NumeroLineasIva, together with its own
                 ' position in LineaIva.
                 For g = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
                     For f = 0 To ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
-                        If Tpv(g, f).BaseImponible <> 0 Then GrCount += 1
+                        If Tpv(g, f).BaseImponible <> 0 Then NumeroLineasIva += 1
                     Next
                 Next
 
                 ' Cuenta las formas de Pago que no están a 0
 
-                Dim CountPeriodos As Integer = 0
+                Dim NumeroLineasPago As Integer = 0
                 ' Cuenta las formas de pago con nombre, cuenta e importe, las mismas que
                 ' llevan líneas de cobro abajo.
                 For CountPayment = 0 To ConfiguracionLocales(Local).CountPaymentMethod
-                    If FilePeriodos(CountPayment).Name <> "" And FilePeriodos(CountPayment).SumAmount <> 0 And FilePeriodos(CountPayment).Account <> "" Then
-                        CountPeriodos += 1
+                    If FormasDePago(CountPayment).Name <> "" And FormasDePago(CountPayment).SumAmount <> 0 And FormasDePago(CountPayment).Account <> "" Then
+                        NumeroLineasPago += 1
                     End If
                 Next
                 'Creamos el objeto apunte y lo guardamos en el array Asientos así como los diferentes apuntes
@@ -374,7 +374,7 @@ Partial Public Class XmlA3con
                     .Local = Local
                     .EmpresaContable = Empresa
                     .TipoDeApunte = Apuntes.TiposDeApunte.Cliente
-                    If CuentaFajas = True Then
+                    If MultiplesIvas = True Then
                         .TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaConVariosIvas
                     Else
                         .TipoDeOperacion = Apuntes.TiposDeOperacion.OperacionHabitual
@@ -409,7 +409,7 @@ Partial Public Class XmlA3con
                 End With
 
                 Asientos.Add(ApuntesContables)
-                Dim CountGrupo As Integer = 0
+                Dim LineaIva As Integer = 0
 
 
                 For f = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
@@ -419,7 +419,7 @@ Partial Public Class XmlA3con
                         For b = 0 To ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
 
                             If Tpv(f, b).BaseImponible <> 0 Then
-                                CountGrupo += 1
+                                LineaIva += 1
                                 ApuntesContables = New Apuntes
 
                                 NumeroDeApunte += 1
@@ -440,8 +440,8 @@ Partial Public Class XmlA3con
                                     .Concepto = "N/Fact. nº: " & Serie & "/" & Numero
                                     .ImporteDebe = 0
                                     .ImporteHaber = Tpv(f, b).CuotaDeIva
-                                    .LineaIva = CountGrupo
-                                    .NumeroLineasIva = GrCount
+                                    .LineaIva = LineaIva
+                                    .NumeroLineasIva = NumeroLineasIva
                                     .BaseImponible = Tpv(f, b).BaseImponible
                                     .TipoDeIva = Tpv(f, b).TipoDeIva
                                     .CuotaDeIva = Tpv(f, b).CuotaDeIva
@@ -475,7 +475,7 @@ Partial Public Class XmlA3con
                 For p = 0 To ConfiguracionLocales(Local).CountPaymentMethod
                     ' A pair of lines is posted only when the method has a name, an account and a
                     ' non-zero sum.
-                    If FilePeriodos(p).Name <> "" And Not FilePeriodos(p).SumAmount = 0 And Not FilePeriodos(p).Account = "" Then
+                    If FormasDePago(p).Name <> "" And Not FormasDePago(p).SumAmount = 0 And Not FormasDePago(p).Account = "" Then
 
                         CountPagos += 1
                         'crear objeto apunte y añadirlo al array de objetos Asientos
@@ -486,7 +486,7 @@ Partial Public Class XmlA3con
                             .Local = Local
                             .EmpresaContable = Empresa
                             .TipoDeApunte = Apuntes.TiposDeApunte.Cobro
-                            If CuentaFajas = True Then
+                            If MultiplesIvas = True Then
                                 .TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaConVariosIvas
                             Else
                                 .TipoDeOperacion = Apuntes.TiposDeOperacion.OperacionHabitual
@@ -494,13 +494,13 @@ Partial Public Class XmlA3con
                             .NumeroDeAsiento = NumeroDeAsiento
                             .NumeroDeApunte = NumeroDeApunte
                             .FechaContable = Fecha
-                            .Cuenta = FilePeriodos(p).Account
-                            .TituloCuenta = FilePeriodos(p).Name
+                            .Cuenta = FormasDePago(p).Account
+                            .TituloCuenta = FormasDePago(p).Name
                             .Concepto = "Cobro N/Fact. nº: " & Serie & "/" & Numero
-                            .ImporteDebe = FilePeriodos(p).SumAmount
+                            .ImporteDebe = FormasDePago(p).SumAmount
                             .ImporteHaber = 0
                             .Lineapago = CountPagos
-                            .NumeroLineasPago = CountPeriodos
+                            .NumeroLineasPago = NumeroLineasPago
                             .BaseImponible = 0
                             .TipoDeIva = ""
                             .CuotaDeIva = 0
@@ -519,7 +519,7 @@ Partial Public Class XmlA3con
                             .ZipCode = Clientes.ZipCode
                             ' The collection line flags cash by method type, while its paired
                             ' customer line below uses the invoice-level EnMetalico.
-                            If FilePeriodos(p).Type = "Efectivo" Then
+                            If FormasDePago(p).Type = "Efectivo" Then
                                 .CobroEnMetalico = True
                             Else
                                 .CobroEnMetalico = False
@@ -533,7 +533,7 @@ Partial Public Class XmlA3con
                             .Local = Local
                             .EmpresaContable = Empresa
                             .TipoDeApunte = Apuntes.TiposDeApunte.ClienteCobro
-                            If CuentaFajas = True Then
+                            If MultiplesIvas = True Then
                                 .TipoDeOperacion = Apuntes.TiposDeOperacion.FacturaConVariosIvas
                             Else
                                 .TipoDeOperacion = Apuntes.TiposDeOperacion.OperacionHabitual
@@ -545,9 +545,9 @@ Partial Public Class XmlA3con
                             .TituloCuenta = Clientes.FiscalName
                             .Concepto = "Cobro N/Fact. nº: " & Serie & "/" & Numero
                             .Lineapago = CountPagos
-                            .NumeroLineasPago = CountPeriodos
+                            .NumeroLineasPago = NumeroLineasPago
                             .ImporteDebe = 0
-                            .ImporteHaber = FilePeriodos(p).SumAmount
+                            .ImporteHaber = FormasDePago(p).SumAmount
                             .BaseImponible = 0
                             .TipoDeIva = ""
                             .CuotaDeIva = 0
