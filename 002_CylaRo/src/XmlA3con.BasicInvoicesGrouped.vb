@@ -61,7 +61,7 @@ Partial Public Class XmlA3con
         Dim Importe As Double
         Dim IndiceFormaPago As Integer
         Dim CodigoEmpresa As String = ""
-        Dim NumeroDeFacturaTotales As Integer
+        Dim NumeroDeAsiento As Integer
         Dim SerieFacturaTotales As String = ""
         Dim NumeroDeFactura As Integer
         Dim FechaDeVentasTickets As String = ""
@@ -85,7 +85,7 @@ Partial Public Class XmlA3con
         End If
 
         ' Entry numbering starts at the caller's value and is advanced once per entry written.
-        NumeroDeFacturaTotales = NumeroAsientoInicial
+        NumeroDeAsiento = NumeroAsientoInicial
         ' El efectivo y su marca son de todas las facturas del resumen.
         ImporteEnMetalico = 0.0
         EnMetalico = False
@@ -282,7 +282,7 @@ SaltarIVAs:
         Apunte_VO.EmpresaContable = CodigoEmpresa
         Apunte_VO.TipoDeApunte = Apuntes.TiposDeApunte.Cliente
         Apunte_VO.TipoDeOperacion = Apuntes.TiposDeOperacion.ResumenDeTickets
-        Apunte_VO.NumeroDeAsiento = NumeroDeFacturaTotales
+        Apunte_VO.NumeroDeAsiento = NumeroDeAsiento
         Apunte_VO.NumeroDeApunte = NumeroDeApunte_VO
         Apunte_VO.FechaContable = FechaDeVentasTickets
         Apunte_VO.Cuenta = ConfiguracionLocales(Local).CuentaClientes
@@ -333,7 +333,7 @@ SaltarIVAs:
                     .EmpresaContable = CodigoEmpresa
                     .TipoDeApunte = Apuntes.TiposDeApunte.IvaVentas
                     .TipoDeOperacion = Apuntes.TiposDeOperacion.ResumenDeTickets
-                    .NumeroDeAsiento = NumeroDeFacturaTotales
+                    .NumeroDeAsiento = NumeroDeAsiento
                     .NumeroDeApunte = NumeroDeApunte_VO
                     .FechaContable = FechaDeVentasTickets
                     ' The sales account is the prefix of the outlet's first series followed by the
@@ -382,7 +382,7 @@ SaltarIVAs:
 
             ' The fourth to sixth rates go into a separate entry with its own customer debit. Line
             ' numbering restarts at 1.
-            NumeroDeFacturaTotales += 1
+            NumeroDeAsiento += 1
 
             '->Insert de la cuenta de clientes nueva
             NumeroDeApunte_VO = 1
@@ -393,7 +393,7 @@ SaltarIVAs:
             Apunte_VO.EmpresaContable = CodigoEmpresa
             Apunte_VO.TipoDeApunte = Apuntes.TiposDeApunte.Cliente
             Apunte_VO.TipoDeOperacion = Apuntes.TiposDeOperacion.ResumenDeTickets
-            Apunte_VO.NumeroDeAsiento = NumeroDeFacturaTotales
+            Apunte_VO.NumeroDeAsiento = NumeroDeAsiento
             Apunte_VO.NumeroDeApunte = NumeroDeApunte_VO
             Apunte_VO.FechaContable = FechaDeVentasTickets
             Apunte_VO.Cuenta = ConfiguracionLocales(Local).CuentaClientes
@@ -438,7 +438,7 @@ SaltarIVAs:
                         .EmpresaContable = CodigoEmpresa
                         .TipoDeApunte = Apuntes.TiposDeApunte.IvaVentas
                         .TipoDeOperacion = Apuntes.TiposDeOperacion.ResumenDeTickets
-                        .NumeroDeAsiento = NumeroDeFacturaTotales
+                        .NumeroDeAsiento = NumeroDeAsiento
                         .NumeroDeApunte = NumeroDeApunte_VO
                         .FechaContable = FechaDeVentasTickets
                         .Cuenta = ConfiguracionLocales(Local).Series(0).Prefix & Pos_VO(Indice_VO_Pasivo).Suffix
@@ -475,7 +475,7 @@ SaltarIVAs:
             Next
             ' This moves past the second entry so that the collections get their own number. With
             ' three rates or fewer, the collections share the first entry's number.
-            NumeroDeFacturaTotales += 1
+            NumeroDeAsiento += 1
         End If
 
         Dim NumeroPagos As Integer = 0
@@ -494,7 +494,7 @@ SaltarIVAs:
                     .EmpresaContable = CodigoEmpresa
                     .TipoDeApunte = Apuntes.TiposDeApunte.Cobro
                     .TipoDeOperacion = Apuntes.TiposDeOperacion.ResumenDeTickets
-                    .NumeroDeAsiento = NumeroDeFacturaTotales
+                    .NumeroDeAsiento = NumeroDeAsiento
                     .NumeroDeApunte = NumeroDeApunte_VO
                     .FechaContable = FechaDeVentasTickets
                     .Cuenta = PaymentMethod(pago).Account
@@ -539,7 +539,7 @@ SaltarIVAs:
                     .EmpresaContable = CodigoEmpresa
                     .TipoDeApunte = Apuntes.TiposDeApunte.ClienteCobro
                     .TipoDeOperacion = Apuntes.TiposDeOperacion.ResumenDeTickets
-                    .NumeroDeAsiento = NumeroDeFacturaTotales
+                    .NumeroDeAsiento = NumeroDeAsiento
                     .NumeroDeApunte = NumeroDeApunte_VO
                     .FechaContable = FechaDeVentasTickets
                     .Cuenta = ConfiguracionLocales(Local).CuentaClientes
@@ -576,8 +576,8 @@ SaltarIVAs:
 
         ' For example, starting at 50 with three rates or fewer, entry 50 is used and 51 is
         ' returned. With more rates, 50, 51 and 52 are used and 53 is returned.
-        NumeroDeFacturaTotales = NumeroDeFacturaTotales + 1
-        NumeroAsientoInicial = NumeroDeFacturaTotales
+        NumeroDeAsiento = NumeroDeAsiento + 1
+        NumeroAsientoInicial = NumeroDeAsiento
 
 
         Return True

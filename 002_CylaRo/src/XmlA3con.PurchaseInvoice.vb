@@ -87,10 +87,10 @@ Partial Public Class XmlA3con
         Dim LineaIva As Integer
         Dim LineaPago As Integer
 
-        ' NumeroDeLinea is the entry number, one per posted invoice. IncrementoAsiento numbers the
+        ' NumeroDeAsiento is the entry number, one per posted invoice. NumeroDeApunte numbers the
         ' lines within that entry, starting at 1 with the supplier line.
-        Dim IncrementoAsiento As Integer = 1
-        Dim NumeroDeLinea As Integer = NumeroAsientoInicial
+        Dim NumeroDeApunte As Integer = 1
+        Dim NumeroDeAsiento As Integer = NumeroAsientoInicial
 
         Lista = xmlDoc.SelectNodes("//PurchaseInvoices/PurchaseInvoice")
 
@@ -415,12 +415,12 @@ Partial Public Class XmlA3con
                     reg.SumVatAmount = CStr(ImporteIvaFactura)
 
                     Apunte = New Apuntes()
-                    IncrementoAsiento = 1
+                    NumeroDeApunte = 1
                     Apunte.Local = CStr(AlmacenContable)
                     Apunte.EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(AlmacenContable).IndiceEmpresa).IdEmpresa
                     Apunte.TipoDeApunte = Apuntes.TiposDeApunte.Proveedor
-                    Apunte.NumeroDeAsiento = NumeroDeLinea
-                    Apunte.NumeroDeApunte = IncrementoAsiento
+                    Apunte.NumeroDeAsiento = NumeroDeAsiento
+                    Apunte.NumeroDeApunte = NumeroDeApunte
                     Apunte.FechaContable = FechaContable
                     Apunte.Cuenta = reg.AccountCode
                     Apunte.TituloCuenta = reg.FiscalName
@@ -465,15 +465,15 @@ Partial Public Class XmlA3con
                                 ' account.
                                 If CDbl(IvasAlmacen(IndiceLocal, CInt(PporIva)).sumNetAmount) <> 0 Then
                                     Apunte = New Apuntes()
-                                    IncrementoAsiento += 1
+                                    NumeroDeApunte += 1
                                     With Apunte
                                         .Local = CStr(IndiceLocal)
                                         .EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(AlmacenContable).IndiceEmpresa).IdEmpresa
                                         .TipoDeApunte = Apuntes.TiposDeApunte.Compras
                                         .TipoDeOperacion = Apuntes.TiposDeOperacion.Compras
                                         .ImporteDebe = CDbl(IvasAlmacen(IndiceLocal, CInt(PporIva)).sumNetAmount)
-                                        .NumeroDeAsiento = NumeroDeLinea
-                                        .NumeroDeApunte = IncrementoAsiento
+                                        .NumeroDeAsiento = NumeroDeAsiento
+                                        .NumeroDeApunte = NumeroDeApunte
                                         .FechaContable = FechaContable
                                         .Cuenta = Declaraciones.ConfiguracionAlmacenes(IndiceLocal).CuentaCompras
                                         .TituloCuenta = "Compras " & Declaraciones.ConfiguracionAlmacenes(IndiceLocal).NombreDelAlmacen
@@ -508,14 +508,14 @@ Partial Public Class XmlA3con
                                 If IvasAlmacen(IndiceLocal, CInt(PporIva)).Name <> "" And Not (CDbl(IvasAlmacen(IndiceLocal, CInt(PporIva)).sumNetAmount) = 0) Then
                                     LineaIva += 1
                                     Apunte = New Apuntes()
-                                    IncrementoAsiento += 1
+                                    NumeroDeApunte += 1
                                     With Apunte
                                         .Local = CStr(AlmacenContable)
                                         .EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(AlmacenContable).IndiceEmpresa).IdEmpresa
                                         .TipoDeApunte = Apuntes.TiposDeApunte.IvaCompras
                                         .TipoDeOperacion = Apuntes.TiposDeOperacion.Compras
-                                        .NumeroDeAsiento = NumeroDeLinea
-                                        .NumeroDeApunte = IncrementoAsiento
+                                        .NumeroDeAsiento = NumeroDeAsiento
+                                        .NumeroDeApunte = NumeroDeApunte
                                         .FechaContable = FechaContable
                                         ' Cuenta carries the warehouse purchase account, while
                                         ' AccountCode carries the VAT account. ContrapartidaDeIva
@@ -561,14 +561,14 @@ Partial Public Class XmlA3con
 
                     If Redondeo <> 0 Then
                         Apunte = New Apuntes()
-                        IncrementoAsiento += 1
+                        NumeroDeApunte += 1
                         With Apunte
                             .Local = CStr(AlmacenContable)
                             .EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(AlmacenContable).IndiceEmpresa).IdEmpresa
                             .TipoDeApunte = Apuntes.TiposDeApunte.Redondeo
                             .TipoDeOperacion = Apuntes.TiposDeOperacion.OperacionHabitual
-                            .NumeroDeAsiento = NumeroDeLinea
-                            .NumeroDeApunte = IncrementoAsiento
+                            .NumeroDeAsiento = NumeroDeAsiento
+                            .NumeroDeApunte = NumeroDeApunte
                             .FechaContable = FechaContable
                             .Cuenta = Declaraciones.ConfiguracionAlmacenes(AlmacenContable).CuentaDiferenciasPorRedondeo
                             .TituloCuenta = "Dif.Red. " & Declaraciones.ConfiguracionAlmacenes(AlmacenContable).NombreDelAlmacen
@@ -607,14 +607,14 @@ Partial Public Class XmlA3con
                             LineaPago += 1
 
                             Apunte = New Apuntes()
-                            IncrementoAsiento += 1
+                            NumeroDeApunte += 1
                             With Apunte
                                 .Local = CStr(AlmacenContable)
                                 .EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(AlmacenContable).IndiceEmpresa).IdEmpresa
                                 .TipoDeApunte = Apuntes.TiposDeApunte.PagoCompras
                                 .TipoDeOperacion = Apuntes.TiposDeOperacion.Compras
-                                .NumeroDeAsiento = NumeroDeLinea
-                                .NumeroDeApunte = IncrementoAsiento
+                                .NumeroDeAsiento = NumeroDeAsiento
+                                .NumeroDeApunte = NumeroDeApunte
                                 .FechaContable = FechaContable
                                 .Cuenta = FormasDePagoEmpresa(IndiceForma).AccountForPurchase
                                 .TituloCuenta = FormasDePagoEmpresa(IndiceForma).Name
@@ -651,13 +651,13 @@ Partial Public Class XmlA3con
                             Declaraciones.Asientos.Add(Apunte)
 
                             Apunte = New Apuntes()
-                            IncrementoAsiento += 1
+                            NumeroDeApunte += 1
                             Apunte.Local = CStr(AlmacenContable)
                             Apunte.EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(AlmacenContable).IndiceEmpresa).IdEmpresa
                             Apunte.TipoDeApunte = Apuntes.TiposDeApunte.ProveedorPago
                             Apunte.TipoDeOperacion = Apuntes.TiposDeOperacion.Compras
-                            Apunte.NumeroDeAsiento = NumeroDeLinea
-                            Apunte.NumeroDeApunte = IncrementoAsiento
+                            Apunte.NumeroDeAsiento = NumeroDeAsiento
+                            Apunte.NumeroDeApunte = NumeroDeApunte
                             Apunte.FechaContable = FechaContable
                             Apunte.Cuenta = reg.AccountCode
                             Apunte.TituloCuenta = reg.FiscalName
@@ -691,8 +691,8 @@ Partial Public Class XmlA3con
 
                     ' The caller's counter is advanced after each posted invoice. If a later
                     ' invoice throws, the caller still holds the next unused entry number.
-                    NumeroDeLinea += 1
-                    NumeroAsientoInicial = NumeroDeLinea
+                    NumeroDeAsiento += 1
+                    NumeroAsientoInicial = NumeroDeAsiento
 
                 End If
 
