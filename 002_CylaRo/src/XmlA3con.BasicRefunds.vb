@@ -15,13 +15,13 @@ Partial Public Class XmlA3con
         ' Rows are tills and columns are tax rates, following the order of the store
         ' configuration.
         Dim ElPos(NumeroDeTpvs - 1, NumeroDeTiposDeIva - 1) As Pos
-        Dim SalirPorError As Boolean
+        Dim PrimeraFacturaLeida As Boolean
         'Siguiendo convenio con internet se renombran las variables. De esta manera la comprensión del código es mucho mas evidente
         Dim TipoDeDocumento As String = "", Fecha, FechaFormateada As String, CuentaBase As String, NumeroAsiento As Integer
         Dim Invoices, Payments, Taxes As System.Xml.XmlNodeList
         Dim reference, Invoice, Payment, Customer, Totals, Tax As XmlNode
         Dim Serie, SerieFactura, Uid As String, Puntoventa2 As XmlNode, IdLocalDocumento As Integer, Posicion As Integer
-        Dim NumeroDeMedioPago, IdPos, FilaTpv, NumeroDeIva, ContadorEfectivo, ContadorOtrosPagos As Integer
+        Dim IdFormaPago, LineaPago, IdPos, FilaTpv, NumeroDeIva, ContadorEfectivo, ContadorOtrosPagos As Integer
         Dim i, j, k As Integer, l As Double
         Dim ImporteFormadepago As Double, ImporteTotalVentas As Double
         Dim FactorIva, TasaIva As Double
@@ -41,7 +41,7 @@ Partial Public Class XmlA3con
         Else
 
             'Inicio de valores
-            SalirPorError = False
+            PrimeraFacturaLeida = False
 
             ContadorApunte = 1
             NumeroAsiento = NumeroAsientoInicial
@@ -55,10 +55,10 @@ Partial Public Class XmlA3con
                     TipoDeDocumento = ObtenerTipoDeDocumento(Serie)
                 End Try
                 Numerofactura = Invoice.Attributes.GetNamedItem("Number").Value
-                ' SalirPorError acts here as a first-invoice flag, so NumeroFacturaInicial
+                ' PrimeraFacturaLeida is the first-invoice flag, so NumeroFacturaInicial
                 ' keeps the number of the first invoice in the file.
-                If Not SalirPorError Then
-                    SalirPorError = True
+                If Not PrimeraFacturaLeida Then
+                    PrimeraFacturaLeida = True
                     NumeroFacturaInicial = Numerofactura
                 End If
                 Fecha = Invoice.Attributes.GetNamedItem("BusinessDay").Value
@@ -192,12 +192,12 @@ Partial Public Class XmlA3con
                     Payments = Invoice.SelectNodes("Payments/Payment")
                     For Each Payment In Payments
                         If Payment Is Nothing Then GoTo NoHayPagos
-                        NumeroDeMedioPago = Payment.Attributes.GetNamedItem("MethodId").Value
+                        IdFormaPago = Payment.Attributes.GetNamedItem("MethodId").Value
                         ImporteFormadepago = Payment.Attributes.GetNamedItem("Amount").Value.Replace(".", ",")
                         'Que no existan ponemos 1
                         Posicion = -1
                         For i = 0 To ConfiguracionLocales(Local).CountPaymentMethod
-                            If MedioPago(i).Id = NumeroDeMedioPago Then
+                            If MedioPago(i).Id = IdFormaPago Then
                                 Posicion = i
                                 Exit For
                             End If
@@ -410,13 +410,13 @@ NoHayPagos:
 
                     '-------------Modificacion para dar de alta los movimientos- deudas y cobros-------------'
 
-                    NumeroDeMedioPago = 0
+                    LineaPago = 0
                     For k = 0 To ConfiguracionLocales(Local).CountPaymentMethod
 
                         ' A payment method produces lines only when it has a name, a non-zero
                         ' total and an account.
                         If MedioPago(k).Name <> "" And MedioPago(k).SumAmount <> 0 And MedioPago(k).Account <> "" Then
-                            NumeroDeMedioPago = NumeroDeMedioPago + 1
+                            LineaPago = LineaPago + 1
                             LineaAsiento = New Apuntes
                             ContadorApunte = ContadorApunte + 1
                             ' Each payment method yields a pair of lines. This one credits the
@@ -435,7 +435,7 @@ NoHayPagos:
                                 .Concepto = "Dev.N/Abo.nº: " & SerieFactura & "/" & Numerofactura
                                 .ImporteDebe = 0
                                 .ImporteHaber = -MedioPago(k).SumAmount
-                                .Lineapago = NumeroDeMedioPago
+                                .Lineapago = LineaPago
                                 .NumeroLineasPago = ContadorFormasDePago
                                 .BaseImponible = 0
                                 .TipoDeIva = ""
@@ -473,7 +473,7 @@ NoHayPagos:
                             LineaAsiento.Cuenta = Cliente.AccountCode
                             LineaAsiento.TituloCuenta = Cliente.FiscalName
                             LineaAsiento.Concepto = "Dev.N/Abo.nº: " & SerieFactura & "/" & Numerofactura
-                            LineaAsiento.Lineapago = NumeroDeMedioPago
+                            LineaAsiento.Lineapago = LineaPago
                             LineaAsiento.NumeroLineasPago = ContadorFormasDePago
                             LineaAsiento.ImporteDebe = -MedioPago(k).SumAmount
                             LineaAsiento.ImporteHaber = 0

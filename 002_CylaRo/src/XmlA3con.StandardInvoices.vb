@@ -37,8 +37,8 @@ Partial Public Class XmlA3con
         Dim posIndex As Integer
         Dim SerieFactura As String
         Dim NumeroFactura As Integer
-        Dim Haymas1Local As Boolean = False
-        Dim LiquidacionHead As String
+        Dim PrimeraFacturaLeida As Boolean = False
+        Dim NumeroFacturaInicial, CuentaContable As String
         Dim FechaCorta As String
         Dim FechaLarga As String
         Dim MultiTax As Boolean = False
@@ -58,11 +58,11 @@ Partial Public Class XmlA3con
             End Try
 
             NumeroFactura = xn2.Attributes.GetNamedItem("Number").Value
-            ' Set only from the first invoice read. It is overwritten whenever a customer account
-            ' is generated.
-            If Not Haymas1Local Then
-                Haymas1Local = True
-                LiquidacionHead = CStr(NumeroFactura)
+            ' Set only from the first invoice read. The customer account generated below goes
+            ' to CuentaContable.
+            If Not PrimeraFacturaLeida Then
+                PrimeraFacturaLeida = True
+                NumeroFacturaInicial = CStr(NumeroFactura)
             End If
 
             ' CDate parses BusinessDay with the current culture. The entry date uses yyyyMMdd, and
@@ -139,14 +139,14 @@ Partial Public Class XmlA3con
                         If Val(cliente.AccountCode) = 0 Or (Not cliente.AccountCode.StartsWith("43")) Then
                             Dim Lon As Double = Val(ConfiguracionLocales(Local).PrefijoCuentaClientes)
                             Dim LonDespuesaDeCalculo As Integer = Lon.ToString.Length
-                            LiquidacionHead = GeneraCuentaContable(CInt(ConfiguracionLocales(Local).IdLocal), ConfiguracionLocales(Local).PrefijoCuentaClientes, ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, cliente.Id)
-                            cliente.AccountCode = LiquidacionHead
+                            CuentaContable = GeneraCuentaContable(CInt(ConfiguracionLocales(Local).IdLocal), ConfiguracionLocales(Local).PrefijoCuentaClientes, ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, cliente.Id)
+                            cliente.AccountCode = CuentaContable
                         End If
                     Else
                         Dim Lon As Double = Val(ConfiguracionLocales(Local).PrefijoCuentaClientes)
                         Dim LonDespuesaDeCalculo As Integer = Lon.ToString.Length
-                        LiquidacionHead = GeneraCuentaContable(CInt(ConfiguracionLocales(Local).IdLocal), ConfiguracionLocales(Local).PrefijoCuentaClientes, ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, cliente.Id)
-                        cliente.AccountCode = LiquidacionHead
+                        CuentaContable = GeneraCuentaContable(CInt(ConfiguracionLocales(Local).IdLocal), ConfiguracionLocales(Local).PrefijoCuentaClientes, ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, cliente.Id)
+                        cliente.AccountCode = CuentaContable
                     End If
 
 
@@ -168,8 +168,8 @@ Partial Public Class XmlA3con
                 ImporteEnMetalico = 0
                 EnMetalico = False
                 posIndex = 0
-                Dim ContadorPaymentMethod As Integer = 0
-                Dim ContadorPaymentMethodTarjeta As Integer = 0
+                Dim PagosEnEfectivo As Integer = 0
+                Dim OtrosPagos As Integer = 0
                 xnLista = xn2.SelectNodes("Payments/Payment")
                 For Each pago In xnLista
                     If Not pago Is Nothing Then
@@ -193,9 +193,9 @@ Partial Public Class XmlA3con
 
                         If paymentMethodsA3(paymentIndex).Type = "Efectivo" Then
                             ImporteEnMetalico += paymentAmount
-                            ContadorPaymentMethod += 1
+                            PagosEnEfectivo += 1
                         Else
-                            ContadorPaymentMethodTarjeta += 1
+                            OtrosPagos += 1
                         End If
 
                         'Recuperamos los datos del TPV
@@ -222,9 +222,9 @@ Partial Public Class XmlA3con
                 Next
                 ' Un cobro con tarjeta la marca como no efectivo y sólo cobros en efectivo la
                 ' marcan como efectivo. Sin cobros queda en False.
-                If ContadorPaymentMethodTarjeta > 0 Then
+                If OtrosPagos > 0 Then
                     EnMetalico = False
-                ElseIf ContadorPaymentMethod > 0 Then
+                ElseIf PagosEnEfectivo > 0 Then
                     EnMetalico = True
                 End If
 

@@ -62,7 +62,7 @@ Partial Public Class XmlA3con
         Dim NetAmount As Decimal
         Dim VatAmount As Decimal
         Dim IndiceTipoIva As Integer
-        Dim NumLineasFormasDePago As Integer
+        Dim OtrosPagos As Integer
 
         Dim MultiplesIvas As Boolean
 
@@ -70,7 +70,7 @@ Partial Public Class XmlA3con
 
         Dim PosId As Integer
         Dim IndicePuesto As Integer
-        Dim NumLineasFormasDePagoNoCero As Integer
+        Dim PagosEnEfectivo As Integer
 
         Dim FechaDeRegistro As String
         Dim Documento As String
@@ -257,8 +257,8 @@ Partial Public Class XmlA3con
             ImporteEnMetalico = 0
             EnMetalico = False
             IndicePuesto = 0
-            NumLineasFormasDePagoNoCero = 0
-            NumLineasFormasDePago = 0
+            PagosEnEfectivo = 0
+            OtrosPagos = 0
 
             nodosPagos = nodo.SelectNodes("Payments/Payment")
             For Each nodoPago In nodosPagos
@@ -296,9 +296,9 @@ Partial Public Class XmlA3con
                 If (FormasDePago(IndiceMedioPago).Type = "Efectivo") Then
 
                     ImporteEnMetalico += ImporteLineaPago
-                    NumLineasFormasDePagoNoCero += 1
+                    PagosEnEfectivo += 1
                 Else
-                    NumLineasFormasDePago += 1
+                    OtrosPagos += 1
                 End If
 
 
@@ -325,10 +325,10 @@ Partial Public Class XmlA3con
 
             ' Un cobro que no es en efectivo quita la marca; sólo cobros en efectivo la ponen.
             ' Sin cobros queda en False.
-            If NumLineasFormasDePago > 0 Then
+            If OtrosPagos > 0 Then
                 EnMetalico = False
             Else
-                If NumLineasFormasDePagoNoCero > 0 Then
+                If PagosEnEfectivo > 0 Then
                     EnMetalico = True
 
                 End If
