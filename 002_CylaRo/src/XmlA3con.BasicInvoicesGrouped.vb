@@ -11,7 +11,7 @@ Partial Public Class XmlA3con
     ''' </summary>
     Public Function XML_BasicInvoicesGrouped(Fichero As String, ByRef NumeroAsientoInicial As Integer, Local As Integer) As Boolean
 
-        Dim ImporteAgrupadoDeClientes As Double
+        Dim SumaBasesImponibles As Double
         Dim ObjCliente As Clientes
         Dim PaymentMethod(NumeroDeFormasDePago - 1) As Declaraciones.PaymentMethod
         Dim CuentasDeIvaArray(NumeroDeTiposDeIva - 1) As Declaraciones.Tax
@@ -211,7 +211,7 @@ SaltarIVAs:
                 Next
 
 
-                ImporteAgrupadoDeClientes += BaseAmount
+                SumaBasesImponibles += BaseAmount
                 ObjCliente.Id = 0
                 ObjCliente.Tax = 0
                 ObjCliente.SumGrossAmount += TotalAmount

@@ -17,18 +17,18 @@ Partial Public Class XmlA3con
         Dim ElPos(NumeroDeTpvs - 1, NumeroDeTiposDeIva - 1) As Pos
         Dim PrimeraFacturaLeida As Boolean
         'Siguiendo convenio con internet se renombran las variables. De esta manera la comprensión del código es mucho mas evidente
-        Dim TipoDeDocumento As String = "", Fecha, FechaFormateada As String, CuentaBase As String, NumeroAsiento As Integer
+        Dim TipoDeDocumento As String = "", Fecha, FechaFormateada As String, CuentaContable As String, NumeroAsiento As Integer
         Dim Invoices, Payments, Taxes As System.Xml.XmlNodeList
         Dim reference, Invoice, Payment, Customer, Totals, Tax As XmlNode
-        Dim Serie, SerieFactura, Uid As String, Puntoventa2 As XmlNode, IdLocalDocumento As Integer, Posicion As Integer
+        Dim Serie, SerieFactura, Uid As String, NodoLocal As XmlNode, IdLocalDocumento As Integer, Posicion As Integer
         Dim IdFormaPago, LineaPago, IdPos, FilaTpv, NumeroDeIva, ContadorEfectivo, ContadorOtrosPagos As Integer
         Dim i, j, k As Integer, l As Double
-        Dim ImporteFormadepago As Double, ImporteTotalVentas As Double
+        Dim ImporteFormadepago As Double, SumaBasesImponibles As Double
         Dim FactorIva, TasaIva As Double
         Dim ImporteLinea As Decimal, Base As Decimal, Cuota As Decimal
         Dim NumeroDeLineas As Integer, ImporteTotal, BaseTotal, IvaTotal As Decimal
         Dim ContadorLinea As Integer, Numerofactura As Integer
-        Dim LineaFacturaDe As String, NumeroDeCuenta As Double, ContadorFormasDePago As Integer
+        Dim FechaContableCorta As String, Prefijo As Double, ContadorFormasDePago As Integer
         Dim LineaAsiento As Apuntes, ContadorApunte As Integer
         Dim NumeroFacturaInicial As String, NumeroIva As Integer, IdLocal As Integer, ID_Empresa As String = ""
         Dim xmlBase As XmlDocument = New XmlDocument()
@@ -65,9 +65,9 @@ Partial Public Class XmlA3con
                 ' BusinessDay is parsed with CDate, which follows the current culture. The
                 ' entry date is stored as yyyyMMdd, and a dd-MM-yy form is also kept.
                 FechaFormateada = CDate(Fecha).ToString("yyyyMMdd")
-                LineaFacturaDe = CDate(Fecha).ToString("dd-MM-yy")
-                Puntoventa2 = Invoice.SelectSingleNode("Workplace")
-                IdLocalDocumento = Puntoventa2.Attributes.GetNamedItem("Id").Value
+                FechaContableCorta = CDate(Fecha).ToString("dd-MM-yy")
+                NodoLocal = Invoice.SelectSingleNode("Workplace")
+                IdLocalDocumento = NodoLocal.Attributes.GetNamedItem("Id").Value
                 IdLocal = ConfiguracionLocales(Local).IdLocal
                 ID_Empresa = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
 
@@ -149,16 +149,16 @@ Partial Public Class XmlA3con
                                 ' "ABC" o "5720043" se cambian por una cuenta hecha con el
                                 ' prefijo de clientes, los dígitos del plan y el Id del cliente.
                                 If (Val(Cliente.AccountCode) = 0 Or Not Cliente.AccountCode.StartsWith("43")) Then
-                                    NumeroDeCuenta = Val(ConfiguracionLocales(Local).PrefijoCuentaClientes)
-                                    Dim AccountLength As Integer = NumeroDeCuenta.ToString().Length
-                                    CuentaBase = GeneraCuentaContable(ConfiguracionLocales(Local).IdLocal, ConfiguracionLocales(Local).PrefijoCuentaClientes, ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, Cliente.Id)
-                                    Cliente.AccountCode = CuentaBase
+                                    Prefijo = Val(ConfiguracionLocales(Local).PrefijoCuentaClientes)
+                                    Dim LongitudPrefijo As Integer = Prefijo.ToString().Length
+                                    CuentaContable = GeneraCuentaContable(ConfiguracionLocales(Local).IdLocal, ConfiguracionLocales(Local).PrefijoCuentaClientes, ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, Cliente.Id)
+                                    Cliente.AccountCode = CuentaContable
                                 End If
                             Else
-                                NumeroDeCuenta = Val(ConfiguracionLocales(Local).PrefijoCuentaClientes)
-                                Dim AccountLength As Integer = NumeroDeCuenta.ToString().Length
-                                CuentaBase = GeneraCuentaContable(ConfiguracionLocales(Local).IdLocal, ConfiguracionLocales(Local).PrefijoCuentaClientes, ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, Cliente.Id)
-                                Cliente.AccountCode = CuentaBase
+                                Prefijo = Val(ConfiguracionLocales(Local).PrefijoCuentaClientes)
+                                Dim LongitudPrefijo As Integer = Prefijo.ToString().Length
+                                CuentaContable = GeneraCuentaContable(ConfiguracionLocales(Local).IdLocal, ConfiguracionLocales(Local).PrefijoCuentaClientes, ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, Cliente.Id)
+                                Cliente.AccountCode = CuentaContable
 
                             End If
                         End If
@@ -283,7 +283,7 @@ NoHayPagos:
                     Next
                     ' This accumulates the net base of every processed refund across the whole
                     ' file.
-                    ImporteTotalVentas += BaseTotal
+                    SumaBasesImponibles += BaseTotal
                     With Cliente
                         ' Cliente is created fresh for each refund, so the sums here equal
                         ' this invoice's totals. Id is cleared only after the account code has

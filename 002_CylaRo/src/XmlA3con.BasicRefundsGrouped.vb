@@ -72,22 +72,22 @@ Partial Public Class XmlA3con
 
         Dim serie As String
         Dim BodyNode As XmlNode
-        Dim FacturaTotal As Double
+        Dim SumaBasesImponibles As Double
 
         Dim VentasTotales As Double
 
 
         Dim numeroinicial As String
-        Dim serieFinal As String
+        Dim UltimaFactura As String
         Dim NumeroFinal As String
 
         Dim accountTercero As Declaraciones.Clientes
 
         ' "9999999" marks that no refund has matched yet, and the check after the loop depends on
         ' it. When an Integer is compared with these strings, VB compares them as numbers.
-        ' serieFinal holds the highest matched invoice number.
+        ' UltimaFactura holds the highest matched invoice number.
         numeroinicial = "9999999"
-        serieFinal = "0"
+        UltimaFactura = "0"
 
         Dim EmpresaContable As String = ""
 
@@ -136,7 +136,7 @@ Partial Public Class XmlA3con
 
                 serie = SerieFactura
                 If NumeroDeFactura < numeroinicial Then numeroinicial = NumeroDeFactura
-                If NumeroDeFactura > serieFinal Then serieFinal = NumeroDeFactura
+                If NumeroDeFactura > UltimaFactura Then UltimaFactura = NumeroDeFactura
 
 
 
@@ -202,16 +202,16 @@ Partial Public Class XmlA3con
                 VatNodes = n.SelectNodes("Totals/Taxes/Tax")
                 For Each VatNode In VatNodes
                     If IsNothing(VatNode) Then Continue For
-                    Dim txtTotalIvaTotales As Decimal = VatNode.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ",")
-                    Dim txtTipoDeIva As Double = VatNode.Attributes.GetNamedItem("VatRate").Value.Replace(".", ",")
-                    Dim txtTotalIvaBase As Decimal = VatNode.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")
-                    Dim txtTotalIvaImporteTotal As Decimal = VatNode.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
+                    Dim ImporteBruto As Decimal = VatNode.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ",")
+                    Dim FactorIva As Double = VatNode.Attributes.GetNamedItem("VatRate").Value.Replace(".", ",")
+                    Dim BaseIva As Decimal = VatNode.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")
+                    Dim CuotaIva As Decimal = VatNode.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
                     ' The file gives the rate as a fraction and the configuration gives it as a
                     ' percentage, e.g. 0.21 becomes 21.
-                    Dim txtTipoDeIva2 As Double = txtTipoDeIva * 100
+                    Dim PorcentajeIva As Double = FactorIva * 100
                     Dim Indice As Integer = -1
                     For i As Integer = 0 To ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
-                        If CtasIvaTmp(i).Type = txtTipoDeIva2 Then
+                        If CtasIvaTmp(i).Type = PorcentajeIva Then
                             Indice = i
                             Exit For
                         End If
@@ -221,13 +221,13 @@ Partial Public Class XmlA3con
                         LineaLog("La tabla de Ivas no se corresponde con la definida en el enlace")
                         Indice = 1
                     End If
-                    IvasPorTpv(FilaTpv, Indice).BaseImponible += txtTotalIvaBase
-                    IvasPorTpv(FilaTpv, Indice).TotalImporte += txtTotalIvaTotales
-                    IvasPorTpv(FilaTpv, Indice).CuotaDeIva += txtTotalIvaImporteTotal
+                    IvasPorTpv(FilaTpv, Indice).BaseImponible += BaseIva
+                    IvasPorTpv(FilaTpv, Indice).TotalImporte += ImporteBruto
+                    IvasPorTpv(FilaTpv, Indice).CuotaDeIva += CuotaIva
                 Next
 
 
-                FacturaTotal += SumaBase
+                SumaBasesImponibles += SumaBase
 
                 ' Totals are summed across all matched refunds. The gross sum becomes the single
                 ' customer line.
@@ -240,7 +240,7 @@ Partial Public Class XmlA3con
         Next
 
         ' Example: series S with invoices 120 to 135 gives "S: 120-135".
-        documento = serie & ": " & numeroinicial & "-" & serieFinal
+        documento = serie & ": " & numeroinicial & "-" & UltimaFactura
 
         If numeroinicial = "9999999" Then Return False
 
@@ -266,7 +266,7 @@ Partial Public Class XmlA3con
             End If
         Next
         Dim apunte As New Apuntes
-        Dim LineaDePago As Integer
+        Dim LineaIva As Integer
 
         ' The customer line is number 1, and every later line increments this counter.
         NumeroDeApunte = 1
@@ -297,8 +297,8 @@ Partial Public Class XmlA3con
         apunte.Serie = serie
         apunte.ContrapartidaDeIva = ""
         apunte.DesdeNumero = numeroinicial
-        apunte.HastaNumero = serieFinal
-        apunte.Documento = numeroinicial & "-" & serieFinal
+        apunte.HastaNumero = UltimaFactura
+        apunte.Documento = numeroinicial & "-" & UltimaFactura
         apunte.Proyecto = ""
 
         apunte.AccountCode = ""
@@ -317,7 +317,7 @@ Partial Public Class XmlA3con
             If IvasPorTpv(d, 0).name <> "" Then
                 For e = 0 To ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
                     If IvasPorTpv(d, e).BaseImponible <> 0 Then
-                        LineaDePago += 1
+                        LineaIva += 1
                         apunte = New Apuntes
                         NumeroDeApunte += 1
                         apunte.Local = Local
@@ -332,7 +332,7 @@ Partial Public Class XmlA3con
                         apunte.Cuenta = ConfiguracionLocales(Local).Series(2).Prefix & IvasPorTpv(d, e).Suffix
                         apunte.TituloCuenta = "Abonos " & IvasPorTpv(d, e).name
                         apunte.Concepto = "Abonos " & documento
-                        apunte.LineaIva = LineaDePago
+                        apunte.LineaIva = LineaIva
                         apunte.NumeroLineasIva = NumerodeApuntesDeIva
                         ' Base and VAT are negated the same way as the customer line.
                         apunte.BaseImponible = IvasPorTpv(d, e).BaseImponible * -1
@@ -341,7 +341,7 @@ Partial Public Class XmlA3con
                         apunte.Serie = serie
                         apunte.ContrapartidaDeIva = ConfiguracionLocales(Local).CuentaClientes
                         apunte.DesdeNumero = numeroinicial
-                        apunte.HastaNumero = serieFinal
+                        apunte.HastaNumero = UltimaFactura
                         apunte.Proyecto = ""
                         apunte.AccountCode = IvasPorTpv(d, e).CuentaDeIvaVentas
                         apunte.FiscalName = "Contados " & ConfiguracionLocales(Local).NombreDelLocal
@@ -359,11 +359,11 @@ Partial Public Class XmlA3con
         Next
         ' Each used payment method writes two lines sharing one Lineapago. One credits the
         ' method's account and the other debits the customer account.
-        Dim numerodepagossubtotales As Integer = 0
+        Dim LineaPago As Integer = 0
         For i = 0 To ConfiguracionLocales(Local).CountPaymentMethod
             If FormasDePagoTmp(i).Name <> "" And FormasDePagoTmp(i).SumAmount <> 0 And FormasDePagoTmp(i).Account <> "" Then
                 apunte = New Apuntes
-                numerodepagossubtotales += 1
+                LineaPago += 1
                 NumeroDeApunte += 1
 
                 With apunte
@@ -378,7 +378,7 @@ Partial Public Class XmlA3con
                     .Cuenta = FormasDePagoTmp(i).Account
                     .TituloCuenta = FormasDePagoTmp(i).Name
                     .Concepto = "Dev. " & documento
-                    .Lineapago = numerodepagossubtotales
+                    .Lineapago = LineaPago
                     .NumeroLineasPago = numerodepagos
                     .ImporteDebe = 0
                     .ImporteHaber = -FormasDePagoTmp(i).SumAmount
@@ -388,7 +388,7 @@ Partial Public Class XmlA3con
                     .Serie = serie
                     .ContrapartidaDeIva = ""
                     .DesdeNumero = numeroinicial
-                    .HastaNumero = serieFinal
+                    .HastaNumero = UltimaFactura
                     .Proyecto = ""
                     .AccountCode = ConfiguracionLocales(Local).CuentaClientes
                     .FiscalName = ""
@@ -417,7 +417,7 @@ Partial Public Class XmlA3con
                 apunte.Cuenta = ConfiguracionLocales(Local).CuentaClientes
                 apunte.TituloCuenta = "Contados " & ConfiguracionLocales(Local).NombreDelLocal
                 apunte.Concepto = "Dev. " & FormasDePagoTmp(i).Name & documento
-                apunte.Lineapago = numerodepagossubtotales
+                apunte.Lineapago = LineaPago
                 apunte.NumeroLineasPago = numerodepagos
                 apunte.ImporteDebe = -FormasDePagoTmp(i).SumAmount
                 apunte.ImporteHaber = 0
@@ -427,7 +427,7 @@ Partial Public Class XmlA3con
                 apunte.Serie = serie
                 apunte.ContrapartidaDeIva = ""
                 apunte.DesdeNumero = numeroinicial
-                apunte.HastaNumero = serieFinal
+                apunte.HastaNumero = UltimaFactura
                 apunte.Proyecto = ""
                 apunte.AccountCode = ""
                 apunte.FiscalName = ""

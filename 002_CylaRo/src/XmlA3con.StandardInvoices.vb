@@ -23,7 +23,7 @@ Partial Public Class XmlA3con
         Dim xn As XmlNode
         Dim pago As XmlNode
         Dim impuesto As XmlNode
-        Dim ClientesSuma, Cli As Double
+        Dim SumaBasesImponibles, Cli As Double
 
         xmlDoc.Load(Fichero)
         ' Every Invoice under Invoices is read, whatever its type. Filtering happens per node
@@ -154,7 +154,7 @@ Partial Public Class XmlA3con
 
                 Dim TotalBruto, TotalNeto, TotalIva As Decimal
                 Dim ImporteBruto, BaseIva, CuotaIva As Decimal
-                Dim PorcentajeIva As Double
+                Dim FactorIva As Double
                 Dim xnTotales As XmlNode = xn2.SelectSingleNode("Totals")
                 ' The point is swapped for a comma before CDec, which parses with the current
                 ' culture. This assumes a comma decimal separator, so "12.50" becomes "12,50" and
@@ -242,18 +242,18 @@ Partial Public Class XmlA3con
                     If Not IsNothing(impuesto) Then
 
                         ImporteBruto = CDec(impuesto.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ","))
-                        PorcentajeIva = CDbl(impuesto.Attributes.GetNamedItem("VatRate").Value.Replace(".", ","))
+                        FactorIva = CDbl(impuesto.Attributes.GetNamedItem("VatRate").Value.Replace(".", ","))
                         BaseIva = CDec(impuesto.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ","))
                         CuotaIva = CDec(impuesto.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ","))
 
 
                         ' VatRate arrives as a fraction and configured types are whole
                         ' percentages, so 0.21 becomes 21 before the lookup.
-                        Dim ivaCalculado As Double = PorcentajeIva * 100
+                        Dim PorcentajeIva As Double = FactorIva * 100
 
                         Dim taxIndex As Integer = -1
                         For k As Integer = 0 To ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
-                            If taxesA3(k).Type = ivaCalculado Then
+                            If taxesA3(k).Type = PorcentajeIva Then
                                 taxIndex = k
                                 Exit For
                             End If
@@ -272,7 +272,7 @@ Partial Public Class XmlA3con
 
                     End If
                 Next
-                ClientesSuma += TotalNeto
+                SumaBasesImponibles += TotalNeto
 
                 cliente.Id = 0
                 cliente.Tax = 0
@@ -349,7 +349,7 @@ Partial Public Class XmlA3con
                 Asientos.Add(Apunte)
 
 
-                Dim nomove As Integer = 0
+                Dim LineaIva As Integer = 0
                 'Ventas Iva
                 For k As Integer = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
                     ' Terminals with no name are skipped even if they hold amounts.
@@ -357,7 +357,7 @@ Partial Public Class XmlA3con
                         For J As Integer = 0 To ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
 
                             If PosPorLocal(k, J).BaseImponible <> 0 Then
-                                nomove += 1
+                                LineaIva += 1
                                 Apunte = New Apuntes
                                 NumeroLinea += 1
                                 With Apunte
@@ -378,7 +378,7 @@ Partial Public Class XmlA3con
                                     ' separately in BaseImponible with the rate, and
                                     ' ContrapartidaDeIva points at the store's customer account.
                                     .ImporteHaber = PosPorLocal(k, J).CuotaDeIva
-                                    .LineaIva = nomove
+                                    .LineaIva = LineaIva
                                     .NumeroLineasIva = lineas
                                     .BaseImponible = PosPorLocal(k, J).BaseImponible
                                     .TipoDeIva = PosPorLocal(k, J).TipoDeIva
@@ -408,11 +408,11 @@ Partial Public Class XmlA3con
                 ' Each payment method with a name, a nonzero total and an account gives two lines
                 ' for the same amount. The method account is debited and the customer is credited,
                 ' so collections offset the customer charge.
-                Dim NoMove1 As Integer = 0
+                Dim LineaPago As Integer = 0
                 For k As Integer = 0 To ConfiguracionLocales(Local).CountPaymentMethod
                     If paymentMethodsA3(k).Name <> "" And paymentMethodsA3(k).SumAmount <> 0 And paymentMethodsA3(k).Account <> "" Then
 
-                        NoMove1 += 1
+                        LineaPago += 1
                         Dim Apunte1 As New Apuntes
                         NumeroLinea += 1
                         With Apunte1
@@ -432,7 +432,7 @@ Partial Public Class XmlA3con
                             .Concepto = "Cobro N/Fact. nº: " & SerieFacturaLimpia & "/" & CStr(NumeroFactura)
                             .ImporteDebe = paymentMethodsA3(k).SumAmount
                             .ImporteHaber = 0
-                            .Lineapago = NoMove1
+                            .Lineapago = LineaPago
                             .NumeroLineasPago = lineaspago
                             .BaseImponible = 0
                             .TipoDeIva = ""
@@ -481,7 +481,7 @@ Partial Public Class XmlA3con
 
                             .TituloCuenta = cliente.FiscalName
                             .Concepto = "Cobro N/Fact. nº: " & SerieFacturaLimpia & "/" & CStr(NumeroFactura)
-                            .Lineapago = NoMove1
+                            .Lineapago = LineaPago
                             .NumeroLineasPago = lineaspago
                             .ImporteDebe = 0
                             .ImporteHaber = paymentMethodsA3(k).SumAmount

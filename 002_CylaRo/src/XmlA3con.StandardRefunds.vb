@@ -82,12 +82,12 @@ Partial Public Class XmlA3con
 
         Dim Registro1 As String
         Dim Importe2 As Double
-        Dim NumeroLineasPagoCaja As Integer
+        Dim NumeroLineasPago As Integer
         Dim LineaPago As Integer
-        Dim NumeroLineasIvaCuentasClientes As Integer
+        Dim NumeroLineasIva As Integer
         Dim Linea As Integer
         Dim NumeroAsiento As Integer
-        Dim CuentaDeCarro As String
+        Dim CuentaContable As String
         Dim SumaBasesImponibles As Double
 
 
@@ -212,10 +212,10 @@ Partial Public Class XmlA3con
 
                             ComparaL = Registro1.Length
 
-                            CuentaDeCarro = GeneraCuentaContable(ConfiguracionLocales(Local).IdLocal, ConfiguracionLocales(Local).PrefijoCuentaClientes,
+                            CuentaContable = GeneraCuentaContable(ConfiguracionLocales(Local).IdLocal, ConfiguracionLocales(Local).PrefijoCuentaClientes,
                                                                  ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, cliente.Id)
 
-                            cliente.AccountCode = CuentaDeCarro
+                            cliente.AccountCode = CuentaContable
 
                         End If
                     Else
@@ -227,11 +227,11 @@ Partial Public Class XmlA3con
 
                         ComparaL = Registro1.Length
 
-                        CuentaDeCarro = GeneraCuentaContable(ConfiguracionLocales(Local).IdLocal, ConfiguracionLocales(Local).PrefijoCuentaClientes,
+                        CuentaContable = GeneraCuentaContable(ConfiguracionLocales(Local).IdLocal, ConfiguracionLocales(Local).PrefijoCuentaClientes,
                                                              ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, cliente.Id)
 
 
-                        cliente.AccountCode = CuentaDeCarro
+                        cliente.AccountCode = CuentaContable
 
                     End If
 
@@ -398,22 +398,22 @@ Partial Public Class XmlA3con
 
             ' Each VAT line carries its position and this total. For example, nonzero bases at 21
             ' and 10 give a total of 2, so the lines are 1 of 2 and 2 of 2.
-            NumeroLineasIvaCuentasClientes = 0
+            NumeroLineasIva = 0
             For i = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
                 For j = 0 To ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
                     If Not Pos(i, j).BaseImponible = 0 Then
-                        NumeroLineasIvaCuentasClientes += 1
+                        NumeroLineasIva += 1
                     End If
                 Next
             Next
 
             'Conatdor de MedioDePagos
-            NumeroLineasPagoCaja = 0
+            NumeroLineasPago = 0
             ' Cuenta las formas de pago con nombre, cuenta e importe, las que llevan líneas de
             ' cobro abajo. Es el total de "n de total" en cada línea de cobro.
             For j = 0 To ConfiguracionLocales(Local).CountPaymentMethod
                 If FormasDePago(j).Name <> "" And Not FormasDePago(j).SumAmount = 0 And FormasDePago(j).Account <> "" Then
-                    NumeroLineasPagoCaja += 1
+                    NumeroLineasPago += 1
                 End If
             Next
 
@@ -515,7 +515,7 @@ Partial Public Class XmlA3con
                             Asiento.ImporteHaber = 0
 
                             Asiento.LineaIva = LineaCuota
-                            Asiento.NumeroLineasIva = NumeroLineasIvaCuentasClientes
+                            Asiento.NumeroLineasIva = NumeroLineasIva
 
                             Asiento.BaseImponible = -Pos(i, j).BaseImponible
 
@@ -598,7 +598,7 @@ Partial Public Class XmlA3con
                         .ImporteHaber = -FormasDePago(j).SumAmount
 
                         .Lineapago = LineaPago       ' Apuntes de forma de pago
-                        .NumeroLineasPago = NumeroLineasPagoCaja 'Numero de lineas de pago
+                        .NumeroLineasPago = NumeroLineasPago 'Numero de lineas de pago
 
 
                         .BaseImponible = 0
@@ -665,7 +665,7 @@ Partial Public Class XmlA3con
 
                         ' Both lines of a pair share the same LineaPago number.
                         .Lineapago = LineaPago
-                        .NumeroLineasPago = NumeroLineasPagoCaja
+                        .NumeroLineasPago = NumeroLineasPago
 
                         .ImporteDebe = -FormasDePago(j).SumAmount
                         .ImporteHaber = 0
