@@ -338,7 +338,7 @@ SaltarIVAs:
                     .FechaContable = FechaDeVentasTickets
                     ' The sales account is the prefix of the outlet's first series followed by the
                     ' slot's suffix.
-                    .Cuenta = ConfiguracionLocales(Local).Series(0).Prefix & Pos_VO(Cont_VO).Suffix
+                    .Cuenta = ConfiguracionLocales(Local).Series(TipoDoc.BasicInvoice).Prefix & Pos_VO(Cont_VO).Suffix
                     .TituloCuenta = "Ventas " & Tpv(0, Cont_VO).Name
                     .Concepto = "Vtas." & Concepto_VO
                     .ImporteDebe = 0
@@ -441,7 +441,7 @@ SaltarIVAs:
                         .NumeroDeAsiento = NumeroDeAsiento
                         .NumeroDeApunte = NumeroDeApunte_VO
                         .FechaContable = FechaDeVentasTickets
-                        .Cuenta = ConfiguracionLocales(Local).Series(0).Prefix & Pos_VO(Indice_VO_Pasivo).Suffix
+                        .Cuenta = ConfiguracionLocales(Local).Series(TipoDoc.BasicInvoice).Prefix & Pos_VO(Indice_VO_Pasivo).Suffix
                         .TituloCuenta = "Ventas " & Tpv(0, Indice_VO_Pasivo).Name
                         .Concepto = "Vtas." & Concepto_VO
                         .ImporteDebe = 0

@@ -329,7 +329,7 @@ Partial Public Class XmlA3con
                         apunte.FechaContable = fechacontable
                         ' The sales account is the prefix of Series(2) followed by the till's
                         ' suffix, so Series must have at least three entries.
-                        apunte.Cuenta = ConfiguracionLocales(Local).Series(2).Prefix & IvasPorTpv(d, e).Suffix
+                        apunte.Cuenta = ConfiguracionLocales(Local).Series(TipoDoc.BasicRefund).Prefix & IvasPorTpv(d, e).Suffix
                         apunte.TituloCuenta = "Abonos " & IvasPorTpv(d, e).name
                         apunte.Concepto = "Abonos " & documento
                         apunte.LineaIva = LineaIva

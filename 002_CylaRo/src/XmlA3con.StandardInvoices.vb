@@ -175,7 +175,7 @@ Partial Public Class XmlA3con
                     If Not pago Is Nothing Then
 
                         Dim paymentMethodId As Integer = CInt(pago.Attributes.GetNamedItem("MethodId").Value)
-                        Dim paymentAmount As Double = CStr(pago.Attributes.GetNamedItem("Amount").Value.Replace(".", ","))
+                        Dim paymentAmount As Double = pago.Attributes.GetNamedItem("Amount").Value.Replace(".", ",")
                         Dim paymentIndex As Integer = -1
                         For k As Integer = 0 To ConfiguracionLocales(Local).CountPaymentMethod
                             If paymentMethodsA3(k).Id = paymentMethodId Then
@@ -370,7 +370,7 @@ Partial Public Class XmlA3con
                                     .FechaContable = FechaCorta
                                     ' The sales account is the prefix of configured series 1
                                     ' followed by the terminal suffix.
-                                    .Cuenta = ConfiguracionLocales(Local).Series(1).Prefix & PosPorLocal(k, J).Suffix
+                                    .Cuenta = ConfiguracionLocales(Local).Series(TipoDoc.StandardInvoice).Prefix & PosPorLocal(k, J).Suffix
                                     .TituloCuenta = "Ventas " & PosPorLocal(k, J).Name
                                     .Concepto = "N/Fact. nº: " & SerieFacturaLimpia & "/" & CStr(NumeroFactura)
                                     .ImporteDebe = 0

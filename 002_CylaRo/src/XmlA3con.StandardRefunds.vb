@@ -503,7 +503,7 @@ Partial Public Class XmlA3con
 
                             ' Series must have at least four entries. The account is the prefix of
                             ' entry 3 followed by the terminal suffix.
-                            Asiento.Cuenta = ConfiguracionLocales(Local).Series(3).Prefix + Pos(i, j).Suffix
+                            Asiento.Cuenta = ConfiguracionLocales(Local).Series(TipoDoc.StandardRefund).Prefix + Pos(i, j).Suffix
                             Asiento.TituloCuenta = "Ventas " + Pos(i, j).Name
 
                             Asiento.Concepto = "N/Abo.nº: " & SerieActual & "/" & Numero
