@@ -11,7 +11,7 @@ Partial Public Class XmlA3con
     ''' </summary>
     Public Function XML_BasicInvoicesGrouped(Fichero As String, ByRef NumeroAsientoInicial As Integer, Local As Integer) As Boolean
 
-        Dim ImporteAgrupadoDeClientes As Double
+        Dim SumaBasesImponibles As Double
         Dim ObjCliente As Clientes
         Dim PaymentMethod(NumeroDeFormasDePago - 1) As Declaraciones.PaymentMethod
         Dim CuentasDeIvaArray(NumeroDeTiposDeIva - 1) As Declaraciones.Tax
@@ -61,7 +61,7 @@ Partial Public Class XmlA3con
         Dim Importe As Double
         Dim IndiceFormaPago As Integer
         Dim CodigoEmpresa As String = ""
-        Dim NumeroDeFacturaTotales As Integer
+        Dim NumeroDeAsiento As Integer
         Dim SerieFacturaTotales As String = ""
         Dim NumeroDeFactura As Integer
         Dim FechaDeVentasTickets As String = ""
@@ -85,9 +85,9 @@ Partial Public Class XmlA3con
         End If
 
         ' Entry numbering starts at the caller's value and is advanced once per entry written.
-        NumeroDeFacturaTotales = NumeroAsientoInicial
+        NumeroDeAsiento = NumeroAsientoInicial
         ' El efectivo y su marca son de todas las facturas del resumen.
-        ImporteEnMEtalico = 0.0
+        ImporteEnMetalico = 0.0
         EnMetalico = False
         Dim ContadorCobrosEnMetalico As Integer = 0
         Dim ContadorCobrosNOMetalico As Integer = 0
@@ -107,12 +107,12 @@ Partial Public Class XmlA3con
             ' day of the last invoice read.
             FechaDeVentasTickets = CDate(fecha).ToString("yyyyMMdd")
             Dim DayFormated As String = CDate(fecha).ToString("dd-MM-yy")
-            Dim TargetPosIdToCheck As Integer = CInt(FacturaNode.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value)
-            Dim LocalIdToCheck As Integer = ConfiguracionLocales(Local).IdLocal
+            Dim IdLocalDocumento As Integer = CInt(FacturaNode.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value)
+            Dim IdLocal As Integer = ConfiguracionLocales(Local).IdLocal
             CodigoEmpresa = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
             ' Only simple invoices whose Workplace Id equals this outlet's IdLocal are
             ' accumulated. All others only update the date and company code.
-            If TipoDeDocumento = "BasicInvoice" And LocalIdToCheck = TargetPosIdToCheck Then
+            If TipoDeDocumento = "BasicInvoice" And IdLocal = IdLocalDocumento Then
                 Serie = SerieFacturaTotales
                 If NumeroDeFactura < PrimeraFactura Then
                     PrimeraFactura = NumeroDeFactura
@@ -154,7 +154,7 @@ Partial Public Class XmlA3con
                     End If
                     PaymentMethod(IndiceFormaPago).SumAmount += Importe
                     If PaymentMethod(IndiceFormaPago).Type = "Efectivo" Then
-                        ImporteEnMEtalico += Importe
+                        ImporteEnMetalico += Importe
                         ContadorCobrosEnMetalico += 1
                     Else
                         ContadorCobrosNOMetalico += 1
@@ -211,7 +211,7 @@ SaltarIVAs:
                 Next
 
 
-                ImporteAgrupadoDeClientes += BaseAmount
+                SumaBasesImponibles += BaseAmount
                 ObjCliente.Id = 0
                 ObjCliente.Tax = 0
                 ObjCliente.SumGrossAmount += TotalAmount
@@ -282,7 +282,7 @@ SaltarIVAs:
         Apunte_VO.EmpresaContable = CodigoEmpresa
         Apunte_VO.TipoDeApunte = Apuntes.TiposDeApunte.Cliente
         Apunte_VO.TipoDeOperacion = Apuntes.TiposDeOperacion.ResumenDeTickets
-        Apunte_VO.NumeroDeAsiento = NumeroDeFacturaTotales
+        Apunte_VO.NumeroDeAsiento = NumeroDeAsiento
         Apunte_VO.NumeroDeApunte = NumeroDeApunte_VO
         Apunte_VO.FechaContable = FechaDeVentasTickets
         Apunte_VO.Cuenta = ConfiguracionLocales(Local).CuentaClientes
@@ -310,7 +310,7 @@ SaltarIVAs:
         Apunte_VO.Region = ""
         Apunte_VO.ZipCode = ""
         Apunte_VO.CobroEnMetalico = EnMetalico
-        Apunte_VO.importeEnMetalico = ImporteEnMEtalico
+        Apunte_VO.importeEnMetalico = ImporteEnMetalico
 
         Asientos.Add(Apunte_VO)
         Apunte_VO = Nothing
@@ -333,12 +333,12 @@ SaltarIVAs:
                     .EmpresaContable = CodigoEmpresa
                     .TipoDeApunte = Apuntes.TiposDeApunte.IvaVentas
                     .TipoDeOperacion = Apuntes.TiposDeOperacion.ResumenDeTickets
-                    .NumeroDeAsiento = NumeroDeFacturaTotales
+                    .NumeroDeAsiento = NumeroDeAsiento
                     .NumeroDeApunte = NumeroDeApunte_VO
                     .FechaContable = FechaDeVentasTickets
                     ' The sales account is the prefix of the outlet's first series followed by the
                     ' slot's suffix.
-                    .Cuenta = ConfiguracionLocales(Local).Series(0).Prefix & Pos_VO(Cont_VO).Suffix
+                    .Cuenta = ConfiguracionLocales(Local).Series(TipoDoc.BasicInvoice).Prefix & Pos_VO(Cont_VO).Suffix
                     .TituloCuenta = "Ventas " & Tpv(0, Cont_VO).Name
                     .Concepto = "Vtas." & Concepto_VO
                     .ImporteDebe = 0
@@ -367,7 +367,7 @@ SaltarIVAs:
                     .Region = ""
                     .ZipCode = ""
                     .CobroEnMetalico = EnMetalico
-                    .importeEnMetalico = ImporteEnMEtalico
+                    .importeEnMetalico = ImporteEnMetalico
                 End With
 
                 Asientos.Add(Apunte_VO_Pasivo)
@@ -382,7 +382,7 @@ SaltarIVAs:
 
             ' The fourth to sixth rates go into a separate entry with its own customer debit. Line
             ' numbering restarts at 1.
-            NumeroDeFacturaTotales += 1
+            NumeroDeAsiento += 1
 
             '->Insert de la cuenta de clientes nueva
             NumeroDeApunte_VO = 1
@@ -393,7 +393,7 @@ SaltarIVAs:
             Apunte_VO.EmpresaContable = CodigoEmpresa
             Apunte_VO.TipoDeApunte = Apuntes.TiposDeApunte.Cliente
             Apunte_VO.TipoDeOperacion = Apuntes.TiposDeOperacion.ResumenDeTickets
-            Apunte_VO.NumeroDeAsiento = NumeroDeFacturaTotales
+            Apunte_VO.NumeroDeAsiento = NumeroDeAsiento
             Apunte_VO.NumeroDeApunte = NumeroDeApunte_VO
             Apunte_VO.FechaContable = FechaDeVentasTickets
             Apunte_VO.Cuenta = ConfiguracionLocales(Local).CuentaClientes
@@ -418,7 +418,7 @@ SaltarIVAs:
             Apunte_VO.Region = ""
             Apunte_VO.ZipCode = ""
             Apunte_VO.CobroEnMetalico = EnMetalico
-            Apunte_VO.importeEnMetalico = ImporteEnMEtalico
+            Apunte_VO.importeEnMetalico = ImporteEnMetalico
 
             Asientos.Add(Apunte_VO)
             Apunte_VO = Nothing
@@ -438,10 +438,10 @@ SaltarIVAs:
                         .EmpresaContable = CodigoEmpresa
                         .TipoDeApunte = Apuntes.TiposDeApunte.IvaVentas
                         .TipoDeOperacion = Apuntes.TiposDeOperacion.ResumenDeTickets
-                        .NumeroDeAsiento = NumeroDeFacturaTotales
+                        .NumeroDeAsiento = NumeroDeAsiento
                         .NumeroDeApunte = NumeroDeApunte_VO
                         .FechaContable = FechaDeVentasTickets
-                        .Cuenta = ConfiguracionLocales(Local).Series(0).Prefix & Pos_VO(Indice_VO_Pasivo).Suffix
+                        .Cuenta = ConfiguracionLocales(Local).Series(TipoDoc.BasicInvoice).Prefix & Pos_VO(Indice_VO_Pasivo).Suffix
                         .TituloCuenta = "Ventas " & Tpv(0, Indice_VO_Pasivo).Name
                         .Concepto = "Vtas." & Concepto_VO
                         .ImporteDebe = 0
@@ -465,7 +465,7 @@ SaltarIVAs:
                         .Region = ""
                         .ZipCode = ""
                         .CobroEnMetalico = EnMetalico
-                        .importeEnMetalico = ImporteEnMEtalico
+                        .importeEnMetalico = ImporteEnMetalico
                     End With
 
                     Asientos.Add(Apunte_VO_Pasivo_Nuevo)
@@ -475,7 +475,7 @@ SaltarIVAs:
             Next
             ' This moves past the second entry so that the collections get their own number. With
             ' three rates or fewer, the collections share the first entry's number.
-            NumeroDeFacturaTotales += 1
+            NumeroDeAsiento += 1
         End If
 
         Dim NumeroPagos As Integer = 0
@@ -494,7 +494,7 @@ SaltarIVAs:
                     .EmpresaContable = CodigoEmpresa
                     .TipoDeApunte = Apuntes.TiposDeApunte.Cobro
                     .TipoDeOperacion = Apuntes.TiposDeOperacion.ResumenDeTickets
-                    .NumeroDeAsiento = NumeroDeFacturaTotales
+                    .NumeroDeAsiento = NumeroDeAsiento
                     .NumeroDeApunte = NumeroDeApunte_VO
                     .FechaContable = FechaDeVentasTickets
                     .Cuenta = PaymentMethod(pago).Account
@@ -539,7 +539,7 @@ SaltarIVAs:
                     .EmpresaContable = CodigoEmpresa
                     .TipoDeApunte = Apuntes.TiposDeApunte.ClienteCobro
                     .TipoDeOperacion = Apuntes.TiposDeOperacion.ResumenDeTickets
-                    .NumeroDeAsiento = NumeroDeFacturaTotales
+                    .NumeroDeAsiento = NumeroDeAsiento
                     .NumeroDeApunte = NumeroDeApunte_VO
                     .FechaContable = FechaDeVentasTickets
                     .Cuenta = ConfiguracionLocales(Local).CuentaClientes
@@ -565,7 +565,7 @@ SaltarIVAs:
                     .Region = ""
                     .ZipCode = ""
                     .CobroEnMetalico = EnMetalico
-                    .importeEnMetalico = ImporteEnMEtalico
+                    .importeEnMetalico = ImporteEnMetalico
                 End With
 
                 Asientos.Add(Apunte_VO)
@@ -576,8 +576,8 @@ SaltarIVAs:
 
         ' For example, starting at 50 with three rates or fewer, entry 50 is used and 51 is
         ' returned. With more rates, 50, 51 and 52 are used and 53 is returned.
-        NumeroDeFacturaTotales = NumeroDeFacturaTotales + 1
-        NumeroAsientoInicial = NumeroDeFacturaTotales
+        NumeroDeAsiento = NumeroDeAsiento + 1
+        NumeroAsientoInicial = NumeroDeAsiento
 
 
         Return True

@@ -15,22 +15,22 @@ Partial Public Class XmlA3con
         ' Rows are tills and columns are tax rates, following the order of the store
         ' configuration.
         Dim ElPos(NumeroDeTpvs - 1, NumeroDeTiposDeIva - 1) As Pos
-        Dim SalirPorError As Boolean
+        Dim PrimeraFacturaLeida As Boolean
         'Siguiendo convenio con internet se renombran las variables. De esta manera la comprensión del código es mucho mas evidente
-        Dim TipoDeDocumento As String = "", Fecha, FechaFormateada As String, CuentaBase As String, NumeroAsiento As Integer
+        Dim TipoDeDocumento As String = "", Fecha, FechaFormateada As String, CuentaContable As String, NumeroAsiento As Integer
         Dim Invoices, Payments, Taxes As System.Xml.XmlNodeList
         Dim reference, Invoice, Payment, Customer, Totals, Tax As XmlNode
-        Dim Serie, SerieFactura, Uid As String, Puntoventa2 As XmlNode, Puntoventa3 As Integer, Posicion As Integer
-        Dim NumeroDeMedioPago, IdPos, NumeroDePos, NumeroDeIva, ContadorEfectivo, ContadorOtrosPagos As Integer
+        Dim Serie, SerieFactura, Uid As String, NodoLocal As XmlNode, IdLocalDocumento As Integer, Posicion As Integer
+        Dim IdFormaPago, LineaPago, IdPos, FilaTpv, NumeroDeIva, ContadorEfectivo, ContadorOtrosPagos As Integer
         Dim i, j, k As Integer, l As Double
-        Dim ImporteFormadepago As Double, ImporteTotalVentas As Double
+        Dim ImporteFormadepago As Double, SumaBasesImponibles As Double
         Dim FactorIva, TasaIva As Double
         Dim ImporteLinea As Decimal, Base As Decimal, Cuota As Decimal
         Dim NumeroDeLineas As Integer, ImporteTotal, BaseTotal, IvaTotal As Decimal
         Dim ContadorLinea As Integer, Numerofactura As Integer
-        Dim LineaFacturaDe As String, NumeroDeCuenta As Double, ContadorFormasDePago As Integer
+        Dim FechaContableCorta As String, Prefijo As Double, ContadorFormasDePago As Integer
         Dim LineaAsiento As Apuntes, ContadorApunte As Integer
-        Dim NumeroFacturaInicial As String, NumeroIva As Integer, ID_Local As Integer, ID_Empresa As String = ""
+        Dim NumeroFacturaInicial As String, NumeroIva As Integer, IdLocal As Integer, ID_Empresa As String = ""
         Dim xmlBase As XmlDocument = New XmlDocument()
         xmlBase.Load(Fichero)
         Invoices = xmlBase.SelectNodes("//Invoices/Invoice") 'Lista de facturas
@@ -41,7 +41,7 @@ Partial Public Class XmlA3con
         Else
 
             'Inicio de valores
-            SalirPorError = False
+            PrimeraFacturaLeida = False
 
             ContadorApunte = 1
             NumeroAsiento = NumeroAsientoInicial
@@ -55,20 +55,20 @@ Partial Public Class XmlA3con
                     TipoDeDocumento = ObtenerTipoDeDocumento(Serie)
                 End Try
                 Numerofactura = Invoice.Attributes.GetNamedItem("Number").Value
-                ' SalirPorError acts here as a first-invoice flag, so NumeroFacturaInicial
+                ' PrimeraFacturaLeida is the first-invoice flag, so NumeroFacturaInicial
                 ' keeps the number of the first invoice in the file.
-                If Not SalirPorError Then
-                    SalirPorError = True
+                If Not PrimeraFacturaLeida Then
+                    PrimeraFacturaLeida = True
                     NumeroFacturaInicial = Numerofactura
                 End If
                 Fecha = Invoice.Attributes.GetNamedItem("BusinessDay").Value
                 ' BusinessDay is parsed with CDate, which follows the current culture. The
                 ' entry date is stored as yyyyMMdd, and a dd-MM-yy form is also kept.
                 FechaFormateada = CDate(Fecha).ToString("yyyyMMdd")
-                LineaFacturaDe = CDate(Fecha).ToString("dd-MM-yy")
-                Puntoventa2 = Invoice.SelectSingleNode("Workplace")
-                Puntoventa3 = Puntoventa2.Attributes.GetNamedItem("Id").Value
-                ID_Local = ConfiguracionLocales(Local).IdLocal
+                FechaContableCorta = CDate(Fecha).ToString("dd-MM-yy")
+                NodoLocal = Invoice.SelectSingleNode("Workplace")
+                IdLocalDocumento = NodoLocal.Attributes.GetNamedItem("Id").Value
+                IdLocal = ConfiguracionLocales(Local).IdLocal
                 ID_Empresa = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
 
 
@@ -103,7 +103,7 @@ Partial Public Class XmlA3con
                 ' Only BasicRefund documents whose Workplace Id equals this store's IdLocal
                 ' produce entries. Other invoices are read but leave no lines and do not
                 ' advance the entry number.
-                If TipoDeDocumento = "BasicRefund" And ID_Local = Puntoventa3 Then
+                If TipoDeDocumento = "BasicRefund" And IdLocal = IdLocalDocumento Then
 
                     'Inicio de cuatro variables necesarias para recuperar datos de las facturas rectificativas
                     Uid = ""
@@ -149,16 +149,16 @@ Partial Public Class XmlA3con
                                 ' "ABC" o "5720043" se cambian por una cuenta hecha con el
                                 ' prefijo de clientes, los dígitos del plan y el Id del cliente.
                                 If (Val(Cliente.AccountCode) = 0 Or Not Cliente.AccountCode.StartsWith("43")) Then
-                                    NumeroDeCuenta = Val(ConfiguracionLocales(Local).PrefijoCuentaClientes)
-                                    Dim AccountLength As Integer = NumeroDeCuenta.ToString().Length
-                                    CuentaBase = GeneraCuentaContable(ConfiguracionLocales(Local).IdLocal, ConfiguracionLocales(Local).PrefijoCuentaClientes, ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, Cliente.Id)
-                                    Cliente.AccountCode = CuentaBase
+                                    Prefijo = Val(ConfiguracionLocales(Local).PrefijoCuentaClientes)
+                                    Dim LongitudPrefijo As Integer = Prefijo.ToString().Length
+                                    CuentaContable = GeneraCuentaContable(ConfiguracionLocales(Local).IdLocal, ConfiguracionLocales(Local).PrefijoCuentaClientes, ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, Cliente.Id)
+                                    Cliente.AccountCode = CuentaContable
                                 End If
                             Else
-                                NumeroDeCuenta = Val(ConfiguracionLocales(Local).PrefijoCuentaClientes)
-                                Dim AccountLength As Integer = NumeroDeCuenta.ToString().Length
-                                CuentaBase = GeneraCuentaContable(ConfiguracionLocales(Local).IdLocal, ConfiguracionLocales(Local).PrefijoCuentaClientes, ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, Cliente.Id)
-                                Cliente.AccountCode = CuentaBase
+                                Prefijo = Val(ConfiguracionLocales(Local).PrefijoCuentaClientes)
+                                Dim LongitudPrefijo As Integer = Prefijo.ToString().Length
+                                CuentaContable = GeneraCuentaContable(ConfiguracionLocales(Local).IdLocal, ConfiguracionLocales(Local).PrefijoCuentaClientes, ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, Cliente.Id)
+                                Cliente.AccountCode = CuentaContable
 
                             End If
                         End If
@@ -183,21 +183,21 @@ Partial Public Class XmlA3con
 
                     'Carga de los totales de Pagos
 
-                    ImporteEnMEtalico = 0
+                    ImporteEnMetalico = 0
                     EnMetalico = False
-                    NumeroDePos = 0
+                    FilaTpv = 0
 
                     ContadorEfectivo = 0
                     ContadorOtrosPagos = 0
                     Payments = Invoice.SelectNodes("Payments/Payment")
                     For Each Payment In Payments
                         If Payment Is Nothing Then GoTo NoHayPagos
-                        NumeroDeMedioPago = Payment.Attributes.GetNamedItem("MethodId").Value
+                        IdFormaPago = Payment.Attributes.GetNamedItem("MethodId").Value
                         ImporteFormadepago = Payment.Attributes.GetNamedItem("Amount").Value.Replace(".", ",")
                         'Que no existan ponemos 1
                         Posicion = -1
                         For i = 0 To ConfiguracionLocales(Local).CountPaymentMethod
-                            If MedioPago(i).Id = NumeroDeMedioPago Then
+                            If MedioPago(i).Id = IdFormaPago Then
                                 Posicion = i
                                 Exit For
                             End If
@@ -213,24 +213,24 @@ Partial Public Class XmlA3con
                         ' The cash test is an exact match on the type name "Efectivo". The
                         ' same test drives CobroEnMetalico on the payment lines.
                         If MedioPago(Posicion).Type = "Efectivo" Then
-                            ImporteEnMEtalico += ImporteFormadepago
+                            ImporteEnMetalico += ImporteFormadepago
                             ContadorEfectivo = ContadorEfectivo + 1
                         Else
                             ContadorOtrosPagos = ContadorOtrosPagos + 1
                         End If
                         IdPos = Payment.Attributes.GetNamedItem("PosId").Value
-                        NumeroDePos = -1
+                        FilaTpv = -1
 
                         For j = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
                             If ConfiguracionLocales(Local).Tpvs(j).Id = IdPos Then
-                                NumeroDePos = j
+                                FilaTpv = j
                                 Exit For
                             End If
                         Next
                         ' An unknown PosId is logged and falls back to till index 1.
-                        If NumeroDePos = -1 Then
+                        If FilaTpv = -1 Then
                             LineaLog("La tabla de Puntos de venta no se corresponde con la definida en el enlace")
-                            NumeroDePos = 1
+                            FilaTpv = 1
                         End If
 
                     Next
@@ -274,16 +274,16 @@ NoHayPagos:
                                 NumeroDeIva = 1
                             End If
                             ' Todos los impuestos del abono van al TPV del último cobro leído
-                            ' arriba. Sin cobros, NumeroDePos se queda en 0.
-                            ElPos(NumeroDePos, NumeroDeIva).BaseImponible += Base
-                            ElPos(NumeroDePos, NumeroDeIva).TotalImporte += ImporteLinea
-                            ElPos(NumeroDePos, NumeroDeIva).CuotaDeIva += Cuota
+                            ' arriba. Sin cobros, FilaTpv se queda en 0.
+                            ElPos(FilaTpv, NumeroDeIva).BaseImponible += Base
+                            ElPos(FilaTpv, NumeroDeIva).TotalImporte += ImporteLinea
+                            ElPos(FilaTpv, NumeroDeIva).CuotaDeIva += Cuota
                         End If
 
                     Next
                     ' This accumulates the net base of every processed refund across the whole
                     ' file.
-                    ImporteTotalVentas += BaseTotal
+                    SumaBasesImponibles += BaseTotal
                     With Cliente
                         ' Cliente is created fresh for each refund, so the sums here equal
                         ' this invoice's totals. Id is cleared only after the account code has
@@ -347,7 +347,7 @@ NoHayPagos:
                     LineaAsiento.Region = Cliente.Region
                     LineaAsiento.ZipCode = Cliente.ZipCode
                     LineaAsiento.CobroEnMetalico = EnMetalico
-                    LineaAsiento.importeEnMetalico = ImporteEnMEtalico
+                    LineaAsiento.importeEnMetalico = ImporteEnMetalico
                     Asientos.Add(LineaAsiento)
 
 
@@ -398,7 +398,7 @@ NoHayPagos:
                                     LineaAsiento.Region = ""
                                     LineaAsiento.ZipCode = ""
                                     LineaAsiento.CobroEnMetalico = EnMetalico
-                                    LineaAsiento.importeEnMetalico = ImporteEnMEtalico
+                                    LineaAsiento.importeEnMetalico = ImporteEnMetalico
 
                                     Asientos.Add(LineaAsiento)
                                 End If
@@ -410,13 +410,13 @@ NoHayPagos:
 
                     '-------------Modificacion para dar de alta los movimientos- deudas y cobros-------------'
 
-                    NumeroDeMedioPago = 0
+                    LineaPago = 0
                     For k = 0 To ConfiguracionLocales(Local).CountPaymentMethod
 
                         ' A payment method produces lines only when it has a name, a non-zero
                         ' total and an account.
                         If MedioPago(k).Name <> "" And MedioPago(k).SumAmount <> 0 And MedioPago(k).Account <> "" Then
-                            NumeroDeMedioPago = NumeroDeMedioPago + 1
+                            LineaPago = LineaPago + 1
                             LineaAsiento = New Apuntes
                             ContadorApunte = ContadorApunte + 1
                             ' Each payment method yields a pair of lines. This one credits the
@@ -435,7 +435,7 @@ NoHayPagos:
                                 .Concepto = "Dev.N/Abo.nº: " & SerieFactura & "/" & Numerofactura
                                 .ImporteDebe = 0
                                 .ImporteHaber = -MedioPago(k).SumAmount
-                                .Lineapago = NumeroDeMedioPago
+                                .Lineapago = LineaPago
                                 .NumeroLineasPago = ContadorFormasDePago
                                 .BaseImponible = 0
                                 .TipoDeIva = ""
@@ -473,7 +473,7 @@ NoHayPagos:
                             LineaAsiento.Cuenta = Cliente.AccountCode
                             LineaAsiento.TituloCuenta = Cliente.FiscalName
                             LineaAsiento.Concepto = "Dev.N/Abo.nº: " & SerieFactura & "/" & Numerofactura
-                            LineaAsiento.Lineapago = NumeroDeMedioPago
+                            LineaAsiento.Lineapago = LineaPago
                             LineaAsiento.NumeroLineasPago = ContadorFormasDePago
                             LineaAsiento.ImporteDebe = -MedioPago(k).SumAmount
                             LineaAsiento.ImporteHaber = 0
@@ -493,7 +493,7 @@ NoHayPagos:
                             LineaAsiento.Region = ""
                             LineaAsiento.ZipCode = ""
                             LineaAsiento.CobroEnMetalico = EnMetalico
-                            LineaAsiento.importeEnMetalico = ImporteEnMEtalico
+                            LineaAsiento.importeEnMetalico = ImporteEnMetalico
 
                             Asientos.Add(LineaAsiento)
                         End If

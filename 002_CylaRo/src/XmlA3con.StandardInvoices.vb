@@ -23,7 +23,7 @@ Partial Public Class XmlA3con
         Dim xn As XmlNode
         Dim pago As XmlNode
         Dim impuesto As XmlNode
-        Dim ClientesSuma, Cli As Double
+        Dim SumaBasesImponibles, Cli As Double
 
         xmlDoc.Load(Fichero)
         ' Every Invoice under Invoices is read, whatever its type. Filtering happens per node
@@ -37,8 +37,8 @@ Partial Public Class XmlA3con
         Dim posIndex As Integer
         Dim SerieFactura As String
         Dim NumeroFactura As Integer
-        Dim Haymas1Local As Boolean = False
-        Dim LiquidacionHead As String
+        Dim PrimeraFacturaLeida As Boolean = False
+        Dim NumeroFacturaInicial, CuentaContable As String
         Dim FechaCorta As String
         Dim FechaLarga As String
         Dim MultiTax As Boolean = False
@@ -58,11 +58,11 @@ Partial Public Class XmlA3con
             End Try
 
             NumeroFactura = xn2.Attributes.GetNamedItem("Number").Value
-            ' Set only from the first invoice read. It is overwritten whenever a customer account
-            ' is generated.
-            If Not Haymas1Local Then
-                Haymas1Local = True
-                LiquidacionHead = CStr(NumeroFactura)
+            ' Set only from the first invoice read. The customer account generated below goes
+            ' to CuentaContable.
+            If Not PrimeraFacturaLeida Then
+                PrimeraFacturaLeida = True
+                NumeroFacturaInicial = CStr(NumeroFactura)
             End If
 
             ' CDate parses BusinessDay with the current culture. The entry date uses yyyyMMdd, and
@@ -70,9 +70,9 @@ Partial Public Class XmlA3con
             FechaCorta = CDate(xn2.Attributes.GetNamedItem("BusinessDay").Value).ToString("yyyyMMdd")
             FechaLarga = CDate(xn2.Attributes.GetNamedItem("BusinessDay").Value).ToString("dd-MM-yy")
 
-            Dim intDemasiado As Integer = xn2.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value
+            Dim IdLocalDocumento As Integer = xn2.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value
 
-            Dim LocalLimpio As Integer = CInt(ConfiguracionLocales(Local).IdLocal)
+            Dim IdLocal As Integer = CInt(ConfiguracionLocales(Local).IdLocal)
             IdEmpresa = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
 
             ' The per-terminal, per-rate grid is rebuilt for every invoice. Each invoice's VAT
@@ -106,7 +106,7 @@ Partial Public Class XmlA3con
 
             ' Only standard invoices whose Workplace Id equals the configured store Id are posted.
             ' Any other document is skipped and does not use up an entry number.
-            If TipoDeDocumento = "StandardInvoice" And ((LocalLimpio = (intDemasiado))) Then
+            If TipoDeDocumento = "StandardInvoice" And ((IdLocal = (IdLocalDocumento))) Then
 
                 Dim SerieFacturaLimpia As String = SerieFactura
 
@@ -139,14 +139,14 @@ Partial Public Class XmlA3con
                         If Val(cliente.AccountCode) = 0 Or (Not cliente.AccountCode.StartsWith("43")) Then
                             Dim Lon As Double = Val(ConfiguracionLocales(Local).PrefijoCuentaClientes)
                             Dim LonDespuesaDeCalculo As Integer = Lon.ToString.Length
-                            LiquidacionHead = GeneraCuentaContable(CInt(ConfiguracionLocales(Local).IdLocal), ConfiguracionLocales(Local).PrefijoCuentaClientes, ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, cliente.Id)
-                            cliente.AccountCode = LiquidacionHead
+                            CuentaContable = GeneraCuentaContable(CInt(ConfiguracionLocales(Local).IdLocal), ConfiguracionLocales(Local).PrefijoCuentaClientes, ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, cliente.Id)
+                            cliente.AccountCode = CuentaContable
                         End If
                     Else
                         Dim Lon As Double = Val(ConfiguracionLocales(Local).PrefijoCuentaClientes)
                         Dim LonDespuesaDeCalculo As Integer = Lon.ToString.Length
-                        LiquidacionHead = GeneraCuentaContable(CInt(ConfiguracionLocales(Local).IdLocal), ConfiguracionLocales(Local).PrefijoCuentaClientes, ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, cliente.Id)
-                        cliente.AccountCode = LiquidacionHead
+                        CuentaContable = GeneraCuentaContable(CInt(ConfiguracionLocales(Local).IdLocal), ConfiguracionLocales(Local).PrefijoCuentaClientes, ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, cliente.Id)
+                        cliente.AccountCode = CuentaContable
                     End If
 
 
@@ -154,7 +154,7 @@ Partial Public Class XmlA3con
 
                 Dim TotalBruto, TotalNeto, TotalIva As Decimal
                 Dim ImporteBruto, BaseIva, CuotaIva As Decimal
-                Dim PorcentajeIva As Double
+                Dim FactorIva As Double
                 Dim xnTotales As XmlNode = xn2.SelectSingleNode("Totals")
                 ' The point is swapped for a comma before CDec, which parses with the current
                 ' culture. This assumes a comma decimal separator, so "12.50" becomes "12,50" and
@@ -165,17 +165,17 @@ Partial Public Class XmlA3con
 
                 ' This is a class field, so it must be reset here or cash would carry over from
                 ' the previous invoice.
-                ImporteEnMEtalico = 0
+                ImporteEnMetalico = 0
                 EnMetalico = False
                 posIndex = 0
-                Dim ContadorPaymentMethod As Integer = 0
-                Dim ContadorPaymentMethodTarjeta As Integer = 0
+                Dim PagosEnEfectivo As Integer = 0
+                Dim OtrosPagos As Integer = 0
                 xnLista = xn2.SelectNodes("Payments/Payment")
                 For Each pago In xnLista
                     If Not pago Is Nothing Then
 
                         Dim paymentMethodId As Integer = CInt(pago.Attributes.GetNamedItem("MethodId").Value)
-                        Dim paymentAmount As Double = CStr(pago.Attributes.GetNamedItem("Amount").Value.Replace(".", ","))
+                        Dim paymentAmount As Double = pago.Attributes.GetNamedItem("Amount").Value.Replace(".", ",")
                         Dim paymentIndex As Integer = -1
                         For k As Integer = 0 To ConfiguracionLocales(Local).CountPaymentMethod
                             If paymentMethodsA3(k).Id = paymentMethodId Then
@@ -192,10 +192,10 @@ Partial Public Class XmlA3con
                         paymentMethodsA3(paymentIndex).SumAmount += paymentAmount
 
                         If paymentMethodsA3(paymentIndex).Type = "Efectivo" Then
-                            ImporteEnMEtalico += paymentAmount
-                            ContadorPaymentMethod += 1
+                            ImporteEnMetalico += paymentAmount
+                            PagosEnEfectivo += 1
                         Else
-                            ContadorPaymentMethodTarjeta += 1
+                            OtrosPagos += 1
                         End If
 
                         'Recuperamos los datos del TPV
@@ -222,9 +222,9 @@ Partial Public Class XmlA3con
                 Next
                 ' Un cobro con tarjeta la marca como no efectivo y sólo cobros en efectivo la
                 ' marcan como efectivo. Sin cobros queda en False.
-                If ContadorPaymentMethodTarjeta > 0 Then
+                If OtrosPagos > 0 Then
                     EnMetalico = False
-                ElseIf ContadorPaymentMethod > 0 Then
+                ElseIf PagosEnEfectivo > 0 Then
                     EnMetalico = True
                 End If
 
@@ -242,18 +242,18 @@ Partial Public Class XmlA3con
                     If Not IsNothing(impuesto) Then
 
                         ImporteBruto = CDec(impuesto.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ","))
-                        PorcentajeIva = CDbl(impuesto.Attributes.GetNamedItem("VatRate").Value.Replace(".", ","))
+                        FactorIva = CDbl(impuesto.Attributes.GetNamedItem("VatRate").Value.Replace(".", ","))
                         BaseIva = CDec(impuesto.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ","))
                         CuotaIva = CDec(impuesto.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ","))
 
 
                         ' VatRate arrives as a fraction and configured types are whole
                         ' percentages, so 0.21 becomes 21 before the lookup.
-                        Dim ivaCalculado As Double = PorcentajeIva * 100
+                        Dim PorcentajeIva As Double = FactorIva * 100
 
                         Dim taxIndex As Integer = -1
                         For k As Integer = 0 To ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
-                            If taxesA3(k).Type = ivaCalculado Then
+                            If taxesA3(k).Type = PorcentajeIva Then
                                 taxIndex = k
                                 Exit For
                             End If
@@ -272,7 +272,7 @@ Partial Public Class XmlA3con
 
                     End If
                 Next
-                ClientesSuma += TotalNeto
+                SumaBasesImponibles += TotalNeto
 
                 cliente.Id = 0
                 cliente.Tax = 0
@@ -343,13 +343,13 @@ Partial Public Class XmlA3con
                     .Region = cliente.Region
                     .ZipCode = cliente.ZipCode
                     .CobroEnMetalico = EnMetalico
-                    .importeEnMetalico = ImporteEnMEtalico
+                    .importeEnMetalico = ImporteEnMetalico
 
                 End With
                 Asientos.Add(Apunte)
 
 
-                Dim nomove As Integer = 0
+                Dim LineaIva As Integer = 0
                 'Ventas Iva
                 For k As Integer = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
                     ' Terminals with no name are skipped even if they hold amounts.
@@ -357,7 +357,7 @@ Partial Public Class XmlA3con
                         For J As Integer = 0 To ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
 
                             If PosPorLocal(k, J).BaseImponible <> 0 Then
-                                nomove += 1
+                                LineaIva += 1
                                 Apunte = New Apuntes
                                 NumeroLinea += 1
                                 With Apunte
@@ -370,7 +370,7 @@ Partial Public Class XmlA3con
                                     .FechaContable = FechaCorta
                                     ' The sales account is the prefix of configured series 1
                                     ' followed by the terminal suffix.
-                                    .Cuenta = ConfiguracionLocales(Local).Series(1).Prefix & PosPorLocal(k, J).Suffix
+                                    .Cuenta = ConfiguracionLocales(Local).Series(TipoDoc.StandardInvoice).Prefix & PosPorLocal(k, J).Suffix
                                     .TituloCuenta = "Ventas " & PosPorLocal(k, J).Name
                                     .Concepto = "N/Fact. nº: " & SerieFacturaLimpia & "/" & CStr(NumeroFactura)
                                     .ImporteDebe = 0
@@ -378,7 +378,7 @@ Partial Public Class XmlA3con
                                     ' separately in BaseImponible with the rate, and
                                     ' ContrapartidaDeIva points at the store's customer account.
                                     .ImporteHaber = PosPorLocal(k, J).CuotaDeIva
-                                    .LineaIva = nomove
+                                    .LineaIva = LineaIva
                                     .NumeroLineasIva = lineas
                                     .BaseImponible = PosPorLocal(k, J).BaseImponible
                                     .TipoDeIva = PosPorLocal(k, J).TipoDeIva
@@ -396,7 +396,7 @@ Partial Public Class XmlA3con
                                     .Region = ""
                                     .ZipCode = ""
                                     .CobroEnMetalico = EnMetalico
-                                    .importeEnMetalico = ImporteEnMEtalico
+                                    .importeEnMetalico = ImporteEnMetalico
                                 End With
 
                                 Asientos.Add(Apunte)
@@ -408,11 +408,11 @@ Partial Public Class XmlA3con
                 ' Each payment method with a name, a nonzero total and an account gives two lines
                 ' for the same amount. The method account is debited and the customer is credited,
                 ' so collections offset the customer charge.
-                Dim NoMove1 As Integer = 0
+                Dim LineaPago As Integer = 0
                 For k As Integer = 0 To ConfiguracionLocales(Local).CountPaymentMethod
                     If paymentMethodsA3(k).Name <> "" And paymentMethodsA3(k).SumAmount <> 0 And paymentMethodsA3(k).Account <> "" Then
 
-                        NoMove1 += 1
+                        LineaPago += 1
                         Dim Apunte1 As New Apuntes
                         NumeroLinea += 1
                         With Apunte1
@@ -432,7 +432,7 @@ Partial Public Class XmlA3con
                             .Concepto = "Cobro N/Fact. nº: " & SerieFacturaLimpia & "/" & CStr(NumeroFactura)
                             .ImporteDebe = paymentMethodsA3(k).SumAmount
                             .ImporteHaber = 0
-                            .Lineapago = NoMove1
+                            .Lineapago = LineaPago
                             .NumeroLineasPago = lineaspago
                             .BaseImponible = 0
                             .TipoDeIva = ""
@@ -481,7 +481,7 @@ Partial Public Class XmlA3con
 
                             .TituloCuenta = cliente.FiscalName
                             .Concepto = "Cobro N/Fact. nº: " & SerieFacturaLimpia & "/" & CStr(NumeroFactura)
-                            .Lineapago = NoMove1
+                            .Lineapago = LineaPago
                             .NumeroLineasPago = lineaspago
                             .ImporteDebe = 0
                             .ImporteHaber = paymentMethodsA3(k).SumAmount
@@ -503,7 +503,7 @@ Partial Public Class XmlA3con
                             .ZipCode = cliente.ZipCode
 
                             .CobroEnMetalico = EnMetalico
-                            .importeEnMetalico = ImporteEnMEtalico
+                            .importeEnMetalico = ImporteEnMetalico
                         End With
                         Asientos.Add(Apunte2)
                     End If

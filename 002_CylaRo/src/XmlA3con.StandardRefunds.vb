@@ -14,7 +14,7 @@ Partial Public Class XmlA3con
                                  Local As Integer) As Boolean
 
 
-        Dim Tpv(NumeroDeFormasDePago - 1) As PaymentMethod
+        Dim FormasDePago(NumeroDeFormasDePago - 1) As PaymentMethod
         Dim Iva(NumeroDeTiposDeIva - 1) As Tax
 
         Dim Pos(NumeroDeTpvs - 1, NumeroDeTiposDeIva - 1) As Pos
@@ -38,7 +38,7 @@ Partial Public Class XmlA3con
 
         Dim SerieActual As String
         Dim Asiento As Apuntes
-        Dim Puesto As Integer
+        Dim IdLocalDocumento As Integer
         Dim TipoDocumento As String = ""
         Dim IdEmpresa As String = ""
         Dim cliente As Clientes
@@ -62,7 +62,7 @@ Partial Public Class XmlA3con
         Dim NetAmount As Decimal
         Dim VatAmount As Decimal
         Dim IndiceTipoIva As Integer
-        Dim NumLineasFormasDePago As Integer
+        Dim OtrosPagos As Integer
 
         Dim MultiplesIvas As Boolean
 
@@ -70,7 +70,7 @@ Partial Public Class XmlA3con
 
         Dim PosId As Integer
         Dim IndicePuesto As Integer
-        Dim NumLineasFormasDePagoNoCero As Integer
+        Dim PagosEnEfectivo As Integer
 
         Dim FechaDeRegistro As String
         Dim Documento As String
@@ -82,12 +82,12 @@ Partial Public Class XmlA3con
 
         Dim Registro1 As String
         Dim Importe2 As Double
-        Dim NumeroLineasPagoCaja As Integer
+        Dim NumeroLineasPago As Integer
         Dim LineaPago As Integer
-        Dim NumeroLineasIvaCuentasClientes As Integer
+        Dim NumeroLineasIva As Integer
         Dim Linea As Integer
         Dim NumeroAsiento As Integer
-        Dim CuentaDeCarro As String
+        Dim CuentaContable As String
         Dim SumaBasesImponibles As Double
 
 
@@ -122,7 +122,7 @@ Partial Public Class XmlA3con
 
             FechaDeRegistro = CDate(FechaEmision).ToString("dd-MM-yy")
 
-            Puesto = nodo.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value
+            IdLocalDocumento = nodo.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value
 
             IdLocal = ConfiguracionLocales(Local).IdLocal
 
@@ -137,9 +137,9 @@ Partial Public Class XmlA3con
             Array.Copy(ConfiguracionLocales(Local).CuentasDeIva, Iva, ConfiguracionLocales(Local).CuentasDeIva.Length)
 
 
-            ReDim Tpv(ConfiguracionLocales(Local).CountPaymentMethod)
+            ReDim FormasDePago(ConfiguracionLocales(Local).CountPaymentMethod)
 
-            Array.Copy(ConfiguracionLocales(Local).PaymentMethod, Tpv, ConfiguracionLocales(Local).PaymentMethod.Length)
+            Array.Copy(ConfiguracionLocales(Local).PaymentMethod, FormasDePago, ConfiguracionLocales(Local).PaymentMethod.Length)
 
 
             ' Pos is rebuilt for every invoice, so each cell holds only the current invoice's
@@ -161,7 +161,7 @@ Partial Public Class XmlA3con
 
             ' VB's And evaluates both sides. Only refunds whose Workplace Id equals the store's
             ' IdLocal are booked. All other invoices jump to Final, so they use no entry number.
-            If TipoDocumento = "StandardRefund" And IdLocal = Puesto Then
+            If TipoDocumento = "StandardRefund" And IdLocal = IdLocalDocumento Then
                 SerieActual = Serie
 
                 cliente = New Clientes()
@@ -212,10 +212,10 @@ Partial Public Class XmlA3con
 
                             ComparaL = Registro1.Length
 
-                            CuentaDeCarro = GeneraCuentaContable(ConfiguracionLocales(Local).IdLocal, ConfiguracionLocales(Local).PrefijoCuentaClientes,
+                            CuentaContable = GeneraCuentaContable(ConfiguracionLocales(Local).IdLocal, ConfiguracionLocales(Local).PrefijoCuentaClientes,
                                                                  ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, cliente.Id)
 
-                            cliente.AccountCode = CuentaDeCarro
+                            cliente.AccountCode = CuentaContable
 
                         End If
                     Else
@@ -227,11 +227,11 @@ Partial Public Class XmlA3con
 
                         ComparaL = Registro1.Length
 
-                        CuentaDeCarro = GeneraCuentaContable(ConfiguracionLocales(Local).IdLocal, ConfiguracionLocales(Local).PrefijoCuentaClientes,
+                        CuentaContable = GeneraCuentaContable(ConfiguracionLocales(Local).IdLocal, ConfiguracionLocales(Local).PrefijoCuentaClientes,
                                                              ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).DigitosPlanContable, cliente.Id)
 
 
-                        cliente.AccountCode = CuentaDeCarro
+                        cliente.AccountCode = CuentaContable
 
                     End If
 
@@ -254,11 +254,11 @@ Partial Public Class XmlA3con
             CuotaIvaTotal = nodoTotales.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
 
 
-            ImporteEnMEtalico = 0
+            ImporteEnMetalico = 0
             EnMetalico = False
             IndicePuesto = 0
-            NumLineasFormasDePagoNoCero = 0
-            NumLineasFormasDePago = 0
+            PagosEnEfectivo = 0
+            OtrosPagos = 0
 
             nodosPagos = nodo.SelectNodes("Payments/Payment")
             For Each nodoPago In nodosPagos
@@ -276,7 +276,7 @@ Partial Public Class XmlA3con
                 ' The loop runs to CountPaymentMethod inclusive, matching the extra slot left by
                 ' the ReDim above.
                 For k = 0 To ConfiguracionLocales(Local).CountPaymentMethod
-                    If Tpv(k).Id = IdFormaPago Then
+                    If FormasDePago(k).Id = IdFormaPago Then
                         IndiceMedioPago = k
                         Exit For
                     End If
@@ -289,16 +289,16 @@ Partial Public Class XmlA3con
                     IndiceMedioPago = 1
                 End If
 
-                Tpv(IndiceMedioPago).SumAmount += ImporteLineaPago
+                FormasDePago(IndiceMedioPago).SumAmount += ImporteLineaPago
 
                 'comprobamos el tipo de pago 
 
-                If (Tpv(IndiceMedioPago).Type = "Efectivo") Then
+                If (FormasDePago(IndiceMedioPago).Type = "Efectivo") Then
 
-                    ImporteEnMEtalico += ImporteLineaPago
-                    NumLineasFormasDePagoNoCero += 1
+                    ImporteEnMetalico += ImporteLineaPago
+                    PagosEnEfectivo += 1
                 Else
-                    NumLineasFormasDePago += 1
+                    OtrosPagos += 1
                 End If
 
 
@@ -325,10 +325,10 @@ Partial Public Class XmlA3con
 
             ' Un cobro que no es en efectivo quita la marca; sólo cobros en efectivo la ponen.
             ' Sin cobros queda en False.
-            If NumLineasFormasDePago > 0 Then
+            If OtrosPagos > 0 Then
                 EnMetalico = False
             Else
-                If NumLineasFormasDePagoNoCero > 0 Then
+                If PagosEnEfectivo > 0 Then
                     EnMetalico = True
 
                 End If
@@ -398,22 +398,22 @@ Partial Public Class XmlA3con
 
             ' Each VAT line carries its position and this total. For example, nonzero bases at 21
             ' and 10 give a total of 2, so the lines are 1 of 2 and 2 of 2.
-            NumeroLineasIvaCuentasClientes = 0
+            NumeroLineasIva = 0
             For i = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
                 For j = 0 To ConfiguracionLocales(Local).NumeroDeCuentasDeIva - 1
                     If Not Pos(i, j).BaseImponible = 0 Then
-                        NumeroLineasIvaCuentasClientes += 1
+                        NumeroLineasIva += 1
                     End If
                 Next
             Next
 
             'Conatdor de MedioDePagos
-            NumeroLineasPagoCaja = 0
+            NumeroLineasPago = 0
             ' Cuenta las formas de pago con nombre, cuenta e importe, las que llevan líneas de
             ' cobro abajo. Es el total de "n de total" en cada línea de cobro.
             For j = 0 To ConfiguracionLocales(Local).CountPaymentMethod
-                If Tpv(j).Name <> "" And Not Tpv(j).SumAmount = 0 And Tpv(j).Account <> "" Then
-                    NumeroLineasPagoCaja += 1
+                If FormasDePago(j).Name <> "" And Not FormasDePago(j).SumAmount = 0 And FormasDePago(j).Account <> "" Then
+                    NumeroLineasPago += 1
                 End If
             Next
 
@@ -468,7 +468,7 @@ Partial Public Class XmlA3con
             Asiento.ZipCode = cliente.ZipCode
 
             Asiento.CobroEnMetalico = EnMetalico
-            Asiento.importeEnMetalico = ImporteEnMEtalico
+            Asiento.importeEnMetalico = ImporteEnMetalico
 
 
             Asientos.Add(Asiento)
@@ -503,7 +503,7 @@ Partial Public Class XmlA3con
 
                             ' Series must have at least four entries. The account is the prefix of
                             ' entry 3 followed by the terminal suffix.
-                            Asiento.Cuenta = ConfiguracionLocales(Local).Series(3).Prefix + Pos(i, j).Suffix
+                            Asiento.Cuenta = ConfiguracionLocales(Local).Series(TipoDoc.StandardRefund).Prefix + Pos(i, j).Suffix
                             Asiento.TituloCuenta = "Ventas " + Pos(i, j).Name
 
                             Asiento.Concepto = "N/Abo.nº: " & SerieActual & "/" & Numero
@@ -515,7 +515,7 @@ Partial Public Class XmlA3con
                             Asiento.ImporteHaber = 0
 
                             Asiento.LineaIva = LineaCuota
-                            Asiento.NumeroLineasIva = NumeroLineasIvaCuentasClientes
+                            Asiento.NumeroLineasIva = NumeroLineasIva
 
                             Asiento.BaseImponible = -Pos(i, j).BaseImponible
 
@@ -543,7 +543,7 @@ Partial Public Class XmlA3con
                             Asiento.Region = ""
                             Asiento.ZipCode = ""
                             Asiento.CobroEnMetalico = EnMetalico
-                            Asiento.importeEnMetalico = ImporteEnMEtalico
+                            Asiento.importeEnMetalico = ImporteEnMetalico
 
                             Asientos.Add(Asiento)
 
@@ -562,7 +562,7 @@ Partial Public Class XmlA3con
 
                 ' Each qualifying method gives a pair: a credit on the method's account and an
                 ' equal debit on the customer account, so the pair nets to zero.
-                If Tpv(j).Name <> "" And Not Tpv(j).SumAmount = 0 And Tpv(j).Account <> "" Then
+                If FormasDePago(j).Name <> "" And Not FormasDePago(j).SumAmount = 0 And FormasDePago(j).Account <> "" Then
 
                     LineaPago += 1
                     Asiento = New Apuntes
@@ -589,16 +589,16 @@ Partial Public Class XmlA3con
                         .NumeroDeApunte = Linea
                         .FechaContable = FechaContable
 
-                        .Cuenta = Tpv(j).Account
-                        .TituloCuenta = Tpv(j).Name
+                        .Cuenta = FormasDePago(j).Account
+                        .TituloCuenta = FormasDePago(j).Name
 
                         .Concepto = "Dev.N/Abo.nº: " & SerieActual & "/" & Numero
 
                         .ImporteDebe = 0
-                        .ImporteHaber = -Tpv(j).SumAmount
+                        .ImporteHaber = -FormasDePago(j).SumAmount
 
                         .Lineapago = LineaPago       ' Apuntes de forma de pago
-                        .NumeroLineasPago = NumeroLineasPagoCaja 'Numero de lineas de pago
+                        .NumeroLineasPago = NumeroLineasPago 'Numero de lineas de pago
 
 
                         .BaseImponible = 0
@@ -626,7 +626,7 @@ Partial Public Class XmlA3con
 
                         ' The cash flag here belongs to this method. The matching customer line
                         ' below takes the invoice-level flag instead.
-                        If Tpv(j).Type = "Efectivo" Then
+                        If FormasDePago(j).Type = "Efectivo" Then
                             .CobroEnMetalico = True
 
                         Else
@@ -665,9 +665,9 @@ Partial Public Class XmlA3con
 
                         ' Both lines of a pair share the same LineaPago number.
                         .Lineapago = LineaPago
-                        .NumeroLineasPago = NumeroLineasPagoCaja
+                        .NumeroLineasPago = NumeroLineasPago
 
-                        .ImporteDebe = -Tpv(j).SumAmount
+                        .ImporteDebe = -FormasDePago(j).SumAmount
                         .ImporteHaber = 0
 
 
@@ -694,7 +694,7 @@ Partial Public Class XmlA3con
                         .ZipCode = ""
 
                         .CobroEnMetalico = EnMetalico
-                        .importeEnMetalico = ImporteEnMEtalico
+                        .importeEnMetalico = ImporteEnMetalico
 
 
                     End With
