@@ -273,7 +273,7 @@ Module Declaraciones
     Public ConfiguracionSeries(5) As Serie
     Public ConfiguracionFormasDePago(MaximoDeFormasDePago) As PaymentMethod
     Public ConfiguracionIvas(MaximoDeTiposDeIva) As Tax
-    Public ConfiguracionCompras As ConfiguracionCompra
+    Public ConfiguracionCompras As ConfiguracionAlmacen
     ''' <summary>
     ''' 100 entries, indices 0 to 99.
     ''' </summary>

@@ -113,28 +113,28 @@ Module Libreria
                             If ModeDebug = True Then Debug_log("Local " & i)
                             If ConfiguracionLocales(i).TicketsAgrupados = False Then
 
-                                Dim xml4 As New XmlGeneral
+                                Dim Tickets As New XmlGeneral
                                 ' NumeroAsientoInicial is passed ByRef to every builder, so
                                 ' whatever numbering they do carries across documents, venues and
                                 ' days in this order.
-                                xml4.XML_BasicInvoices(Fichero, NumeroAsientoInicial, i)
+                                Tickets.XML_BasicInvoices(Fichero, NumeroAsientoInicial, i)
 
-                                Dim xml44 As New XmlGeneral
-                                xml44.XML_BasicRefunds(Fichero, NumeroAsientoInicial, i)
+                                Dim AbonoTickets As New XmlGeneral
+                                AbonoTickets.XML_BasicRefunds(Fichero, NumeroAsientoInicial, i)
                             Else
 
-                                Dim xml4 As New XmlGeneral
-                                xml4.XML_BasicInvoicesGrouped(Fichero, NumeroAsientoInicial, i)
+                                Dim Tickets As New XmlGeneral
+                                Tickets.XML_BasicInvoicesGrouped(Fichero, NumeroAsientoInicial, i)
 
-                                Dim xml44 As New XmlGeneral
-                                xml44.XML_BasicRefundsGrouped(Fichero, NumeroAsientoInicial, i)
+                                Dim AbonoTickets As New XmlGeneral
+                                AbonoTickets.XML_BasicRefundsGrouped(Fichero, NumeroAsientoInicial, i)
                             End If
                             '2.SimplifiedInvoices with customer assigned
-                            Dim xml5 As New XmlGeneral
-                            xml5.XML_StandardInvoices(Fichero, NumeroAsientoInicial, i)
+                            Dim Facturas As New XmlGeneral
+                            Facturas.XML_StandardInvoices(Fichero, NumeroAsientoInicial, i)
 
-                            Dim xml55 As New XmlGeneral
-                            xml55.XML_StandardRefunds(Fichero, NumeroAsientoInicial, i)
+                            Dim Abonos As New XmlGeneral
+                            Abonos.XML_StandardRefunds(Fichero, NumeroAsientoInicial, i)
                         End If
 
                     End If
@@ -142,8 +142,8 @@ Module Libreria
 
                 'creamos las compras
                 If TraspasoCompras And GenerarCompras Then
-                    Dim xml6 As New XmlGeneral
-                    xml6.XML_PurchaseInvoice(Fichero, NumeroAsientoInicial)
+                    Dim Compras As New XmlGeneral
+                    Compras.XML_PurchaseInvoice(Fichero, NumeroAsientoInicial)
                 End If
 
             Else
@@ -156,34 +156,34 @@ Module Libreria
 
                             If ConfiguracionLocales(i).TicketsAgrupados = False Then
                                 '1.basicInvoices
-                                Dim xml7 As New XmlA3con
-                                xml7.XML_BasicInvoices(Fichero, NumeroAsientoInicial, i)
+                                Dim Tickets As New XmlA3con
+                                Tickets.XML_BasicInvoices(Fichero, NumeroAsientoInicial, i)
 
-                                Dim xml77 As New XmlA3con
-                                xml77.XML_BasicRefunds(Fichero, NumeroAsientoInicial, i)
+                                Dim AbonoTickets As New XmlA3con
+                                AbonoTickets.XML_BasicRefunds(Fichero, NumeroAsientoInicial, i)
                             Else
                                 '1.basicInvoices
-                                Dim xml7 As New XmlA3con
-                                xml7.XML_BasicInvoicesGrouped(Fichero, NumeroAsientoInicial, i)
-                                Dim xml77 As New XmlA3con
-                                xml77.XML_BasicRefundsGrouped(Fichero, NumeroAsientoInicial, i)
+                                Dim Tickets As New XmlA3con
+                                Tickets.XML_BasicInvoicesGrouped(Fichero, NumeroAsientoInicial, i)
+                                Dim AbonoTickets As New XmlA3con
+                                AbonoTickets.XML_BasicRefundsGrouped(Fichero, NumeroAsientoInicial, i)
                             End If
 
 
                             '2.SimplifiedInvoices with customer assigned
-                            Dim xml8 As New XmlA3con
-                            xml8.XML_StandardInvoices(Fichero, NumeroAsientoInicial, i)
+                            Dim Facturas As New XmlA3con
+                            Facturas.XML_StandardInvoices(Fichero, NumeroAsientoInicial, i)
 
-                            Dim xml88 As New XmlA3con
-                            xml88.XML_StandardRefunds(Fichero, NumeroAsientoInicial, i)
+                            Dim Abonos As New XmlA3con
+                            Abonos.XML_StandardRefunds(Fichero, NumeroAsientoInicial, i)
                         End If
 
                     End If
                 Next i
                 'creamos las compras
                 If TraspasoCompras And GenerarCompras Then
-                    Dim xml6 As New XmlA3con
-                    xml6.XML_PurchaseInvoice(Fichero, NumeroAsientoInicial)
+                    Dim Compras As New XmlA3con
+                    Compras.XML_PurchaseInvoice(Fichero, NumeroAsientoInicial)
                 End If
 
             End If

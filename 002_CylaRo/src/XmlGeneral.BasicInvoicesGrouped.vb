@@ -235,7 +235,7 @@ Partial Public Class XmlGeneral
 
                         Formapago = nodePayments.Attributes.GetNamedItem("MethodId").Value
                         ' The tip amount is read only when VersionAgora is 1.
-                        If MySettings.VersionAgora = 1 Then
+                        If MySettings.VersionAgora = VersionAgora.Restauracion Then
                             ImportePropina = nodePayments.Attributes.GetNamedItem("TipAmount").Value.Replace(".", ",")
                         End If
                         TotalPago = nodePayments.Attributes.GetNamedItem("Amount").Value.Replace(".", ",")
