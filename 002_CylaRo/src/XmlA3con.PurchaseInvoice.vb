@@ -48,7 +48,7 @@ Partial Public Class XmlA3con
         Dim LongitudPrefijo As Integer
         Dim Almacen As Integer
 
-        Dim reg As Declaraciones.Clientes
+        Dim Proveedor As Declaraciones.Clientes
         Dim Apunte As Apuntes
 
         Dim CodigoFormaDePago As Integer
@@ -141,17 +141,17 @@ Partial Public Class XmlA3con
                 Contabilizado = CBool(Registro.Attributes.GetNamedItem("Accounted").Value)
 
                 NodoProveedor = Registro.SelectSingleNode("Supplier")
-                reg.Id = NodoProveedor.Attributes.GetNamedItem("Id").Value
-                reg.FiscalName = NodoProveedor.Attributes.GetNamedItem("FiscalName").Value.ToUpper()
-                reg.Cif = NodoProveedor.Attributes.GetNamedItem("Cif").Value.ToUpper()
-                reg.Street = NodoProveedor.Attributes.GetNamedItem("Street").Value.ToUpper()
-                reg.City = NodoProveedor.Attributes.GetNamedItem("City").Value.ToUpper()
-                reg.Region = NodoProveedor.Attributes.GetNamedItem("Region").Value.ToUpper()
-                reg.ZipCode = NodoProveedor.Attributes.GetNamedItem("ZipCode").Value
-                reg.ApplySurcharge = CBool(NodoProveedor.Attributes.GetNamedItem("ApplySurcharge").Value)
-                reg.SumGrossAmount = CStr(0)
-                reg.SumNetAmount = CStr(0)
-                reg.SumVatAmount = CStr(0)
+                Proveedor.Id = NodoProveedor.Attributes.GetNamedItem("Id").Value
+                Proveedor.FiscalName = NodoProveedor.Attributes.GetNamedItem("FiscalName").Value.ToUpper()
+                Proveedor.Cif = NodoProveedor.Attributes.GetNamedItem("Cif").Value.ToUpper()
+                Proveedor.Street = NodoProveedor.Attributes.GetNamedItem("Street").Value.ToUpper()
+                Proveedor.City = NodoProveedor.Attributes.GetNamedItem("City").Value.ToUpper()
+                Proveedor.Region = NodoProveedor.Attributes.GetNamedItem("Region").Value.ToUpper()
+                Proveedor.ZipCode = NodoProveedor.Attributes.GetNamedItem("ZipCode").Value
+                Proveedor.ApplySurcharge = CBool(NodoProveedor.Attributes.GetNamedItem("ApplySurcharge").Value)
+                Proveedor.SumGrossAmount = CStr(0)
+                Proveedor.SumNetAmount = CStr(0)
+                Proveedor.SumVatAmount = CStr(0)
 
                 ' Only unposted invoices produce entries and use up an entry number.
                 If Not Contabilizado Then
@@ -167,15 +167,15 @@ Partial Public Class XmlA3con
 
                     ' Loads each warehouse's VAT accounts into IvasAlmacen with zeroed sums. The
                     ' per-warehouse purchase and VAT lines are built from these sums.
-                    For IndiceLocal As Integer = 0 To Declaraciones.ConfiguracionAlmacenes.Length - 1
-                        For IndiceCuenta As Integer = 0 To Declaraciones.ConfiguracionAlmacenes(IndiceLocal).NumeroDeCuentasDeIva - 1
-                            IvasAlmacen(IndiceLocal, IndiceCuenta).Id = Declaraciones.ConfiguracionAlmacenes(IndiceLocal).CuentasDeIva(IndiceCuenta).Id
-                            IvasAlmacen(IndiceLocal, IndiceCuenta).Name = Declaraciones.ConfiguracionAlmacenes(IndiceLocal).CuentasDeIva(IndiceCuenta).Name
-                            IvasAlmacen(IndiceLocal, IndiceCuenta).Type = Declaraciones.ConfiguracionAlmacenes(IndiceLocal).CuentasDeIva(IndiceCuenta).Type
-                            IvasAlmacen(IndiceLocal, IndiceCuenta).AccountForPurchase = Declaraciones.ConfiguracionAlmacenes(IndiceLocal).CuentasDeIva(IndiceCuenta).AccountForPurchase
-                            IvasAlmacen(IndiceLocal, IndiceCuenta).sumNetAmount = CStr(0)
-                            IvasAlmacen(IndiceLocal, IndiceCuenta).SumVatAmount = CStr(0)
-                            IvasAlmacen(IndiceLocal, IndiceCuenta).SumGrossAmount = CStr(0)
+                    For FilaAlmacen As Integer = 0 To Declaraciones.ConfiguracionAlmacenes.Length - 1
+                        For IndiceCuenta As Integer = 0 To Declaraciones.ConfiguracionAlmacenes(FilaAlmacen).NumeroDeCuentasDeIva - 1
+                            IvasAlmacen(FilaAlmacen, IndiceCuenta).Id = Declaraciones.ConfiguracionAlmacenes(FilaAlmacen).CuentasDeIva(IndiceCuenta).Id
+                            IvasAlmacen(FilaAlmacen, IndiceCuenta).Name = Declaraciones.ConfiguracionAlmacenes(FilaAlmacen).CuentasDeIva(IndiceCuenta).Name
+                            IvasAlmacen(FilaAlmacen, IndiceCuenta).Type = Declaraciones.ConfiguracionAlmacenes(FilaAlmacen).CuentasDeIva(IndiceCuenta).Type
+                            IvasAlmacen(FilaAlmacen, IndiceCuenta).AccountForPurchase = Declaraciones.ConfiguracionAlmacenes(FilaAlmacen).CuentasDeIva(IndiceCuenta).AccountForPurchase
+                            IvasAlmacen(FilaAlmacen, IndiceCuenta).sumNetAmount = CStr(0)
+                            IvasAlmacen(FilaAlmacen, IndiceCuenta).SumVatAmount = CStr(0)
+                            IvasAlmacen(FilaAlmacen, IndiceCuenta).SumGrossAmount = CStr(0)
                         Next
                     Next
 
@@ -206,7 +206,7 @@ Partial Public Class XmlA3con
                         If Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).ModoCuentaGenericaProveedores Then
                             CuentaProveedor = Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).CuentaGenericaProveedores
                         Else
-                            reg.AccountCode = ""
+                            Proveedor.AccountCode = ""
                             If Not IsNothing(NodoProveedor.Attributes.GetNamedItem("AccountCode")) Then
                                 CuentaProveedor = NodoProveedor.Attributes.GetNamedItem("AccountCode").Value
                             End If
@@ -221,18 +221,18 @@ Partial Public Class XmlA3con
                                     ' Regenerates the account from the warehouse id, the
                                     ' warehouse's supplier prefix, the chart-of-accounts digit
                                     ' count of that warehouse's company, and the supplier Id.
-                                    CuentaProveedor = Libreria.GeneraCuentaContable(CInt(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IdAlmacen), Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).PrefijoCuentaProveedores, Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IndiceEmpresa).DigitosPlanContable, reg.Id)
+                                    CuentaProveedor = Libreria.GeneraCuentaContable(CInt(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IdAlmacen), Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).PrefijoCuentaProveedores, Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IndiceEmpresa).DigitosPlanContable, Proveedor.Id)
                                 End If
                             Else
                                 ' With no AccountCode attribute, or an empty one, the account is
                                 ' always generated.
                                 PrefijoProveedores = Val(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).PrefijoCuentaProveedores)
                                 LongitudPrefijo = PrefijoProveedores.ToString().Length
-                                CuentaProveedor = Libreria.GeneraCuentaContable(CInt(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IdAlmacen), Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).PrefijoCuentaProveedores, Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IndiceEmpresa).DigitosPlanContable, reg.Id)
+                                CuentaProveedor = Libreria.GeneraCuentaContable(CInt(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IdAlmacen), Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).PrefijoCuentaProveedores, Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IndiceEmpresa).DigitosPlanContable, Proveedor.Id)
                             End If
                         End If
 
-                        reg.AccountCode = CuentaProveedor
+                        Proveedor.AccountCode = CuentaProveedor
 
                         Nodo = Albaran.SelectSingleNode("Totals")
                         ' The export uses "." as the decimal point. Replacing it with "," makes
@@ -408,11 +408,11 @@ Partial Public Class XmlA3con
                         NumeroLineasPago += 1
                     Next
 
-                    ' The invoice totals are kept as strings on reg. The gross amount comes back
+                    ' The invoice totals are kept as strings on Proveedor. The gross amount comes back
                     ' as totaldocumento for the rounding check.
-                    reg.SumGrossAmount = CStr(ImporteTotalFactura)
-                    reg.SumNetAmount = CStr(ImporteBaseFactura)
-                    reg.SumVatAmount = CStr(ImporteIvaFactura)
+                    Proveedor.SumGrossAmount = CStr(ImporteTotalFactura)
+                    Proveedor.SumNetAmount = CStr(ImporteBaseFactura)
+                    Proveedor.SumVatAmount = CStr(ImporteIvaFactura)
 
                     Apunte = New Apuntes()
                     NumeroDeApunte = 1
@@ -422,8 +422,8 @@ Partial Public Class XmlA3con
                     Apunte.NumeroDeAsiento = NumeroDeAsiento
                     Apunte.NumeroDeApunte = NumeroDeApunte
                     Apunte.FechaContable = FechaContable
-                    Apunte.Cuenta = reg.AccountCode
-                    Apunte.TituloCuenta = reg.FiscalName
+                    Apunte.Cuenta = Proveedor.AccountCode
+                    Apunte.TituloCuenta = Proveedor.FiscalName
                     Apunte.Concepto = "S/Fac.Nº: " & SerieAsiento & "/" & Documento
                     Apunte.ImporteDebe = 0
                     Apunte.ImporteHaber = CDbl(ImporteProveedor)
@@ -437,47 +437,47 @@ Partial Public Class XmlA3con
                     Apunte.HastaNumero = 0
                     Apunte.Documento = Documento
                     Apunte.Proyecto = Declaraciones.ConfiguracionAlmacenes(AlmacenContable).DepartamentoProyecto
-                    Apunte.AccountCode = reg.AccountCode
-                    Apunte.FiscalName = reg.FiscalName
-                    Apunte.Cif = reg.Cif
-                    Apunte.Street = reg.Street
-                    Apunte.City = reg.City
-                    Apunte.Region = reg.Region
-                    Apunte.ZipCode = reg.ZipCode
+                    Apunte.AccountCode = Proveedor.AccountCode
+                    Apunte.FiscalName = Proveedor.FiscalName
+                    Apunte.Cif = Proveedor.Cif
+                    Apunte.Street = Proveedor.Street
+                    Apunte.City = Proveedor.City
+                    Apunte.Region = Proveedor.Region
+                    Apunte.ZipCode = Proveedor.ZipCode
                     Apunte.CobroEnMetalico = EnMetalico
                     Apunte.importeEnMetalico = ImporteEnMetalico
                     Declaraciones.Asientos.Add(Apunte)
 
-                    totaldocumento = CDec(reg.SumGrossAmount)
+                    totaldocumento = CDec(Proveedor.SumGrossAmount)
                     TotalBases = 0
                     TotalIvas = 0
                     LineaIva = 0
 
                     ' Cada almacén recorre sus propias cuentas de IVA. PporIva se reutiliza aquí
                     ' como contador Double, por eso cada índice pasa por CInt.
-                    For IndiceLocal As Integer = 0 To Declaraciones.NumeroDeAlmacenes - 1
+                    For FilaAlmacen As Integer = 0 To Declaraciones.NumeroDeAlmacenes - 1
                         If Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(AlmacenContable).IndiceEmpresa).IdEmpresa <> "" Then
 
-                            For PporIva = 0 To Declaraciones.ConfiguracionAlmacenes(IndiceLocal).NumeroDeCuentasDeIva - 1
+                            For PporIva = 0 To Declaraciones.ConfiguracionAlmacenes(FilaAlmacen).NumeroDeCuentasDeIva - 1
 
                                 ' One purchase line per warehouse and rate with a non-zero net
                                 ' sum. It debits the net amount to that warehouse's purchase
                                 ' account.
-                                If CDbl(IvasAlmacen(IndiceLocal, CInt(PporIva)).sumNetAmount) <> 0 Then
+                                If CDbl(IvasAlmacen(FilaAlmacen, CInt(PporIva)).sumNetAmount) <> 0 Then
                                     Apunte = New Apuntes()
                                     NumeroDeApunte += 1
                                     With Apunte
-                                        .Local = CStr(IndiceLocal)
+                                        .Local = CStr(FilaAlmacen)
                                         .EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(AlmacenContable).IndiceEmpresa).IdEmpresa
                                         .TipoDeApunte = Apuntes.TiposDeApunte.Compras
                                         .TipoDeOperacion = Apuntes.TiposDeOperacion.Compras
-                                        .ImporteDebe = CDbl(IvasAlmacen(IndiceLocal, CInt(PporIva)).sumNetAmount)
+                                        .ImporteDebe = CDbl(IvasAlmacen(FilaAlmacen, CInt(PporIva)).sumNetAmount)
                                         .NumeroDeAsiento = NumeroDeAsiento
                                         .NumeroDeApunte = NumeroDeApunte
                                         .FechaContable = FechaContable
-                                        .Cuenta = Declaraciones.ConfiguracionAlmacenes(IndiceLocal).CuentaCompras
-                                        .TituloCuenta = "Compras " & Declaraciones.ConfiguracionAlmacenes(IndiceLocal).NombreDelAlmacen
-                                        .Concepto = "Fac.Nº: " & SerieAsiento & "/" & Documento & " " & reg.AccountCode
+                                        .Cuenta = Declaraciones.ConfiguracionAlmacenes(FilaAlmacen).CuentaCompras
+                                        .TituloCuenta = "Compras " & Declaraciones.ConfiguracionAlmacenes(FilaAlmacen).NombreDelAlmacen
+                                        .Concepto = "Fac.Nº: " & SerieAsiento & "/" & Documento & " " & Proveedor.AccountCode
                                         .ImporteHaber = 0
                                         .BaseImponible = 0
                                         .TipoDeIva = ""
@@ -487,25 +487,25 @@ Partial Public Class XmlA3con
                                         .DesdeNumero = 0
                                         .HastaNumero = 0
                                         .Documento = Documento
-                                        .Proyecto = Declaraciones.ConfiguracionAlmacenes(IndiceLocal).DepartamentoProyecto
-                                        .AccountCode = reg.AccountCode
-                                        .FiscalName = reg.FiscalName
-                                        .Cif = reg.Cif
-                                        .Street = reg.Street
-                                        .City = reg.City
-                                        .Region = reg.Region
-                                        .ZipCode = reg.ZipCode
+                                        .Proyecto = Declaraciones.ConfiguracionAlmacenes(FilaAlmacen).DepartamentoProyecto
+                                        .AccountCode = Proveedor.AccountCode
+                                        .FiscalName = Proveedor.FiscalName
+                                        .Cif = Proveedor.Cif
+                                        .Street = Proveedor.Street
+                                        .City = Proveedor.City
+                                        .Region = Proveedor.Region
+                                        .ZipCode = Proveedor.ZipCode
                                         .CobroEnMetalico = EnMetalico
                                         .importeEnMetalico = ImporteEnMetalico
                                     End With
                                     Declaraciones.Asientos.Add(Apunte)
-                                    TotalBases += CDbl(IvasAlmacen(IndiceLocal, CInt(PporIva)).sumNetAmount)
+                                    TotalBases += CDbl(IvasAlmacen(FilaAlmacen, CInt(PporIva)).sumNetAmount)
                                 End If
 
                                 ' A VAT line is written only when the VAT account has a name and
                                 ' the net sum is non-zero. A rate whose account has no name posts
                                 ' no VAT line, so its VAT ends up in the rounding line instead.
-                                If IvasAlmacen(IndiceLocal, CInt(PporIva)).Name <> "" And Not (CDbl(IvasAlmacen(IndiceLocal, CInt(PporIva)).sumNetAmount) = 0) Then
+                                If IvasAlmacen(FilaAlmacen, CInt(PporIva)).Name <> "" And Not (CDbl(IvasAlmacen(FilaAlmacen, CInt(PporIva)).sumNetAmount) = 0) Then
                                     LineaIva += 1
                                     Apunte = New Apuntes()
                                     NumeroDeApunte += 1
@@ -520,34 +520,34 @@ Partial Public Class XmlA3con
                                         ' Cuenta carries the warehouse purchase account, while
                                         ' AccountCode carries the VAT account. ContrapartidaDeIva
                                         ' points back to the supplier.
-                                        .Cuenta = Declaraciones.ConfiguracionAlmacenes(IndiceLocal).CuentaCompras
-                                        .TituloCuenta = "H.P. Iva Soportado " & IvasAlmacen(IndiceLocal, CInt(PporIva)).Type & "%"
-                                        .Concepto = "Fac.Nº: " & SerieAsiento & "/" & Documento & " " & reg.AccountCode
-                                        .ImporteDebe = CDbl(IvasAlmacen(IndiceLocal, CInt(PporIva)).SumVatAmount)
+                                        .Cuenta = Declaraciones.ConfiguracionAlmacenes(FilaAlmacen).CuentaCompras
+                                        .TituloCuenta = "H.P. Iva Soportado " & IvasAlmacen(FilaAlmacen, CInt(PporIva)).Type & "%"
+                                        .Concepto = "Fac.Nº: " & SerieAsiento & "/" & Documento & " " & Proveedor.AccountCode
+                                        .ImporteDebe = CDbl(IvasAlmacen(FilaAlmacen, CInt(PporIva)).SumVatAmount)
                                         .ImporteHaber = 0
-                                        .BaseImponible = CDbl(IvasAlmacen(IndiceLocal, CInt(PporIva)).sumNetAmount)
+                                        .BaseImponible = CDbl(IvasAlmacen(FilaAlmacen, CInt(PporIva)).sumNetAmount)
                                         .LineaIva = LineaIva
                                         .NumeroLineasIva = NumeroLineasIva
-                                        .TipoDeIva = IvasAlmacen(IndiceLocal, CInt(PporIva)).Type
-                                        .CuotaDeIva = CDbl(IvasAlmacen(IndiceLocal, CInt(PporIva)).SumVatAmount)
+                                        .TipoDeIva = IvasAlmacen(FilaAlmacen, CInt(PporIva)).Type
+                                        .CuotaDeIva = CDbl(IvasAlmacen(FilaAlmacen, CInt(PporIva)).SumVatAmount)
                                         .Serie = SerieAsiento
-                                        .ContrapartidaDeIva = reg.AccountCode
+                                        .ContrapartidaDeIva = Proveedor.AccountCode
                                         .DesdeNumero = 0
                                         .HastaNumero = 0
                                         .Documento = Documento
                                         .Proyecto = Declaraciones.ConfiguracionAlmacenes(AlmacenContable).DepartamentoProyecto
-                                        .AccountCode = IvasAlmacen(IndiceLocal, CInt(PporIva)).AccountForPurchase
-                                        .FiscalName = reg.FiscalName
-                                        .Cif = reg.Cif
-                                        .Street = reg.Street
-                                        .City = reg.City
-                                        .Region = reg.Region
-                                        .ZipCode = reg.ZipCode
+                                        .AccountCode = IvasAlmacen(FilaAlmacen, CInt(PporIva)).AccountForPurchase
+                                        .FiscalName = Proveedor.FiscalName
+                                        .Cif = Proveedor.Cif
+                                        .Street = Proveedor.Street
+                                        .City = Proveedor.City
+                                        .Region = Proveedor.Region
+                                        .ZipCode = Proveedor.ZipCode
                                         .CobroEnMetalico = EnMetalico
                                         .importeEnMetalico = ImporteEnMetalico
                                     End With
                                     Declaraciones.Asientos.Add(Apunte)
-                                    TotalIvas += CDbl(IvasAlmacen(IndiceLocal, CInt(PporIva)).SumVatAmount)
+                                    TotalIvas += CDbl(IvasAlmacen(FilaAlmacen, CInt(PporIva)).SumVatAmount)
                                 End If
 
                             Next
@@ -572,7 +572,7 @@ Partial Public Class XmlA3con
                             .FechaContable = FechaContable
                             .Cuenta = Declaraciones.ConfiguracionAlmacenes(AlmacenContable).CuentaDiferenciasPorRedondeo
                             .TituloCuenta = "Dif.Red. " & Declaraciones.ConfiguracionAlmacenes(AlmacenContable).NombreDelAlmacen
-                            .Concepto = "Aj.Red.Fac.Nº: " & SerieAsiento & "/" & Documento & " " & reg.AccountCode
+                            .Concepto = "Aj.Red.Fac.Nº: " & SerieAsiento & "/" & Documento & " " & Proveedor.AccountCode
                             .ImporteDebe = CDbl(Redondeo)
                             .ImporteHaber = 0
                             .BaseImponible = 0
@@ -618,7 +618,7 @@ Partial Public Class XmlA3con
                                 .FechaContable = FechaContable
                                 .Cuenta = FormasDePagoEmpresa(IndiceForma).AccountForPurchase
                                 .TituloCuenta = FormasDePagoEmpresa(IndiceForma).Name
-                                .Concepto = "Pago Fac.Nº: " & SerieAsiento & "/" & Documento & " " & reg.AccountCode
+                                .Concepto = "Pago Fac.Nº: " & SerieAsiento & "/" & Documento & " " & Proveedor.AccountCode
                                 .Lineapago = LineaPago
                                 .NumeroLineasPago = NumeroLineasPago
                                 .ImporteDebe = 0
@@ -632,13 +632,13 @@ Partial Public Class XmlA3con
                                 .HastaNumero = 0
                                 .Documento = Documento
                                 .Proyecto = Declaraciones.ConfiguracionAlmacenes(AlmacenContable).DepartamentoProyecto
-                                .AccountCode = reg.AccountCode
-                                .FiscalName = reg.FiscalName
-                                .Cif = reg.Cif
-                                .Street = reg.Street
-                                .City = reg.City
-                                .Region = reg.Region
-                                .ZipCode = reg.ZipCode
+                                .AccountCode = Proveedor.AccountCode
+                                .FiscalName = Proveedor.FiscalName
+                                .Cif = Proveedor.Cif
+                                .Street = Proveedor.Street
+                                .City = Proveedor.City
+                                .Region = Proveedor.Region
+                                .ZipCode = Proveedor.ZipCode
                                 ' The payment line's cash flag comes from the method type. The
                                 ' supplier counter-line below uses the invoice-wide EnMetalico
                                 ' instead.
@@ -659,8 +659,8 @@ Partial Public Class XmlA3con
                             Apunte.NumeroDeAsiento = NumeroDeAsiento
                             Apunte.NumeroDeApunte = NumeroDeApunte
                             Apunte.FechaContable = FechaContable
-                            Apunte.Cuenta = reg.AccountCode
-                            Apunte.TituloCuenta = reg.FiscalName
+                            Apunte.Cuenta = Proveedor.AccountCode
+                            Apunte.TituloCuenta = Proveedor.FiscalName
                             Apunte.Concepto = "Pago S/Fac.Nº: " & SerieAsiento & "/" & Documento
                             Apunte.Lineapago = LineaPago
                             Apunte.NumeroLineasPago = NumeroLineasPago
@@ -675,13 +675,13 @@ Partial Public Class XmlA3con
                             Apunte.HastaNumero = 0
                             Apunte.Documento = Documento
                             Apunte.Proyecto = Declaraciones.ConfiguracionAlmacenes(AlmacenContable).DepartamentoProyecto
-                            Apunte.AccountCode = reg.AccountCode
-                            Apunte.FiscalName = reg.FiscalName
-                            Apunte.Cif = reg.Cif
-                            Apunte.Street = reg.Street
-                            Apunte.City = reg.City
-                            Apunte.Region = reg.Region
-                            Apunte.ZipCode = reg.ZipCode
+                            Apunte.AccountCode = Proveedor.AccountCode
+                            Apunte.FiscalName = Proveedor.FiscalName
+                            Apunte.Cif = Proveedor.Cif
+                            Apunte.Street = Proveedor.Street
+                            Apunte.City = Proveedor.City
+                            Apunte.Region = Proveedor.Region
+                            Apunte.ZipCode = Proveedor.ZipCode
                             Apunte.CobroEnMetalico = EnMetalico
                             Apunte.importeEnMetalico = ImporteEnMetalico
                             Declaraciones.Asientos.Add(Apunte)

@@ -39,7 +39,7 @@ Partial Public Class XmlGeneral
             Dim Vat(Declaraciones.ConfiguracionAlmacenes.Length, Declaraciones.ConfiguracionIvas.Length) As Declaraciones.Tax
             Dim ConfigAlmacenIva(Declaraciones.ConfiguracionIvas.Length) As Declaraciones.Tax
             Dim ConfigAlmacenPaymentMethods(Declaraciones.ConfiguracionFormasDePago.Length) As Declaraciones.PaymentMethod
-            Dim Cliente As New Declaraciones.Clientes
+            Dim Proveedor As New Declaraciones.Clientes
             Dim NumeroLineasIva(Declaraciones.ConfiguracionAlmacenes.Length) As Integer
             Dim NumeroLineasMedioPago(Declaraciones.ConfiguracionAlmacenes.Length) As Integer
             ' GetNamedItem returns Nothing for a missing attribute, so invoices must carry Serie,
@@ -71,17 +71,17 @@ Partial Public Class XmlGeneral
 
             Supplier = PurchaseInvoice.SelectSingleNode("Supplier")
 
-            Cliente.Id = Supplier.Attributes.GetNamedItem("Id").Value
-            Cliente.FiscalName = Supplier.Attributes.GetNamedItem("FiscalName").Value.ToUpper
-            Cliente.Cif = Supplier.Attributes.GetNamedItem("Cif").Value.ToUpper
-            Cliente.Street = Supplier.Attributes.GetNamedItem("Street").Value.ToUpper
-            Cliente.City = Supplier.Attributes.GetNamedItem("City").Value.ToUpper
-            Cliente.Region = Supplier.Attributes.GetNamedItem("Region").Value.ToUpper
-            Cliente.ZipCode = Supplier.Attributes.GetNamedItem("ZipCode").Value
-            Cliente.ApplySurcharge = Supplier.Attributes.GetNamedItem("ApplySurcharge").Value
-            Cliente.SumGrossAmount = 0
-            Cliente.SumNetAmount = 0
-            Cliente.SumVatAmount = 0
+            Proveedor.Id = Supplier.Attributes.GetNamedItem("Id").Value
+            Proveedor.FiscalName = Supplier.Attributes.GetNamedItem("FiscalName").Value.ToUpper
+            Proveedor.Cif = Supplier.Attributes.GetNamedItem("Cif").Value.ToUpper
+            Proveedor.Street = Supplier.Attributes.GetNamedItem("Street").Value.ToUpper
+            Proveedor.City = Supplier.Attributes.GetNamedItem("City").Value.ToUpper
+            Proveedor.Region = Supplier.Attributes.GetNamedItem("Region").Value.ToUpper
+            Proveedor.ZipCode = Supplier.Attributes.GetNamedItem("ZipCode").Value
+            Proveedor.ApplySurcharge = Supplier.Attributes.GetNamedItem("ApplySurcharge").Value
+            Proveedor.SumGrossAmount = 0
+            Proveedor.SumNetAmount = 0
+            Proveedor.SumVatAmount = 0
 
             ' Accounted invoices are skipped entirely and do not consume an entry number.
             If ContabilizadoWeb = False Then
@@ -122,7 +122,7 @@ Partial Public Class XmlGeneral
                     If Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).ModoCuentaGenericaProveedores = True Then
                         AccountCode = Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).CuentaGenericaProveedores
                     Else
-                        Cliente.AccountCode = ""
+                        Proveedor.AccountCode = ""
                         If Not IsNothing(Supplier.Attributes.GetNamedItem("AccountCode")) Then
                             AccountCode = Supplier.Attributes.GetNamedItem("AccountCode").Value
                         End If
@@ -134,16 +134,16 @@ Partial Public Class XmlGeneral
                                 Dim PrefixLengths As Double
                                 PrefixLengths = Val(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).PrefijoCuentaProveedores)
                                 Dim PrefixLongitud As Integer = PrefixLengths.ToString().Length
-                                AccountCode = Libreria.GeneraCuentaContable(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IdAlmacen, Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).PrefijoCuentaProveedores, Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IndiceEmpresa).DigitosPlanContable, Cliente.Id)
+                                AccountCode = Libreria.GeneraCuentaContable(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IdAlmacen, Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).PrefijoCuentaProveedores, Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IndiceEmpresa).DigitosPlanContable, Proveedor.Id)
                             End If
                         Else
                             Dim PrefixLengths As Double
                             PrefixLengths = Val(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).PrefijoCuentaProveedores)
                             Dim PrefixLongitud As Integer = PrefixLengths.ToString().Length
-                            AccountCode = Libreria.GeneraCuentaContable(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IdAlmacen, Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).PrefijoCuentaProveedores, Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IndiceEmpresa).DigitosPlanContable, Cliente.Id)
+                            AccountCode = Libreria.GeneraCuentaContable(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IdAlmacen, Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).PrefijoCuentaProveedores, Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacen).IndiceEmpresa).DigitosPlanContable, Proveedor.Id)
                         End If
                     End If
-                    Cliente.AccountCode = AccountCode
+                    Proveedor.AccountCode = AccountCode
                     Totals = IncomingDeliveryNotes.SelectSingleNode("Totals")
                     ' The XML uses '.' as decimal separator while CDec parses with the current
                     ' culture, so the swap assumes a comma-decimal culture. Math.Round on Decimal
@@ -215,21 +215,21 @@ Partial Public Class XmlGeneral
                     End Try
                 Next
 
-                Dim IndexEmpresa As Integer
+                Dim IndiceAlmacenFactura As Integer
                 ' In multi-company mode the warehouse of the last delivery note decides company,
                 ' VAT accounts, payment methods and project for the invoice-level lines. Otherwise
                 ' warehouse 0 does.
                 If Declaraciones.MySettings.ModoSociedad = Declaraciones.Modo.MultiplesSociedades Then
-                    IndexEmpresa = IndiceAlmacen
+                    IndiceAlmacenFactura = IndiceAlmacen
                 Else
-                    IndexEmpresa = 0
+                    IndiceAlmacenFactura = 0
                 End If
                 ' The VAT and payment configuration of that warehouse is copied into per-invoice
                 ' arrays, and the invoice-level sums below are added into them.
-                Array.Copy(Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).CuentasDeIva, ConfigAlmacenIva, Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).NumeroDeCuentasDeIva)
-                Array.Copy(Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).FormasDePago, ConfigAlmacenPaymentMethods, Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).FormasDePago.Length)
+                Array.Copy(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacenFactura).CuentasDeIva, ConfigAlmacenIva, Declaraciones.ConfiguracionAlmacenes(IndiceAlmacenFactura).NumeroDeCuentasDeIva)
+                Array.Copy(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacenFactura).FormasDePago, ConfigAlmacenPaymentMethods, Declaraciones.ConfiguracionAlmacenes(IndiceAlmacenFactura).FormasDePago.Length)
 
-                ' These invoice-level totals feed only Cliente's sums. The posted amounts come
+                ' These invoice-level totals feed only Proveedor's sums. The posted amounts come
                 ' from the delivery-note sums above.
                 Totals = PurchaseInvoice.SelectSingleNode("Totals")
                 NetAmountTotales = (Math.Round(CDec(Totals.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")), 2))
@@ -245,7 +245,7 @@ Partial Public Class XmlGeneral
                         VatAmount = (Math.Round(CDec(Tax.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")), 2))
                         PvpVatAmount = Math.Round(PorcentajeIva * 100, 2)
                         IndexTaxSelect = -1
-                        For IndexTax = 0 To Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).NumeroDeCuentasDeIva - 1
+                        For IndexTax = 0 To Declaraciones.ConfiguracionAlmacenes(IndiceAlmacenFactura).NumeroDeCuentasDeIva - 1
                             If (ConfigAlmacenIva(IndexTax).Type) = PvpVatAmount Then
                                 IndexTaxSelect = IndexTax
                                 Exit For
@@ -293,9 +293,9 @@ Partial Public Class XmlGeneral
                     Libreria.Errores_Log(ex.ToString & " Documento: " & Serie & "-" & Documento)
                 End Try
 
-                Cliente.SumGrossAmount = GrossAmountTotales
-                Cliente.SumNetAmount = NetAmountTotales
-                Cliente.SumVatAmount = VatAmountTotales
+                Proveedor.SumGrossAmount = GrossAmountTotales
+                Proveedor.SumNetAmount = NetAmountTotales
+                Proveedor.SumVatAmount = VatAmountTotales
 
                 ' A cero antes de la línea del proveedor, que lleva base y cuota 0 como la de la
                 ' primera factura, y el bucle de abajo acumula sólo lo de esta factura.
@@ -304,15 +304,15 @@ Partial Public Class XmlGeneral
 
                 Apunte = New Apuntes
                 NumeroApunte = 1
-                Apunte.Local = IndexEmpresa
-                Apunte.EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).IndiceEmpresa).IdEmpresa
+                Apunte.Local = IndiceAlmacenFactura
+                Apunte.EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacenFactura).IndiceEmpresa).IdEmpresa
                 Apunte.TipoDeApunte = Apuntes.TiposDeApunte.Proveedor
                 Apunte.TipoDeOperacion = Apuntes.TiposDeOperacion.Compras
                 Apunte.NumeroDeAsiento = NumeroAsiento
                 Apunte.NumeroDeApunte = NumeroApunte
                 Apunte.FechaContable = FechaAsiento
-                Apunte.Cuenta = Cliente.AccountCode
-                Apunte.TituloCuenta = Cliente.FiscalName
+                Apunte.Cuenta = Proveedor.AccountCode
+                Apunte.TituloCuenta = Proveedor.FiscalName
                 Apunte.Concepto = "S/Fac.Nº: " & Serie & "/" & Documento
                 Apunte.ImporteDebe = 0
                 Apunte.ImporteHaber = SumFacturas
@@ -324,19 +324,19 @@ Partial Public Class XmlGeneral
                 Apunte.DesdeNumero = 0
                 Apunte.HastaNumero = 0
                 Apunte.Documento = Documento
-                Apunte.Proyecto = Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).DepartamentoProyecto
-                Apunte.AccountCode = Cliente.AccountCode
-                Apunte.FiscalName = Cliente.FiscalName
-                Apunte.Cif = Cliente.Cif
-                Apunte.Street = Cliente.Street
-                Apunte.City = Cliente.City
-                Apunte.Region = Cliente.Region
-                Apunte.ZipCode = Cliente.ZipCode
+                Apunte.Proyecto = Declaraciones.ConfiguracionAlmacenes(IndiceAlmacenFactura).DepartamentoProyecto
+                Apunte.AccountCode = Proveedor.AccountCode
+                Apunte.FiscalName = Proveedor.FiscalName
+                Apunte.Cif = Proveedor.Cif
+                Apunte.Street = Proveedor.Street
+                Apunte.City = Proveedor.City
+                Apunte.Region = Proveedor.Region
+                Apunte.ZipCode = Proveedor.ZipCode
                 Declaraciones.Asientos.Add(Apunte)
 
                 Dim NumeroLinea As Integer = 0
                 For i = 0 To Declaraciones.NumeroDeAlmacenes - 1
-                    If Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).IndiceEmpresa).IdEmpresa <> "" Then
+                    If Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacenFactura).IndiceEmpresa).IdEmpresa <> "" Then
 
                         ' Every warehouse is scanned over its own count of VAT accounts.
                         Dim UltimoIndiceIva As Integer = Declaraciones.ConfiguracionAlmacenes(i).NumeroDeCuentasDeIva - 1
@@ -350,7 +350,7 @@ Partial Public Class XmlGeneral
                                 Apunte = New Apuntes
                                 NumeroApunte += 1
                                 Apunte.Local = i
-                                Apunte.EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).IndiceEmpresa).IdEmpresa
+                                Apunte.EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacenFactura).IndiceEmpresa).IdEmpresa
                                 Apunte.TipoDeApunte = Apuntes.TiposDeApunte.Compras
                                 Apunte.TipoDeOperacion = Apuntes.TiposDeOperacion.Compras
                                 Apunte.NumeroDeAsiento = NumeroAsiento
@@ -358,7 +358,7 @@ Partial Public Class XmlGeneral
                                 Apunte.FechaContable = FechaAsiento
                                 Apunte.Cuenta = Declaraciones.ConfiguracionAlmacenes(i).CuentaCompras
                                 Apunte.TituloCuenta = "Compras " & Declaraciones.ConfiguracionAlmacenes(i).NombreDelAlmacen
-                                Apunte.Concepto = "Fac.Nº: " & Serie & "/" & Documento & " " & Cliente.AccountCode
+                                Apunte.Concepto = "Fac.Nº: " & Serie & "/" & Documento & " " & Proveedor.AccountCode
                                 Apunte.ImporteDebe = Vat(i, PvpVatAmount).sumNetAmount
                                 Apunte.ImporteHaber = 0
                                 Apunte.BaseImponible = Vat(i, PvpVatAmount).SumGrossAmount
@@ -384,8 +384,8 @@ Partial Public Class XmlGeneral
                                 NumeroLinea += 1
                                 Apunte = New Apuntes
                                 NumeroApunte += 1
-                                Apunte.Local = IndexEmpresa
-                                Apunte.EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).IndiceEmpresa).IdEmpresa
+                                Apunte.Local = IndiceAlmacenFactura
+                                Apunte.EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacenFactura).IndiceEmpresa).IdEmpresa
                                 Apunte.TipoDeApunte = Apuntes.TiposDeApunte.IvaCompras
                                 Apunte.TipoDeOperacion = Apuntes.TiposDeOperacion.Compras
                                 Apunte.NumeroDeAsiento = NumeroAsiento
@@ -393,7 +393,7 @@ Partial Public Class XmlGeneral
                                 Apunte.FechaContable = FechaAsiento
                                 Apunte.Cuenta = Vat(i, PvpVatAmount).AccountForPurchase
                                 Apunte.TituloCuenta = "H.P. Iva Soportado " & Vat(i, PvpVatAmount).Type & "%"
-                                Apunte.Concepto = "Fac.Nº: " & Serie & "/" & Documento & " " & Cliente.AccountCode
+                                Apunte.Concepto = "Fac.Nº: " & Serie & "/" & Documento & " " & Proveedor.AccountCode
                                 Apunte.ImporteDebe = Vat(i, PvpVatAmount).SumVatAmount
                                 Apunte.ImporteHaber = 0
                                 Apunte.BaseImponible = Vat(i, PvpVatAmount).sumNetAmount
@@ -402,18 +402,18 @@ Partial Public Class XmlGeneral
                                 Apunte.TipoDeIva = Vat(i, PvpVatAmount).Type
                                 Apunte.CuotaDeIva = Vat(i, PvpVatAmount).SumVatAmount
                                 Apunte.Serie = Serie
-                                Apunte.ContrapartidaDeIva = Cliente.AccountCode
+                                Apunte.ContrapartidaDeIva = Proveedor.AccountCode
                                 Apunte.DesdeNumero = 0
                                 Apunte.HastaNumero = 0
                                 Apunte.Documento = Documento
-                                Apunte.Proyecto = Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).DepartamentoProyecto
-                                Apunte.AccountCode = Cliente.AccountCode
-                                Apunte.FiscalName = Cliente.FiscalName
-                                Apunte.Cif = Cliente.Cif
-                                Apunte.Street = Cliente.Street
-                                Apunte.City = Cliente.City
-                                Apunte.Region = Cliente.Region
-                                Apunte.ZipCode = Cliente.ZipCode
+                                Apunte.Proyecto = Declaraciones.ConfiguracionAlmacenes(IndiceAlmacenFactura).DepartamentoProyecto
+                                Apunte.AccountCode = Proveedor.AccountCode
+                                Apunte.FiscalName = Proveedor.FiscalName
+                                Apunte.Cif = Proveedor.Cif
+                                Apunte.Street = Proveedor.Street
+                                Apunte.City = Proveedor.City
+                                Apunte.Region = Proveedor.Region
+                                Apunte.ZipCode = Proveedor.ZipCode
                                 Declaraciones.Asientos.Add(Apunte)
                                 SumIvaAmount += Vat(i, PvpVatAmount).SumVatAmount
                             End If
@@ -431,16 +431,16 @@ Partial Public Class XmlGeneral
                 If Redondeo <> 0 Then
                     Apunte = New Apuntes
                     NumeroApunte += 1
-                    Apunte.Local = IndexEmpresa
-                    Apunte.EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).IndiceEmpresa).IdEmpresa
+                    Apunte.Local = IndiceAlmacenFactura
+                    Apunte.EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacenFactura).IndiceEmpresa).IdEmpresa
                     Apunte.TipoDeApunte = Apuntes.TiposDeApunte.Redondeo
                     Apunte.TipoDeOperacion = Apuntes.TiposDeOperacion.Compras
                     Apunte.NumeroDeAsiento = NumeroAsiento
                     Apunte.NumeroDeApunte = NumeroApunte
                     Apunte.FechaContable = FechaAsiento
-                    Apunte.Cuenta = Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).CuentaDiferenciasPorRedondeo
-                    Apunte.TituloCuenta = "Dif.Red. " & Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).NombreDelAlmacen
-                    Apunte.Concepto = "Aj.Red.Fac.Nº: " & Serie & "/" & Documento & " " & Cliente.AccountCode
+                    Apunte.Cuenta = Declaraciones.ConfiguracionAlmacenes(IndiceAlmacenFactura).CuentaDiferenciasPorRedondeo
+                    Apunte.TituloCuenta = "Dif.Red. " & Declaraciones.ConfiguracionAlmacenes(IndiceAlmacenFactura).NombreDelAlmacen
+                    Apunte.Concepto = "Aj.Red.Fac.Nº: " & Serie & "/" & Documento & " " & Proveedor.AccountCode
                     Apunte.ImporteDebe = Redondeo
                     Apunte.ImporteHaber = 0
                     Apunte.BaseImponible = SumBaseImponible
@@ -451,7 +451,7 @@ Partial Public Class XmlGeneral
                     Apunte.Documento = Documento
                     Apunte.DesdeNumero = 0
                     Apunte.HastaNumero = 0
-                    Apunte.Proyecto = Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).DepartamentoProyecto
+                    Apunte.Proyecto = Declaraciones.ConfiguracionAlmacenes(IndiceAlmacenFactura).DepartamentoProyecto
                     Apunte.AccountCode = ""
                     Apunte.FiscalName = ""
                     Apunte.Cif = ""
@@ -466,13 +466,13 @@ Partial Public Class XmlGeneral
 
                 ' Each payment method with a name, a non-zero sum and a purchase account gives one
                 ' credit on its account.
-                For i = 0 To Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).FormasDePago.Length - 1
+                For i = 0 To Declaraciones.ConfiguracionAlmacenes(IndiceAlmacenFactura).FormasDePago.Length - 1
                     If ConfigAlmacenPaymentMethods(i).Name <> "" And ConfigAlmacenPaymentMethods(i).SumAmount <> 0 And ConfigAlmacenPaymentMethods(i).AccountForPurchase <> "" Then
                         NumeroLineaPago += 1
                         Apunte = New Apuntes
                         NumeroApunte += 1
-                        Apunte.Local = IndexEmpresa
-                        Apunte.EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).IndiceEmpresa).IdEmpresa
+                        Apunte.Local = IndiceAlmacenFactura
+                        Apunte.EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacenFactura).IndiceEmpresa).IdEmpresa
                         Apunte.TipoDeApunte = Apuntes.TiposDeApunte.PagoCompras
                         Apunte.TipoDeOperacion = Apuntes.TiposDeOperacion.Compras
                         Apunte.NumeroDeAsiento = NumeroAsiento
@@ -480,7 +480,7 @@ Partial Public Class XmlGeneral
                         Apunte.FechaContable = FechaAsiento
                         Apunte.Cuenta = ConfigAlmacenPaymentMethods(i).AccountForPurchase
                         Apunte.TituloCuenta = ConfigAlmacenPaymentMethods(i).Name
-                        Apunte.Concepto = "Pago Fac.Nº: " & Serie & "/" & Documento & " " & Cliente.AccountCode
+                        Apunte.Concepto = "Pago Fac.Nº: " & Serie & "/" & Documento & " " & Proveedor.AccountCode
                         Apunte.Lineapago = NumeroLineaPago
                         ' This is the number of Payment nodes, not of posted lines. Two payments
                         ' by the same method give 2 here but one posted line.
@@ -495,8 +495,8 @@ Partial Public Class XmlGeneral
                         Apunte.DesdeNumero = 0
                         Apunte.HastaNumero = 0
                         Apunte.Documento = Documento
-                        Apunte.Proyecto = Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).DepartamentoProyecto
-                        Apunte.AccountCode = Cliente.AccountCode
+                        Apunte.Proyecto = Declaraciones.ConfiguracionAlmacenes(IndiceAlmacenFactura).DepartamentoProyecto
+                        Apunte.AccountCode = Proveedor.AccountCode
                         Apunte.FiscalName = ""
                         Apunte.Cif = ""
                         Apunte.Street = ""
@@ -515,19 +515,19 @@ Partial Public Class XmlGeneral
                 Next
                 ' Same condition as the loop above, so every payment credit gets a matching
                 ' supplier debit and the payment lines net to zero.
-                For i = 0 To Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).FormasDePago.Length - 1
+                For i = 0 To Declaraciones.ConfiguracionAlmacenes(IndiceAlmacenFactura).FormasDePago.Length - 1
                     If ConfigAlmacenPaymentMethods(i).Name <> "" And ConfigAlmacenPaymentMethods(i).SumAmount <> 0 And ConfigAlmacenPaymentMethods(i).AccountForPurchase <> "" Then
                         Apunte = New Apuntes
                         NumeroApunte += 1
-                        Apunte.Local = IndexEmpresa
-                        Apunte.EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).IndiceEmpresa).IdEmpresa
+                        Apunte.Local = IndiceAlmacenFactura
+                        Apunte.EmpresaContable = Declaraciones.ConfiguracionEmpresas(Declaraciones.ConfiguracionAlmacenes(IndiceAlmacenFactura).IndiceEmpresa).IdEmpresa
                         Apunte.TipoDeApunte = Apuntes.TiposDeApunte.ProveedorPago
                         Apunte.TipoDeOperacion = Apuntes.TiposDeOperacion.Compras
                         Apunte.NumeroDeAsiento = NumeroAsiento
                         Apunte.NumeroDeApunte = NumeroApunte
                         Apunte.FechaContable = FechaAsiento
-                        Apunte.Cuenta = Cliente.AccountCode
-                        Apunte.TituloCuenta = Cliente.FiscalName
+                        Apunte.Cuenta = Proveedor.AccountCode
+                        Apunte.TituloCuenta = Proveedor.FiscalName
                         Apunte.Concepto = "Pago S/Fac.Nº: " & Serie & "/" & Documento
                         Apunte.Lineapago = NumeroLineaPago
                         Apunte.NumeroLineasPago = NumeroLineasPago
@@ -541,7 +541,7 @@ Partial Public Class XmlGeneral
                         Apunte.DesdeNumero = 0
                         Apunte.HastaNumero = 0
                         Apunte.Documento = Documento
-                        Apunte.Proyecto = Declaraciones.ConfiguracionAlmacenes(IndexEmpresa).DepartamentoProyecto
+                        Apunte.Proyecto = Declaraciones.ConfiguracionAlmacenes(IndiceAlmacenFactura).DepartamentoProyecto
                         Apunte.AccountCode = ""
                         Apunte.FiscalName = ""
                         Apunte.Cif = ""
