@@ -7,7 +7,7 @@ Partial Public Class XmlGeneral
 
     Public Function XML_StandardInvoices(ByVal Fichero As String, ByRef NumeroAsientoInicial As Integer, ByVal Local As Integer) As Boolean
         'Carga las facturas del fichero de intercambio
-        Dim Factura As XmlNodeList
+        Dim Facturas As XmlNodeList
         Dim Impuestos As XmlNodeList
         Dim Pagos As XmlNodeList
         Dim Ivas As XmlNode
@@ -64,12 +64,12 @@ Partial Public Class XmlGeneral
         ' Verificamos si el archivo está vacío
         Dim xmlArchivo As New XmlDocument
         xmlArchivo.Load(Fichero)
-        Factura = xmlArchivo.SelectNodes("//Invoices/Invoice")
+        Facturas = xmlArchivo.SelectNodes("//Invoices/Invoice")
 
         Dim CodigoCuenta As String
         ' The result is False only when the file holds no Invoice nodes. It is True even if no
         ' invoice matched this shop.
-        If Factura.Count = 0 Then
+        If Facturas.Count = 0 Then
             XML_StandardInvoices = False
         Else
             ContPagos = 1
@@ -78,7 +78,7 @@ Partial Public Class XmlGeneral
             ' Entry numbers run on from the caller's start and go up by one only for invoices that
             ' pass the type and shop filter below.
             ContadorD = NumeroAsientoInicial
-            For Each Linea As XmlNode In Factura
+            For Each Factura As XmlNode In Facturas
 
                 ' Vaciamos las tablas de ivas y liquidamos para iniciar un nuevo Asiento
                 ReDim Ivas_local(ConfiguracionLocales(Local).NumeroDeCuentasDeIva)
@@ -87,28 +87,28 @@ Partial Public Class XmlGeneral
                 Array.Copy(ConfiguracionLocales(Local).PaymentMethod, FormasDePago, ConfiguracionLocales(Local).PaymentMethod.Length)
                 ReDim Tpvs_local(ConfiguracionLocales(Local).NumeroDeTpvs)
                 Array.Copy(ConfiguracionLocales(Local).Tpvs, Tpvs_local, ConfiguracionLocales(Local).Tpvs.Length)
-                SerieDeVenta = Linea.Attributes.GetNamedItem("Serie").Value
+                SerieDeVenta = Factura.Attributes.GetNamedItem("Serie").Value
                 Dim tipoFactura As String = ""
                 ' When DocumentType is missing, GetNamedItem returns Nothing and reading Value
                 ' throws. The type is then looked up from the invoice series instead.
                 Try
-                    tipoFactura = Linea.Attributes.GetNamedItem("DocumentType").Value
+                    tipoFactura = Factura.Attributes.GetNamedItem("DocumentType").Value
                 Catch ex As Exception
                     tipoFactura = AccesoSql.ObtenerTipoDeDocumento(SerieDeVenta)
                 End Try
 
-                numfact = Linea.Attributes.GetNamedItem("Number").Value
+                numfact = Factura.Attributes.GetNamedItem("Number").Value
                 Dim PrimerNumeroDeFactura As String
                 If PrimeraFacturaLeida = False Then
                     PrimeraFacturaLeida = True
                     PrimerNumeroDeFactura = numfact
                 End If
-                Dim FechaNegocio As String = Linea.Attributes.GetNamedItem("BusinessDay").Value
+                Dim FechaNegocio As String = Factura.Attributes.GetNamedItem("BusinessDay").Value
                 ' BusinessDay is parsed with CDate under the running culture and posted as
                 ' yyyyMMdd.
                 Fecha = CDate(FechaNegocio).ToString("yyyyMMdd")
                 FechaC = CDate(FechaNegocio).ToString("dd-MM-yy")
-                PuntoDeVenta = Linea.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value
+                PuntoDeVenta = Factura.SelectSingleNode("Workplace").Attributes.GetNamedItem("Id").Value
                 IdLocalAsiento = ConfiguracionLocales(Local).IdLocal
                 EmpresaContable = ConfiguracionEmpresas(ConfiguracionLocales(Local).IndiceEmpresa).IdEmpresa
                 ' Only standard invoices issued by this shop are posted. Every other document, and
@@ -117,7 +117,7 @@ Partial Public Class XmlGeneral
 
                     Serie = SerieDeVenta
                     Dim Cliente As Clientes = New Clientes
-                    ClienteXML = Linea.SelectSingleNode("Customer")
+                    ClienteXML = Factura.SelectSingleNode("Customer")
                     Cliente.Id = ClienteXML.Attributes.GetNamedItem("Id").Value
                     Cliente.FiscalName = ClienteXML.Attributes.GetNamedItem("FiscalName").Value.ToUpper()
                     Cliente.Cif = ClienteXML.Attributes.GetNamedItem("Cif").Value.ToUpper()
@@ -154,14 +154,14 @@ Partial Public Class XmlGeneral
                         End If
                     End If
 
-                    Dim Totalesxml As XmlNode = Linea.SelectSingleNode("Totals")
+                    Dim Totalesxml As XmlNode = Factura.SelectSingleNode("Totals")
                     ' Amounts in the export use a point as decimal separator. Swapping it for a
                     ' comma before the implicit conversion relies on the running culture using a
                     ' comma.
                     ImporteFacturaCliente = Totalesxml.Attributes.GetNamedItem("GrossAmount").Value.Replace(".", ",")
                     BaseIvaFactura = Totalesxml.Attributes.GetNamedItem("NetAmount").Value.Replace(".", ",")
                     ImporteIvaFactura = Totalesxml.Attributes.GetNamedItem("VatAmount").Value.Replace(".", ",")
-                    Impuestos = Linea.SelectNodes("Totals/Taxes/Tax")
+                    Impuestos = Factura.SelectNodes("Totals/Taxes/Tax")
                     ' More than one Tax node marks the invoice as multi-rate, and every line of
                     ' its entry carries that operation type.
                     If Impuestos.Count > 1 Then
@@ -199,7 +199,7 @@ Partial Public Class XmlGeneral
 
                     ' Payments are added per payment method by MethodId. Each payment also
                     ' resolves the till from its own PosId.
-                    Pagos = Linea.SelectNodes("Payments/Payment")
+                    Pagos = Factura.SelectNodes("Payments/Payment")
                     ' Sin pagos, la factura va al primer terminal.
                     PosicionDeTablaPuntoVenta = 0
                     Try
@@ -272,9 +272,9 @@ Partial Public Class XmlGeneral
                         End If
                     Next
 
-                    Dim AptoCliente As New Apuntes
+                    Dim Apunte As New Apuntes
                     NumeroApunte = 1
-                    With AptoCliente
+                    With Apunte
                         .Local = Local
                         .EmpresaContable = EmpresaContable
                         .TipoDeApunte = Apuntes.TiposDeApunte.Cliente
@@ -305,7 +305,7 @@ Partial Public Class XmlGeneral
                         .ZipCode = Cliente.ZipCode
                         .DepartamentoProyecto = ConfiguracionLocales(Local).DepartamentoProyecto
                     End With
-                    Asientos.Add(AptoCliente)
+                    Asientos.Add(Apunte)
 
                     'Carga los acumulados del Punto de venta
                     Totalizacion = Cliente.SumGrossAmount
@@ -314,9 +314,9 @@ Partial Public Class XmlGeneral
                     ' SumaBasesVenta collects these credits for the rounding check.
                     For IndiceTpv = 0 To ConfiguracionLocales(Local).NumeroDeTpvs - 1
                         If Tpvs_local(IndiceTpv).Name <> "" And Tpvs_local(IndiceTpv).SumStandardInvoice <> 0 Then
-                            AptoCliente = New Apuntes
+                            Apunte = New Apuntes
                             NumeroApunte += 1
-                            With AptoCliente
+                            With Apunte
                                 .Local = Local
                                 .EmpresaContable = EmpresaContable
                                 .TipoDeApunte = Apuntes.TiposDeApunte.Ventas
@@ -349,7 +349,7 @@ Partial Public Class XmlGeneral
                                 .ZipCode = ""
                                 .DepartamentoProyecto = ConfiguracionLocales(Local).DepartamentoProyecto
                             End With
-                            Asientos.Add(AptoCliente)
+                            Asientos.Add(Apunte)
                             SumaBasesVenta = SumaBasesVenta + Tpvs_local(IndiceTpv).SumAmmount
                         End If
                     Next
@@ -378,9 +378,9 @@ Partial Public Class XmlGeneral
                             ' Ceros numbers the VAT lines written for this invoice (1, 2, …), and
                             ' that number is passed as LineaIva.
                             Ceros += 1
-                            AptoCliente = New Apuntes
+                            Apunte = New Apuntes
                             NumeroApunte += 1
-                            With AptoCliente
+                            With Apunte
                                 .Local = Local
                                 .EmpresaContable = EmpresaContable
                                 .TipoDeApunte = Apuntes.TiposDeApunte.IvaVentas
@@ -418,7 +418,7 @@ Partial Public Class XmlGeneral
                                 .DepartamentoProyecto = ConfiguracionLocales(Local).DepartamentoProyecto
 
                             End With
-                            Asientos.Add(AptoCliente)
+                            Asientos.Add(Apunte)
                             ' SumaIvaVenta adds up the posted amount, recalculated or not, so the
                             ' rounding line reflects any recalculation.
                             SumaIvaVenta = SumaIvaVenta + Cuota
@@ -430,9 +430,9 @@ Partial Public Class XmlGeneral
                     ' posted as a negative credit, and no line is written when it is zero.
                     DiferenciaRedondeo = Totalizacion - SumaBasesVenta - SumaIvaVenta
                     If DiferenciaRedondeo <> 0 Then
-                        AptoCliente = New Apuntes
+                        Apunte = New Apuntes
                         NumeroApunte += 1
-                        With AptoCliente
+                        With Apunte
                             .Local = Local
                             .EmpresaContable = EmpresaContable
                             .TipoDeApunte = Apuntes.TiposDeApunte.Redondeo
@@ -463,7 +463,7 @@ Partial Public Class XmlGeneral
                             .ZipCode = ""
                             .DepartamentoProyecto = ConfiguracionLocales(Local).DepartamentoProyecto
                         End With
-                        Asientos.Add(AptoCliente)
+                        Asientos.Add(Apunte)
                     End If
                     LineasDePago = 0
                     ' A payment method gives a collection only when it has a name, an account and
@@ -471,9 +471,9 @@ Partial Public Class XmlGeneral
                     For IndiceFormaPago = 0 To ConfiguracionLocales(Local).CountPaymentMethod
                         If FormasDePago(IndiceFormaPago).Name <> "" And FormasDePago(IndiceFormaPago).SumAmount <> 0 And FormasDePago(IndiceFormaPago).Account <> "" Then
                             LineasDePago += 1
-                            AptoCliente = New Apuntes
+                            Apunte = New Apuntes
                             NumeroApunte += 1
-                            With AptoCliente
+                            With Apunte
                                 .Local = Local
                                 .EmpresaContable = EmpresaContable
                                 .TipoDeApunte = Apuntes.TiposDeApunte.Cobro
@@ -510,7 +510,7 @@ Partial Public Class XmlGeneral
                                 If FormasDePago(IndiceFormaPago).Type = "Efectivo" Then .CobroEnMetalico = True Else .CobroEnMetalico = False
 
                             End With
-                            Asientos.Add(AptoCliente)
+                            Asientos.Add(Apunte)
                         End If
                     Next
 
@@ -519,9 +519,9 @@ Partial Public Class XmlGeneral
                     ' is cleared for what was paid.
                     For IndiceFormaPago = 0 To ConfiguracionLocales(Local).CountPaymentMethod
                         If FormasDePago(IndiceFormaPago).Name <> "" And FormasDePago(IndiceFormaPago).SumAmount <> 0 And FormasDePago(IndiceFormaPago).Account <> "" Then
-                            AptoCliente = New Apuntes
+                            Apunte = New Apuntes
                             NumeroApunte += 1
-                            With AptoCliente
+                            With Apunte
                                 .Local = Local
                                 .EmpresaContable = EmpresaContable
                                 .TipoDeApunte = Apuntes.TiposDeApunte.ClienteCobro
@@ -555,7 +555,7 @@ Partial Public Class XmlGeneral
                                 .DepartamentoProyecto = ConfiguracionLocales(Local).DepartamentoProyecto
                             End With
 
-                            Asientos.Add(AptoCliente)
+                            Asientos.Add(Apunte)
                         End If
                     Next
                     ContadorD += 1

@@ -22,7 +22,7 @@ Partial Public Class XmlGeneral
         Dim Serie = ""
         Dim CuentaDeCliente As String
         Dim NumeroDeDocumento As Integer
-        Dim TipoDeSerie As String
+        Dim SerieAsiento As String
         Dim EmpresaContable As String
 
         Dim FechaContable As String
@@ -119,7 +119,7 @@ Partial Public Class XmlGeneral
             ' All others are read and then skipped.
             If DocType = "BasicInvoice" And IdLocal = TpvDelTicket Then
 
-                TipoDeSerie = Serie
+                SerieAsiento = Serie
                 '
                 ' Tratamiento del cliente
                 '
@@ -334,13 +334,13 @@ Partial Public Class XmlGeneral
                     .FechaContable = FechaContable
                     .Cuenta = Cliente.AccountCode
                     .TituloCuenta = Cliente.FiscalName
-                    .Concepto = "N/Fact. nº: " & TipoDeSerie & "/" & CStr(DocId)
+                    .Concepto = "N/Fact. nº: " & SerieAsiento & "/" & CStr(DocId)
                     .ImporteDebe = CDbl(Cliente.SumGrossAmount)
                     .ImporteHaber = 0
                     .BaseImponible = 0
                     .TipoDeIva = ""
                     .CuotaDeIva = 0
-                    .Serie = TipoDeSerie
+                    .Serie = SerieAsiento
                     .ContrapartidaDeIva = ""
                     .DesdeNumero = 0
                     .HastaNumero = 0
@@ -387,13 +387,13 @@ Partial Public Class XmlGeneral
                             ' terminal's suffix.
                             .Cuenta = Declaraciones.ConfiguracionLocales(Local).Series(1).Prefix & TablaTpvs(TpvDelTicket).Suffix
                             .TituloCuenta = "Vtas. " & TablaTpvs(TpvDelTicket).Name
-                            .Concepto = "N/Fac.Nº: " & TipoDeSerie & "/" & CStr(DocId)
+                            .Concepto = "N/Fac.Nº: " & SerieAsiento & "/" & CStr(DocId)
                             .ImporteDebe = 0
                             .ImporteHaber = TablaTpvs(TpvDelTicket).SumAmmount
                             .BaseImponible = 0
                             .TipoDeIva = ""
                             .CuotaDeIva = 0
-                            .Serie = TipoDeSerie
+                            .Serie = SerieAsiento
                             .ContrapartidaDeIva = ""
                             .Documento = CStr(DocId)
                             .DesdeNumero = DocId
@@ -460,7 +460,7 @@ Partial Public Class XmlGeneral
                             .FechaContable = FechaContable
                             .Cuenta = TablaIvas(Iva).Account
                             .TituloCuenta = "H.P. Iva Repercutido " & TablaIvas(Iva).Type
-                            .Concepto = "N/Fac.Nº: " & TipoDeSerie & "/" & CStr(DocId)
+                            .Concepto = "N/Fac.Nº: " & SerieAsiento & "/" & CStr(DocId)
                             .ImporteDebe = 0
                             .ImporteHaber = CuotaIva
                             .BaseImponible = TablaIvas(Iva).sumNetAmount
@@ -468,7 +468,7 @@ Partial Public Class XmlGeneral
                             .NumeroLineasIva = NumeroLineasImporte
                             .TipoDeIva = TablaIvas(Iva).Type
                             .CuotaDeIva = CuotaIva
-                            .Serie = TipoDeSerie
+                            .Serie = SerieAsiento
                             .ContrapartidaDeIva = Cliente.AccountCode
                             .Documento = CStr(DocId)
                             .DesdeNumero = DocId
@@ -513,13 +513,13 @@ Partial Public Class XmlGeneral
                         .FechaContable = FechaContable
                         .Cuenta = Declaraciones.ConfiguracionLocales(Local).CuentaDiferenciasPorRedondeo
                         .TituloCuenta = "Diferencias por redondeo"
-                        .Concepto = "Aj.Red. N/Fac.Nº: " & TipoDeSerie & "/" & CStr(DocId)
+                        .Concepto = "Aj.Red. N/Fac.Nº: " & SerieAsiento & "/" & CStr(DocId)
                         .ImporteDebe = 0
                         .ImporteHaber = DiferenciaRedondeo
                         .BaseImponible = 0
                         .TipoDeIva = ""
                         .CuotaDeIva = 0
-                        .Serie = TipoDeSerie
+                        .Serie = SerieAsiento
                         .ContrapartidaDeIva = ""
                         .Documento = CStr(DocId)
                         .DesdeNumero = DocId
@@ -559,7 +559,7 @@ Partial Public Class XmlGeneral
                             .FechaContable = FechaContable
                             .Cuenta = FormasDePago(Iva).Account
                             .TituloCuenta = FormasDePago(Iva).Name
-                            .Concepto = "Cobro N/Fac.Nº: " & TipoDeSerie & "/" & CStr(DocId)
+                            .Concepto = "Cobro N/Fac.Nº: " & SerieAsiento & "/" & CStr(DocId)
                             .ImporteDebe = FormasDePago(Iva).SumAmount
                             .Lineapago = NumeroLinea
                             .NumeroLineasPago = NumeroLineasPago
@@ -567,7 +567,7 @@ Partial Public Class XmlGeneral
                             .BaseImponible = 0
                             .TipoDeIva = ""
                             .CuotaDeIva = 0
-                            .Serie = TipoDeSerie
+                            .Serie = SerieAsiento
                             .ContrapartidaDeIva = ""
                             .Documento = CStr(DocId)
                             .DesdeNumero = DocId
@@ -614,7 +614,7 @@ Partial Public Class XmlGeneral
                             .FechaContable = FechaContable
                             .Cuenta = Cliente.AccountCode
                             .TituloCuenta = Cliente.FiscalName
-                            .Concepto = "Cobro N/Fac.Nº: " & TipoDeSerie & "/" & CStr(DocId)
+                            .Concepto = "Cobro N/Fac.Nº: " & SerieAsiento & "/" & CStr(DocId)
                             ' NumeroLinea is not advanced in this loop, so every customer credit
                             ' carries the number of the last payment debit.
                             .Lineapago = NumeroLinea
@@ -624,7 +624,7 @@ Partial Public Class XmlGeneral
                             .BaseImponible = 0
                             .TipoDeIva = ""
                             .CuotaDeIva = 0
-                            .Serie = TipoDeSerie
+                            .Serie = SerieAsiento
                             .ContrapartidaDeIva = ""
                             .Documento = CStr(DocId)
                             .DesdeNumero = DocId
